@@ -1,0 +1,4 @@
+Partial Class FrmTally
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,345 @@
+Option Strict Off
+Option Explicit On
+
+Imports MSXML2
+Imports RTSlinkDLL
+
+Partial Module ObjConMod
+    Public Function UpdateSalesVchStatus(ByVal CmpName As String, ByVal vDate As String, ByVal MasterID As String, ByVal Status As String, ByVal ServerIp As String, ByRef strout As String, ByVal Narration As String, ByVal GUID As String, ByVal LedgerName As String, Optional ByVal VoucherType As String = "Sales") As Boolean
+        UpdateSalesVchStatus = False
+        Dim bReturn As Boolean = False
+        Try
+            Dim objRTS As New RTSLINK()
+            objRTS.Init("YOUR_RTSLINK_KEY")
+            Dim i, j, k, l As Integer
+            i = 0
+            j = 0
+            k = 0
+            l = 0
+            Dim lngRetVal As Long
+            lngRetVal = 0
+            Dim strXML As String
+            strXML = "<ENVELOPE>" & _
+                                "	<HEADER>" & _
+                                "		<TALLYREQUEST>Export Data</TALLYREQUEST>" & _
+                                "	</HEADER>" & _
+                                "	<BODY>" & _
+                                "		<EXPORTDATA>" & _
+                                "			<REQUESTDESC>" & _
+                                "				<REPORTNAME>ODBC Report</REPORTNAME>" & _
+                                "				<SQLREQUEST Type='General' Method='SQLExecute'>Select $MasterID from " & IIf(CheckTallyVersion(ServerIp).Contains("7.2"), "CompanyVouchers", "RtsAllVouchers") & " where $VoucherTypeName=""" & VoucherType & """ and $VoucherNumber=""" & MasterID & """</SQLREQUEST>" & _
+                                "				<STATICVARIABLES>" & _
+                                "                   <SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY>" & _
+                                "					<SVEXPORTFORMAT>$$SysName:XML</SVEXPORTFORMAT>" & _
+                                "					<SVFROMDATE>" & vDate & "</SVFROMDATE>" & _
+                                "					<SVTODATE>" & vDate & "</SVTODATE>" & _
+                                "				</STATICVARIABLES>" & _
+                                "			</REQUESTDESC>" & _
+                                "			<REQUESTDATA/>" & _
+                                "		</EXPORTDATA>" & _
+                                "	</BODY>" & _
+                            "</ENVELOPE>"
+
+            lngRetVal = objRTS.Send(strXML.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
+            If objRTS.GetResponse() = "" Then
+                strout = "Tally and Selected Company should be open. Please Check Again."
+                Exit Function
+            End If
+            Dim xmlDoc As DOMDocument30
+            xmlDoc = New DOMDocument30
+            With xmlDoc
+                .async = False
+                If .loadXML(objRTS.GetResponse()) Then
+                    Dim oNode2 As MSXML2.IXMLDOMNode
+                    Dim oIXMLElement2 As MSXML2.IXMLDOMElement
+                    oNode2 = xmlDoc.selectSingleNode("/ENVELOPE/BODY/EXPORTDATARESPONSE/RESULTDATA/ROW/COL")
+                    oIXMLElement2 = oNode2
+                    If oNode2.text <> "" Then
+                        bReturn = True
+                        strout = oNode2.text
+                    Else
+                        bReturn = False
+                        strout = ""
+                        Exit Function
+                    End If
+                Else
+                    bReturn = False
+                    strout = "Failed"
+                    Exit Function
+                End If
+            End With
+
+            Dim NewNarr As String
+            NewNarr = Narration.Split(Chr(255))(0)
+            If NewNarr <> "" Then
+                NewNarr = NewNarr.Substring(0, IIf(NewNarr.Length < 5, NewNarr.Length, 5))
+            End If
+            If Status = "$$" Then
+                If Not NewNarr.StartsWith("***") Then
+                    NewNarr = Status
+                Else
+                    NewNarr = "***" & Status
+                End If
+            ElseIf Status = "***" Then
+                If Not NewNarr.StartsWith("$$") Then
+                    NewNarr = Status
+                Else
+                    NewNarr = Status & "$$"
+                End If
+            End If
+            If (Not NewNarr.Contains("$$") And Not NewNarr.Contains("***")) Then Return bReturn
+
+            strXML = "<ENVELOPE>" & _
+                "<HEADER>" & _
+                    "<TALLYREQUEST>Import Data</TALLYREQUEST>" & _
+                "</HEADER>" & _
+                "<BODY>" & _
+                    "<IMPORTDATA>" & _
+                        "<REQUESTDESC>" & _
+                            "<REPORTNAME>All Masters</REPORTNAME>" & _
+                            "<STATICVARIABLES>" & _
+                                "<SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY>" & _
+                            "</STATICVARIABLES>" & _
+                        "</REQUESTDESC>" & _
+                        "<REQUESTDATA>" & _
+                          "<TALLYMESSAGE  xmlns:UDF=""TallyUDF"">" & _
+                            "<VOUCHER DATE=""" & vDate & """ TAGNAME= ""MasterID"" TAGVALUE=""" & strout & """ Action=""Alter"" VCHTYPE= """ & VoucherType & """>" & _
+                              "<DATE>" & vDate & "</DATE>" & _
+                                 "<NARRATION>" & NewNarr & Narration.Split(Chr(255))(0) & "</NARRATION>" & _
+                            "</VOUCHER>" & _
+                        "</TALLYMESSAGE>" & _
+                      "</REQUESTDATA>" & _
+                    "</IMPORTDATA>" & _
+                 "</BODY>" & _
+             "</ENVELOPE>"
+
+            lngRetVal = objRTS.Send(strXML.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
+            If objRTS.GetResponse() = "" Then
+                strout = "Tally and Selected Company should be open. Please Check Again."
+                Exit Function
+            End If
+            xmlDoc = New DOMDocument30
+            With xmlDoc
+                .async = False
+                If .loadXML(objRTS.GetResponse()) Then
+                    Dim oNode As MSXML2.IXMLDOMNode
+                    Dim oIXMLElement As MSXML2.IXMLDOMElement
+                    oNode = xmlDoc.selectSingleNode("/RESPONSE/ALTERED")
+                    oIXMLElement = oNode
+                    If oIXMLElement.text = 1 Then
+                        bReturn = True
+                        strout = "Altered"
+                    Else
+                        bReturn = False
+                        strout = "Failed"
+                    End If
+                Else
+                    bReturn = False
+                    strout = "Failed"
+                End If
+            End With
+        Catch ex As Exception
+            bReturn = False
+            strout = "Tally and Selected Company should be open. Please Check Again."
+        End Try
+        UpdateSalesVchStatus = bReturn
+    End Function
+    Public Function UpdateSalesVchDescription(ByVal CmpName As String, ByVal MasterID As String, ByVal Desc As String, ByVal ServerIp As String, ByRef strout As String, ByVal GUID As String, Optional ByVal VoucherType As String = "Sales") As Boolean
+        UpdateSalesVchDescription = False
+        Dim bReturn As Boolean = False
+        Try
+            Dim objRTS As New RTSLINK()
+            objRTS.Init("YOUR_RTSLINK_KEY")
+            Dim MCostCentremasterid() As String
+            Dim i, j, k, l As Integer
+            i = 0
+            j = 0
+            k = 0
+            l = 0
+            Dim lngRetVal As Long
+            lngRetVal = 0
+            Dim strXML1, strXML, AccMasterID As String
+            AccMasterID = ""
+            GetSingleSalesVoucherXML(CmpName, "", "", GUID, MasterID, "", ServerIp, AccMasterID, "")
+
+            strXML1 = ""
+            Dim xlsDoc, xlsInNode As DOMDocument30
+            xlsDoc = New DOMDocument30
+            With xlsDoc
+                .async = False
+                If .loadXML(AccMasterID) Then
+                    Dim oNode As MSXML2.IXMLDOMNode
+                    Dim oIXMLElement As MSXML2.IXMLDOMElement
+                    oNode = xlsDoc.selectSingleNode("VOUCHER")
+                    oIXMLElement = oNode
+                    If oNode.text <> "" Then
+                        bReturn = True
+                        strout = oNode.text
+                    Else
+                        bReturn = False
+                        strout = ""
+                        Exit Function
+                    End If
+                Else
+                    bReturn = False
+                    strout = "Failed"
+                    Exit Function
+                End If
+            End With
+
+            MCostCentremasterid = Desc.Split(Chr(254))
+            Dim InvNodeList As MSXML2.IXMLDOMNodeList
+
+            xlsInNode = New DOMDocument30
+            Dim oNode2, oNode1, oNode3 As MSXML2.IXMLDOMNode
+            InvNodeList = xlsDoc.getElementsByTagName("ALLINVENTORYENTRIES.LIST")
+            Dim strDate As String = xlsDoc.getElementsByTagName("DATE").item(0).text
+            Dim sxml As String
+            Dim i1 As Integer = 0
+            For Each oNode2 In xlsDoc.getElementsByTagName("ALLINVENTORYENTRIES.LIST")
+                sxml = "<BASICUSERDESCRIPTION.LIST  TYPE=""String""><BASICUSERDESCRIPTION>" & MCostCentremasterid(i1).Replace("|", "</BASICUSERDESCRIPTION><BASICUSERDESCRIPTION>") & "</BASICUSERDESCRIPTION></BASICUSERDESCRIPTION.LIST>"
+                xlsInNode.loadXML(sxml)
+                If Not oNode2.selectSingleNode("BASICUSERDESCRIPTION.LIST") Is Nothing Then
+                    oNode2.replaceChild(xlsInNode.selectSingleNode("BASICUSERDESCRIPTION.LIST"), oNode2.selectSingleNode("BASICUSERDESCRIPTION.LIST"))
+                Else
+                    oNode2.appendChild(xlsInNode.selectSingleNode("BASICUSERDESCRIPTION.LIST"))
+                End If
+                i1 += 1
+            Next
+
+            strout = ""
+            For Each oNode1 In xlsDoc.selectNodes("VOUCHER")
+                If oNode1.hasChildNodes Then
+                    For Each oNode3 In oNode1.childNodes
+                        strout = strout & oNode3.xml
+                    Next
+                End If
+            Next
+
+
+            strXML = "<ENVELOPE>" & _
+                "<HEADER>" & _
+                    "<TALLYREQUEST>Import Data</TALLYREQUEST>" & _
+                "</HEADER>" & _
+                "<BODY>" & _
+                    "<IMPORTDATA>" & _
+                        "<REQUESTDESC>" & _
+                            "<REPORTNAME>All Masters</REPORTNAME>" & _
+                            "<STATICVARIABLES>" & _
+                                "<SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY>" & _
+                            "</STATICVARIABLES>" & _
+                        "</REQUESTDESC>" & _
+                        "<REQUESTDATA>" & _
+                          "<TALLYMESSAGE  xmlns:UDF=""TallyUDF"">" & _
+                            "<VOUCHER DATE=""" & strDate & """ TAGNAME= ""MasterID"" TAGVALUE=""" & MasterID & """ Action=""Alter"" VCHTYPE= """ & VoucherType & """>" & strout & _
+                            "</VOUCHER>" & _
+                        "</TALLYMESSAGE>" & _
+                      "</REQUESTDATA>" & _
+                    "</IMPORTDATA>" & _
+                 "</BODY>" & _
+             "</ENVELOPE>"
+
+
+            lngRetVal = objRTS.Send(strXML.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
+            If objRTS.GetResponse = "" Then
+                strout = "Tally and Selected Company should be open. Please Check Again."
+                Exit Function
+            End If
+            xlsDoc = New DOMDocument30
+            With xlsDoc
+                .async = False
+                If .loadXML(objRTS.GetResponse()) Then
+                    Dim oNode As MSXML2.IXMLDOMNode
+                    Dim oIXMLElement As MSXML2.IXMLDOMElement
+                    oNode = xlsDoc.selectSingleNode("/RESPONSE/ALTERED")
+                    oIXMLElement = oNode
+                    If oIXMLElement.text = 1 Then
+                        bReturn = True
+                        strout = "Altered"
+                    Else
+                        bReturn = False
+                        strout = "Failed"
+                    End If
+                Else
+                    bReturn = False
+                    strout = "Failed"
+                End If
+            End With
+        Catch ex As Exception
+            bReturn = False
+            strout = "Tally and Selected Company should be open. Please Check Again."
+        End Try
+        UpdateSalesVchDescription = bReturn
+    End Function
+    Public Function CheckTallyVersion(ByVal ServerIp As String) As String
+        CheckTallyVersion = ""
+        Try
+            Dim i, j, k, l As Integer
+
+            Dim objRTS As New RTSLINK()
+            objRTS.Init("YOUR_RTSLINK_KEY")
+            i = 0
+            j = 0
+            k = 0
+            l = 0
+            Dim lngRetVal As Long
+            lngRetVal = 0
+
+            lngRetVal = objRTS.Send("", ServerIp)
+            If objRTS.GetResponse() = "" Then
+                CheckTallyVersion = ""
+                Exit Function
+            End If
+            CheckTallyVersion = objRTS.GetResponse().Replace("Tally", "").Replace("Server is Running", "").Replace("<RESPONSE>", "").Replace("</RESPONSE>", "").Trim
+        Catch ex As Exception
+            CheckTallyVersion = ""
+        End Try
+    End Function
+    Public Function UpdatePartyStatus(ByVal CmpName As String, ByVal PartyName As String, ByVal Narration As String, ByVal VoucherType As String, ByVal ServerIp As String, ByVal Amount As String, ByRef strout As String) As Boolean
+
+        UpdatePartyStatus = False
+        Dim bReturn As Boolean = False
+        Try
+            Dim objRTS As New RTSLINK()
+            objRTS.Init("YOUR_RTSLINK_KEY")
+            VoucherType = "Receipt"
+            Dim lngRtn As Long
+            lngRtn = 0
+            Dim strXML As String
+            strXML = "<ENVELOPE>" & _
+                "<HEADER>" & _
+                    "<TALLYREQUEST>Import Data</TALLYREQUEST>" & _
+                "</HEADER>" & _
+                "<BODY>" & _
+                    "<IMPORTDATA>" & _
+                        "<REQUESTDESC>" & _
+                            "<REPORTNAME>All Masters</REPORTNAME>" & _
+                            "<STATICVARIABLES>" & _
+                                "<SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY>" & _
+                                 "</STATICVARIABLES>" & _
+                        "</REQUESTDESC>" & _
+                        "<REQUESTDATA>" & _
+                          "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & _
+                            "<LEDGER NAME=""" & PartyName & """ ACTION=""Alter""><NAME.LIST><NAME>" & PartyName & "</NAME></NAME.LIST><NARRATION>" & Narration & "</NARRATION></LEDGER>" & _
+                          "</TALLYMESSAGE>" & _
+                        "</REQUESTDATA>" & _
+                     "</IMPORTDATA>" & _
+                   "</BODY>" & _
+                 "</ENVELOPE>"
+
+            lngRtn = objRTS.Send(strXML.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
+            If objRTS.GetResponse = "" Then
+                strout = "Tally and Selected Company should be open. Please Check Again."
+                Exit Function
+            End If
+
+            bReturn = True
+            strout = objRTS.GetResponse()
+
+        Catch ex As Exception
+            bReturn = False
+            strout = "Tally and Selected Company should be open. Please Check Again."
+        End Try
+        UpdatePartyStatus = bReturn
+    End Function
+End Module
