@@ -31,12 +31,12 @@ Partial Public Class FrmBusy
             Else
                 Dim obj As String = "{""reqtype"":""addfriend"",""userid"":""" & GlobleEMail & """,""passwd"":""" & GloblePass & """" & ",""requestid"":""" & txtUserID.Text & """,""friendid"":""" & _
                                accid & """}"
-                Dim response As String = GetWebData(EncryptWithKey(obj, "ENCRYPTION_KEY_PLACEHOLDER"), ApiUrl)
-                Dim jResults As JObject = JObject.Parse(DecryptWithKey(response, "ENCRYPTION_KEY_PLACEHOLDER"))
+                Dim response As String = GetWebData(EncryptWithKey(obj, "YOUR_ENCRYPTION_KEY"), ApiUrl)
+                Dim jResults As JObject = JObject.Parse(DecryptWithKey(response, "YOUR_ENCRYPTION_KEY"))
                 Dim result As String = jResults.SelectToken("response").ToString
                 ' JToken.ToString keeps the JSON quotes, so a string value compares as "OK" with
                 ' its quotes. ToUpper makes the match case-insensitive.
-                If result.ToUpper = """OK""" Then
+                If result.Trim(""""c).ToUpper = "OK" Then
                     AdRoasterTreeView(accid, CmpName, txtUserID.Text)
                     ' BareJidComparer matches on user@server and ignores the resource, so presence
                     ' and messages from any of the partner's sessions reach these callbacks.
@@ -92,11 +92,11 @@ Partial Public Class FrmBusy
 
             Dim obj As String = "{""reqtype"":""companyname"",""userid"":""" & GlobleEMail & """,""passwd"":""" & GloblePass & """" & ",""code"":""" & _
                                        accid & """}"
-            Dim response As String = GetWebData(EncryptWithKey(obj, "ENCRYPTION_KEY_PLACEHOLDER"), ApiUrl)
-            Dim jResults As JObject = JObject.Parse(DecryptWithKey(response, "ENCRYPTION_KEY_PLACEHOLDER"))
+            Dim response As String = GetWebData(EncryptWithKey(obj, "YOUR_ENCRYPTION_KEY"), ApiUrl)
+            Dim jResults As JObject = JObject.Parse(DecryptWithKey(response, "YOUR_ENCRYPTION_KEY"))
             Dim result As String = jResults.SelectToken("response").ToString
             CompCount = 0
-            If result.ToUpper = """OK""" Then
+            If result.Trim(""""c).ToUpper = "OK" Then
                 ' DataTable.Select filters take single quotes as string delimiters, so they are
                 ' doubled in the name, e.g. O'Neil becomes O''Neil.
                 Dim drR1() As DataRow = dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerName='" & Replace(jResults.SelectToken("compname").ToString.Replace("""", ""), "'", "''") & "'")

@@ -26,15 +26,15 @@ Partial Public Class FrmBusy
 
             Dim reps As String
             Dim SendDtring As String
-            SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "<encryption-key>"), ObjConMod.ApiUrl)
-            Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "<encryption-key>"))
+            SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+            Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "YOUR_ENCRYPTION_KEY"))
             reps = jsonObject.SelectToken("response").ToString
 
             ' Success needs the token's text to be OK wrapped in double quotes, in any case; an
             ' unquoted OK fails. The chat steps also need an authenticated, online connection. If
             ' any check fails, nothing local changes, no message is shown, and the request stays
             ' listed. A missing "response" token throws, and the Catch below handles it.
-            If reps.ToUpper = """OK""" And ObjConMod.IsInternetOn() And xmpp.Authenticated = True Then
+            If reps.Trim(""""c).ToUpper = "OK" And ObjConMod.IsInternetOn() And xmpp.Authenticated = True Then
                 ' Sending subscribed approves the partner's request, and the following subscribe
                 ' asks for their presence in return, so both sides see each other. The shared p is
                 ' retargeted before each send.
@@ -188,10 +188,10 @@ Partial Public Class FrmBusy
 
                 Dim reps As String
                 Dim SendDtring As String
-                SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "<encryption-key>"), ObjConMod.ApiUrl)
-                Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "<encryption-key>"))
+                SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+                Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "YOUR_ENCRYPTION_KEY"))
                 reps = jsonObject.SelectToken("response").ToString
-                If reps.ToUpper = """OK""" Then
+                If reps.Trim(""""c).ToUpper = "OK" Then
                     Dim SrchNd As String = txtUserID.Text & "#" & fndrName
                     ' Node keys are "userid#partnerid". The path assumes the found node sits two
                     ' levels under the first root node.
@@ -285,10 +285,10 @@ Partial Public Class FrmBusy
             ' The port is sent empty, so only the address reaches the server. The port is kept
             ' only in the local table and boxes.
             jsonString = "{""reqtype"":""updateserverip"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""ipadd"":""" & Trim(txtNewIp.Text) & """,""portno"":""""}"
-            SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "<encryption-key>"), ObjConMod.ApiUrl)
-            Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "<encryption-key>"))
+            SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+            Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "YOUR_ENCRYPTION_KEY"))
             reps = jsonObject.SelectToken("response").ToString
-            If reps.ToUpper = """OK""" Then
+            If reps.Trim(""""c).ToUpper = "OK" Then
                 ' The local row is updated only if one exists for this user ID. Success is
                 ' reported either way.
                 Dim drfindr = ObjConMod.DtOnlineCompany.Select("UserID='" & txtUserID.Text & "'")
@@ -379,10 +379,10 @@ Partial Public Class FrmBusy
 
             Dim reps As String
             Dim SendDtring As String
-            SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "<encryption-key>"), ObjConMod.ApiUrl)
-            Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "<encryption-key>"))
+            SendDtring = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+            Dim jsonObject = JObject.Parse(ObjConMod.DecryptWithKey(SendDtring, "YOUR_ENCRYPTION_KEY"))
             reps = jsonObject.SelectToken("response").ToString
-            If reps.ToUpper = """OK""" Then
+            If reps.Trim(""""c).ToUpper = "OK" Then
                 MsgBox("Updated Successfully.")
 
             Else

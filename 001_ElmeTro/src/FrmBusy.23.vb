@@ -1,6 +1,4 @@
 Imports FlexCell
-Imports Interop
-Imports Interop.DAO
 Imports System.Web
 Imports Newtonsoft.Json.Linq
 Imports Newtonsoft.Json

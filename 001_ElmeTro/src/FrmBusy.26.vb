@@ -275,7 +275,7 @@ Partial Public Class FrmBusy
             ' JToken.ToString returns a string value in JSON form with its quotes, so the match is
             ' against "OK" including the quotes. ToUpper makes the match case-insensitive. A
             ' missing "response" token fails in the Catch with the same message as a refusal.
-            If strResponse.ToUpper = """OK""" Then
+            If strResponse.Trim(""""c).ToUpper = "OK" Then
                 lblCmpName.Text = txtCompName.Text
                 CmbCompany.Text = txtCompName.Text
                 ' "&&" stops the label from taking "&" as a mnemonic prefix and hiding it.

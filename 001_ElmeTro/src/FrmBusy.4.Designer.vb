@@ -28,8 +28,8 @@ Partial Class FrmBusy
         Me.PnlZedSalesLogin.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.PnlZedSalesLogin.Controls.Add(Me.txtZedSaleCode)
         Me.PnlZedSalesLogin.Controls.Add(Me.lblRdsCode)
-        Me.PnlZedSalesLogin.Controls.Add(Me.BtZedGioneeClose)
-        Me.PnlZedSalesLogin.Controls.Add(Me.BtZedGionee)
+        Me.PnlZedSalesLogin.Controls.Add(Me.BtZedZenbenorClose)
+        Me.PnlZedSalesLogin.Controls.Add(Me.BtZedZenbenor)
         Me.PnlZedSalesLogin.Controls.Add(Me.txtZedSalesPWD)
         Me.PnlZedSalesLogin.Controls.Add(Me.lblZedSalesPWD)
         Me.PnlZedSalesLogin.Controls.Add(Me.txtZedSalesUerID)
@@ -62,24 +62,24 @@ Partial Class FrmBusy
         Me.lblRdsCode.TabIndex = 71
         Me.lblRdsCode.Text = "Zed Sales Code : "
         '
-        'BtZedGioneeClose
+        'BtZedZenbenorClose
         '
-        Me.BtZedGioneeClose.Location = New System.Drawing.Point(251, 2)
-        Me.BtZedGioneeClose.Name = "BtZedGioneeClose"
-        Me.BtZedGioneeClose.Size = New System.Drawing.Size(20, 23)
-        Me.BtZedGioneeClose.TabIndex = 70
-        Me.BtZedGioneeClose.Text = "X"
-        Me.BtZedGioneeClose.UseVisualStyleBackColor = True
+        Me.BtZedZenbenorClose.Location = New System.Drawing.Point(251, 2)
+        Me.BtZedZenbenorClose.Name = "BtZedZenbenorClose"
+        Me.BtZedZenbenorClose.Size = New System.Drawing.Size(20, 23)
+        Me.BtZedZenbenorClose.TabIndex = 70
+        Me.BtZedZenbenorClose.Text = "X"
+        Me.BtZedZenbenorClose.UseVisualStyleBackColor = True
         '
-        'BtZedGionee
+        'BtZedZenbenor
         '
-        Me.BtZedGionee.Location = New System.Drawing.Point(26, 159)
-        Me.BtZedGionee.Name = "BtZedGionee"
-        Me.BtZedGionee.Size = New System.Drawing.Size(211, 32)
-        Me.BtZedGionee.TabIndex = 69
-        Me.BtZedGionee.Tag = "Trust Marketing"
-        Me.BtZedGionee.Text = "&Submit"
-        Me.BtZedGionee.UseVisualStyleBackColor = True
+        Me.BtZedZenbenor.Location = New System.Drawing.Point(26, 159)
+        Me.BtZedZenbenor.Name = "BtZedZenbenor"
+        Me.BtZedZenbenor.Size = New System.Drawing.Size(211, 32)
+        Me.BtZedZenbenor.TabIndex = 69
+        Me.BtZedZenbenor.Tag = "Trust Marketing"
+        Me.BtZedZenbenor.Text = "&Submit"
+        Me.BtZedZenbenor.UseVisualStyleBackColor = True
         '
         'txtZedSalesPWD
         '
@@ -615,7 +615,7 @@ Partial Class FrmBusy
         Me.GroupBox3.PerformLayout()
         Me.pnlFooter.ResumeLayout(False)
         Me.pnlFooter.PerformLayout()
-        CType(Me.PicLogoGionee, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PicLogoZenbenor, System.ComponentModel.ISupportInitialize).EndInit()
         Me.pnlVoucher.ResumeLayout(False)
         Me.pnlVoucher.PerformLayout()
         Me.Panel18.ResumeLayout(False)

@@ -259,19 +259,19 @@ Partial Public Class FrmBusy
                     Else
                         Dim json As String = "{""reqtype"":""companyinfo"",""userid"":""" &
                                  GlobleEMail & """,""passwd"":""" & GloblePass & """,""code"":""" & pres.From.User & """" & "}"
-                        Dim CheckPW = GetWebData(EncryptWithKey(json, "SHARED_KEY_PLACEHOLDER"), ApiUrl)
+                        Dim CheckPW = GetWebData(EncryptWithKey(json, "YOUR_ENCRYPTION_KEY"), ApiUrl)
                         ' Collapsing doubled backslashes and then doubling every one leaves each
                         ' backslash escaped exactly once before parsing. For example, both "a\\b"
                         ' and "a\b" become "a\\b". The subscribed branch below parses without this
                         ' step.
-                        Dim m_JsonObject_Temp = JObject.Parse(DecryptWithKey(CheckPW, "SHARED_KEY_PLACEHOLDER").Replace("\\", "\").Replace("\", "\\"))
+                        Dim m_JsonObject_Temp = JObject.Parse(DecryptWithKey(CheckPW, "YOUR_ENCRYPTION_KEY").Replace("\\", "\").Replace("\", "\\"))
                         Dim Response = m_JsonObject_Temp.SelectToken("response").ToString
 
                         Dim rowNo As Integer = 0
                         ' SelectToken(...).ToString on a string token keeps its JSON quotes, so
                         ' the match is against "OK" with the quotes included. Any other answer is
                         ' ignored without a notification.
-                        If Response.ToUpper = """OK""" Then
+                        If Response.Trim(""""c).ToUpper = "OK" Then
                             Dim FromCompanyName As String = m_JsonObject_Temp.SelectToken("compname").ToString.Replace("""", "")
                             ' This uses the raw token, so the company name appears in the alert
                             ' with its JSON quotes.
@@ -349,12 +349,12 @@ Partial Public Class FrmBusy
 
                     Dim json As String = "{""reqtype"":""companyinfo"",""userid"":""" &
                              GlobleEMail & """,""passwd"":""" & GloblePass & """,""code"":""" & pres.From.User & """" & "}"
-                    Dim CheckPW = GetWebData(EncryptWithKey(json, "SHARED_KEY_PLACEHOLDER"), ApiUrl)
-                    Dim m_JsonObject_Temp = JObject.Parse(DecryptWithKey(CheckPW, "SHARED_KEY_PLACEHOLDER"))
+                    Dim CheckPW = GetWebData(EncryptWithKey(json, "YOUR_ENCRYPTION_KEY"), ApiUrl)
+                    Dim m_JsonObject_Temp = JObject.Parse(DecryptWithKey(CheckPW, "YOUR_ENCRYPTION_KEY"))
                     Dim Response = m_JsonObject_Temp.SelectToken("response").ToString
 
                     Dim rowNo As Integer = 0
-                    If Response.ToUpper = """OK""" Then
+                    If Response.Trim(""""c).ToUpper = "OK" Then
                         Dim FromCompanyName As String = m_JsonObject_Temp.SelectToken("compname").ToString.Replace("""", "")
 
                         Dim roasData As DataRow() = dtRoaster.Select("CompanyID='" & txtUserID.Text.Replace("'", "''") & "' and LedgerID='" & pres.From.User.Replace("'", "''") & "'")
@@ -388,13 +388,13 @@ Partial Public Class FrmBusy
 
 
                         json = "{""reqtype"":""addfriend"",""userid"":""" & GlobleEMail & """,""passwd"":""" & GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & pres.From.User & """" & "}"
-                        CheckPW = GetWebData(EncryptWithKey(json, "SHARED_KEY_PLACEHOLDER"), ApiUrl)
-                        m_JsonObject_Temp = JObject.Parse(DecryptWithKey(CheckPW, "SHARED_KEY_PLACEHOLDER"))
+                        CheckPW = GetWebData(EncryptWithKey(json, "YOUR_ENCRYPTION_KEY"), ApiUrl)
+                        m_JsonObject_Temp = JObject.Parse(DecryptWithKey(CheckPW, "YOUR_ENCRYPTION_KEY"))
                         Response = m_JsonObject_Temp.SelectToken("response").ToString
                         ' Tree view entries and grabbers are added only once the service confirms
                         ' the friendship. The grabbers match by bare JID, so presence and messages
                         ' from any resource of the partner reach the callbacks.
-                        If Response.ToUpper = """OK""" Then
+                        If Response.Trim(""""c).ToUpper = "OK" Then
                             AdRoasterTreeView(pres.From.User, FromCompanyName, txtUserID.Text)
                             xmpp.PresenceGrabber.Add(New Jid(pres.From.Bare), New agsXMPP.Collections.BareJidComparer, AddressOf PresenceCallback, Nothing)
                             xmpp.MesagageGrabber.Add(New Jid(pres.From.Bare), New agsXMPP.Collections.BareJidComparer, AddressOf MessageCallBack, Nothing)

@@ -218,14 +218,14 @@ Partial Public Class FrmBusy
                                 Dim objW As StreamWriter = New StreamWriter(sfnname, True)
                                 objW.Write(vbNewLine & ObjConMod.EncryptWithKey(mAlert, ShKey))
                                 objW.Close()
-                                Me.ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
+                                ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
                                 Exit Function
                             End If
                         Else
                             Dim objW As StreamWriter = New StreamWriter(sfnname, True)
                             objW.Write(vbNewLine & ObjConMod.EncryptWithKey(mAlert, ShKey))
                             objW.Close()
-                            Me.ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
+                            ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
                         End If
 
                     ElseIf vtype = "statement" Then
@@ -267,14 +267,14 @@ Partial Public Class FrmBusy
                                 Dim objW As StreamWriter = New StreamWriter(sfnname, True)
                                 objW.Write(vbNewLine & ObjConMod.EncryptWithKey(mAlert, ShKey))
                                 objW.Close()
-                                Me.ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
+                                ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
                                 Exit Function
                             End If
                         Else
                             Dim objW As StreamWriter = New StreamWriter(sfnname, True)
                             objW.Write(vbNewLine & ObjConMod.EncryptWithKey(mAlert, ShKey))
                             objW.Close()
-                            Me.ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
+                            ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
                         End If
 
                     End If

@@ -34,14 +34,11 @@ Partial Class FrmBusy
     Friend WithEvents Button22 As System.Windows.Forms.Button
     Friend WithEvents Button23 As System.Windows.Forms.Button
     Friend WithEvents btAlterInvoice As System.Windows.Forms.Button
-    Friend WithEvents PicLogoGionee As System.Windows.Forms.PictureBox
     Friend WithEvents txtZedSalesPWD As System.Windows.Forms.TextBox
     Friend WithEvents lblZedSalesPWD As System.Windows.Forms.Label
     Friend WithEvents txtZedSalesUerID As System.Windows.Forms.TextBox
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
     Friend WithEvents Label30 As System.Windows.Forms.Label
-    Friend WithEvents BtZedGionee As System.Windows.Forms.Button
-    Friend WithEvents BtZedGioneeClose As System.Windows.Forms.Button
     Friend WithEvents wbPicProof As System.Windows.Forms.WebBrowser
     Friend WithEvents btFetchVoucher As System.Windows.Forms.Button
     Friend WithEvents txtVoucherDate As System.Windows.Forms.DateTimePicker

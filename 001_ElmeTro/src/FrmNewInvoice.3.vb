@@ -6,9 +6,7 @@ Imports FlexCell
 Partial Public Class FrmNewInvoice
     Inherits System.Windows.Forms.Form
 
-    Private glbHeight As Integer
 
-    Private sqlCon As SQLiteConnection
 
     Private Sub FrmNewInvoice_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Try

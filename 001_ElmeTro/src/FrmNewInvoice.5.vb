@@ -375,7 +375,7 @@ Partial Public Class FrmNewInvoice
                             ' This only updates an existing VoucherSync row. If none matches,
                             ' nothing is written.
                             Dim cmd1 As New SQLiteCommand("Update VoucherSync Set XML=@XML where UserID=@UserID and VoucherNumber=@VoucherNumber and VoucherType=@VoucherType", sqlCon)
-                            cmd1.Parameters.AddWithValue("@XML", ObjConMod.EncryptWithKey(xml, "ENCRYPTION_KEY_PLACEHOLDER"))
+                            cmd1.Parameters.AddWithValue("@XML", ObjConMod.EncryptWithKey(xml, "YOUR_ENCRYPTION_KEY"))
                             ' The UserID is the form's Name with that literal removed.
                             cmd1.Parameters.AddWithValue("@UserID", Me.Name.Replace("TallySync", ""))
                             cmd1.Parameters.AddWithValue("@VoucherNumber", VoucherNo.Trim)

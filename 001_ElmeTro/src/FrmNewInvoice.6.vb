@@ -159,7 +159,7 @@ Partial Public Class FrmNewInvoice
                 Else
                     Dim WordWheel1 As New DataTable
                     Dim dtVoucher As New DataTable
-                    If Not ObjConMod.GetSingleSalesVchAll(ObjConMod.ConverToEncode(Text), "LEDGERNAME,DATE,AMOUNT,NARRATION,GUID,VOUCHERNUMBER,PARENT", cmbVoucherType.Text, Me.Tag.ToString, "", dtVoucher, StrOut, dtReader.Item("GUID").ToString, ObjConMod.DecryptWithKey(dtReader.Item("XML"), "YOUR_DECRYPTION_KEY")) Then
+                    If Not ObjConMod.GetSingleSalesVchAll(ObjConMod.ConverToEncode(Text), "LEDGERNAME,DATE,AMOUNT,NARRATION,GUID,VOUCHERNUMBER,PARENT", cmbVoucherType.Text, Me.Tag.ToString, "", dtVoucher, StrOut, dtReader.Item("GUID").ToString, ObjConMod.DecryptWithKey(dtReader.Item("XML"), "YOUR_ENCRYPTION_KEY")) Then
                         MsgBox("Invalid Voucher")
                     Else
                         FillVoucher(dtVoucher)

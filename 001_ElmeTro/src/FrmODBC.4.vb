@@ -262,7 +262,7 @@ Partial Public Class FrmODBC
                         Dim i As Integer = 0
                         ' Only a response equal to "OK" in quotes, compared upper-cased, goes on;
                         ' anything else shows the invalid-partner box.
-                        If ResonseValue.ToUpper = """OK""" Then
+                        If ResonseValue.Trim(""""c).ToUpper = "OK" Then
                             Dim CompName As String = jtokenUserCon.SelectToken("compname").ToString.Replace("""", "")
                             Thread_Process_Alert("New Connection request received from Company " + jtokenUserCon.SelectToken("compname").ToString + vbCrLf & "Kindly check notification.")
                             ' The 17-digit timestamp becomes the notification's TransactionID,
@@ -339,7 +339,7 @@ Partial Public Class FrmODBC
                     Dim ResonseValue As String = jtokenUserCon.SelectToken("response").ToString
                     Dim i As Integer
                     i = 0
-                    If ResonseValue.ToUpper = """OK""" Then
+                    If ResonseValue.Trim(""""c).ToUpper = "OK" Then
                         Dim CompName As String = jtokenUserCon.SelectToken("compname").ToString.Replace("""", "")
                         Dim vSoftware As String = CompName
                         RoasterRows = ObjConMod.dtRoaster.Select("CompanyID='" & txtUserID.Text.Replace("'", "''") & "' and LedgerID='" & pres.From.User.Replace("'", "''") & "'")
@@ -376,7 +376,7 @@ Partial Public Class FrmODBC
                         ' The tree entry and the per-partner grabbers are added only after the web
                         ' service accepts the addfriend request. BareJidComparer makes them match
                         ' any resource of the partner.
-                        If ResonseValue.ToUpper = """OK""" Then
+                        If ResonseValue.Trim(""""c).ToUpper = "OK" Then
                             ObjConMod.AdRoasterTreeView(pres.From.User, CompName, txtUserID.Text)
                             xmpp.PresenceGrabber.Add(New Jid(pres.From.Bare), New BareJidComparer, New PresenceCB(AddressOf PresenceCallback), Nothing)
                             xmpp.MesagageGrabber.Add(New Jid(pres.From.Bare), New BareJidComparer, New MessageCB(AddressOf MessageCallBack), Nothing)

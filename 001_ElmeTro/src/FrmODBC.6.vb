@@ -491,11 +491,11 @@ Line1:
                 Exit Function
             End If
             Dim reqstring As String = "{""reqtype"":""addfriend"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & accid & """}"
-            Dim reqstringEncode As String = ObjConMod.EncryptWithKey(reqstring, "YOUR_API_KEY")
+            Dim reqstringEncode As String = ObjConMod.EncryptWithKey(reqstring, "YOUR_ENCRYPTION_KEY")
 
             Dim st As String = ObjConMod.GetWebData(reqstringEncode, ObjConMod.ApiUrl)
 
-            Dim msgjson = JObject.Parse(ObjConMod.DecryptWithKey(st, "YOUR_API_KEY"))
+            Dim msgjson = JObject.Parse(ObjConMod.DecryptWithKey(st, "YOUR_ENCRYPTION_KEY"))
             Dim resp As String = msgjson.SelectToken("response").ToString
 
             If resp.ToUpper = ControlChars.Quote & "OK" & ControlChars.Quote Then

@@ -263,9 +263,9 @@ Partial Public Class FrmTally
                     .Items.Clear()
                     ' The LedgerID column has zero width, so it is hidden but still searchable. A
                     ' width of 400 gives columns of 0, 280 and 120.
-                    .Columns.Add("LedgerID", ListViewWidth * 0 / 100, HorizontalAlignment.Left)
-                    .Columns.Add("Party", ListViewWidth * 70 / 100, HorizontalAlignment.Left)
-                    .Columns.Add("Status", ListViewWidth * 30 / 100, HorizontalAlignment.Left)
+                    .Columns.Add("LedgerID", CInt(ListViewWidth * 0 / 100), HorizontalAlignment.Left)
+                    .Columns.Add("Party", CInt(ListViewWidth * 70 / 100), HorizontalAlignment.Left)
+                    .Columns.Add("Status", CInt(ListViewWidth * 30 / 100), HorizontalAlignment.Left)
                     .LabelWrap = True
                 Else
                     If (.Items.Count > 0) Then
@@ -307,11 +307,11 @@ Partial Public Class FrmTally
                     ' Widths come from a fixed 1000 rather than the control's width: 0, 200, 150,
                     ' 350, 300 and 0. TransactionID and touserid are hidden.
                     ListViewWidth = 1000
-                    .Columns.Add("TransactionID", ListViewWidth * 0 / 100, HorizontalAlignment.Left)
-                    .Columns.Add("From", ListViewWidth * 20 / 100, HorizontalAlignment.Left)
-                    .Columns.Add("Date", ListViewWidth * 15 / 100, HorizontalAlignment.Left)
-                    .Columns.Add("Type", ListViewWidth * 35 / 100, HorizontalAlignment.Left)
-                    .Columns.Add("Detail", ListViewWidth * 30 / 100, HorizontalAlignment.Left)
+                    .Columns.Add("TransactionID", CInt(ListViewWidth * 0 / 100), HorizontalAlignment.Left)
+                    .Columns.Add("From", CInt(ListViewWidth * 20 / 100), HorizontalAlignment.Left)
+                    .Columns.Add("Date", CInt(ListViewWidth * 15 / 100), HorizontalAlignment.Left)
+                    .Columns.Add("Type", CInt(ListViewWidth * 35 / 100), HorizontalAlignment.Left)
+                    .Columns.Add("Detail", CInt(ListViewWidth * 30 / 100), HorizontalAlignment.Left)
                     .Columns.Add("touserid", ListViewWidth * 0, HorizontalAlignment.Left)
                     .LabelWrap = True
                 Else
@@ -411,22 +411,22 @@ Partial Public Class FrmTally
 
                 .Columns.Clear()
                 .Items.Clear()
-                .Columns.Add("TransactionID", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
+                .Columns.Add("TransactionID", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
                 ' Only NAME OF ACCOUNT, VOUCHER TYPE, AMOUNT and VOUCHER DATE are visible, at 25%
                 ' each; the other columns have zero width but keep their values.
-                .Columns.Add("NAME OF ACCOUNT", ColumnWidth * 25 / 100, HorizontalAlignment.Left)
-                .Columns.Add("VOUCHER TYPE", ColumnWidth * 25 / 100, HorizontalAlignment.Left)
-                .Columns.Add("Date", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
-                .Columns.Add("AMOUNT", ColumnWidth * 25 / 100, HorizontalAlignment.Right)
-                .Columns.Add("CURRENCY", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
+                .Columns.Add("NAME OF ACCOUNT", CInt(ColumnWidth * 25 / 100), HorizontalAlignment.Left)
+                .Columns.Add("VOUCHER TYPE", CInt(ColumnWidth * 25 / 100), HorizontalAlignment.Left)
+                .Columns.Add("Date", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
+                .Columns.Add("AMOUNT", CInt(ColumnWidth * 25 / 100), HorizontalAlignment.Right)
+                .Columns.Add("CURRENCY", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
 
-                .Columns.Add("TYPE OF PAYMENT", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
-                .Columns.Add("NARRATION", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
-                .Columns.Add("Parent", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
-                .Columns.Add("PAYMENT MODE", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
-                .Columns.Add("CHQ. NO.", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
-                .Columns.Add("CHQ. DATE", ColumnWidth * 0 / 100, HorizontalAlignment.Left)
-                .Columns.Add("VOUCHER DATE", ColumnWidth * 25 / 100, HorizontalAlignment.Left)
+                .Columns.Add("TYPE OF PAYMENT", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
+                .Columns.Add("NARRATION", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
+                .Columns.Add("Parent", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
+                .Columns.Add("PAYMENT MODE", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
+                .Columns.Add("CHQ. NO.", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
+                .Columns.Add("CHQ. DATE", CInt(ColumnWidth * 0 / 100), HorizontalAlignment.Left)
+                .Columns.Add("VOUCHER DATE", CInt(ColumnWidth * 25 / 100), HorizontalAlignment.Left)
 
             End If
 

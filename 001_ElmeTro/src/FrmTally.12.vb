@@ -169,8 +169,8 @@ IMEIrecordedExit:
 
                 .Visible = True
 
-                .Columns(0).ListView.Sorting = SortOrder.Ascending
-                Dim itemComparer = New ListViewItemDateComparer(0, SortOrder.Ascending)
+                .Columns(0).ListView.Sorting = System.Windows.Forms.SortOrder.Ascending
+                Dim itemComparer = New ListViewItemDateComparer(0, System.Windows.Forms.SortOrder.Ascending)
                 .ListViewItemSorter = itemComparer
 
                 .Sort()

@@ -33,7 +33,6 @@ Partial Public Class FrmTally
             Call UpdateLoadingLabel()
         End If
     End Sub
-    Delegate Sub UpdateLabelText_Delegate(ByRef lblText As String)
     Private Sub UpdateLabelText(ByRef lblText As String)
         Application.DoEvents()
         lblLoading.Text = lblText

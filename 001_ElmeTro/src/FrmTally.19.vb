@@ -362,7 +362,7 @@ Retry:
             ' Or does not short-circuit, so both PullData calls always run even when the first one
             ' fails. The loop only leaves once both return True, and it never gives up, so the
             ' caller stays inside LoadCompany until the server answers.
-            If ObjConMod.PullData(ObjConMod.ConverToEncode(CmbCompany.Text), "Company", ipadd, "$Guid,$Name", "$Name=""" + ObjConMod.ConverToEncode(CmbCompany.Text) + """", dtCompany, errorStr, , , txtPort.Text, "") = False Or ObjConMod.PullData(ObjConMod.ConverToEncode(CmbCompany.Text), "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, errorStr, , , txtPort.Text, "") = False Then
+            If ObjConMod.PullData(ObjConMod.ConverToEncode(CmbCompany.Text), "Company", ipadd, "$Guid,$Name", "$Name=""" + ObjConMod.ConverToEncode(CmbCompany.Text) + """", dtCompany, errorStr, "", "", txtPort.Text, "") = False Or ObjConMod.PullData(ObjConMod.ConverToEncode(CmbCompany.Text), "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, errorStr, "", "", txtPort.Text, "") = False Then
                 ' errorStr is cleared at Retry, so this shows only the error from the latest
                 ' attempt.
                 Label2.Text = errorStr + "! Retrying.."

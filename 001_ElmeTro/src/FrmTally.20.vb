@@ -44,7 +44,7 @@ Partial Public Class FrmTally
 
                 ' Upper-cases the token text and compares it with "OK" including its surrounding
                 ' double quotes, so the check ignores case.
-                If replystatus.ToUpper = """OK""" Then
+                If replystatus.Trim(""""c).ToUpper = "OK" Then
                     AdRoasterTreeView(accid, CmpName, txtUserID.Text)
                     ' Grabbers are keyed by bare JID, so presence and messages from any resource
                     ' of the new partner reach the callbacks without reconnecting.
@@ -102,7 +102,7 @@ Partial Public Class FrmTally
             Dim objCbReply As JObject = JObject.Parse(DecryptWithKey(reply, "YOUR_ENCRYPTION_KEY"))
             Dim replystatus As String = objCbReply.SelectToken("response").ToString
             Dim acctype As Integer = 0
-            If replystatus.ToUpper = """OK""" Then
+            If replystatus.Trim(""""c).ToUpper = "OK" Then
                 ' A second duplicate check by company name catches a partner already connected
                 ' under a different ID, such as by number rather than ID. Quotes are stripped from
                 ' the name and single quotes are doubled for the filter.

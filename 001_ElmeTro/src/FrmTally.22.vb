@@ -243,7 +243,7 @@ Partial Public Class FrmTally
             Dim strPacket As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
             Dim result As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(strPacket, "YOUR_ENCRYPTION_KEY"))
             Dim Response As String = result.SelectToken("response").ToString
-            If Response.ToUpper = """OK""" And ObjConMod.IsInternetOn() And xmpp.Authenticated Then
+            If Response.Trim(""""c).ToUpper = "OK" And ObjConMod.IsInternetOn() And xmpp.Authenticated Then
                 ' "subscribed" approves the partner's request to see our presence. The following
                 ' "subscribe" asks for theirs, so presence flows both ways. The one Presence
                 ' object p is reused, so To is set again before each send.
@@ -369,7 +369,7 @@ Partial Public Class FrmTally
             Dim strPacket As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
             Dim result As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(strPacket, "YOUR_ENCRYPTION_KEY"))
             Dim Response As String = result.SelectToken("response").ToString
-            If Response.ToUpper = """OK""" Then
+            If Response.Trim(""""c).ToUpper = "OK" Then
                 Dim SearchValue As String = txtUserID.Text & "#" & FriendID
                 ' The tree key is "CompanyID#FriendID". The match is updated through the first
                 ' root node, so it must sit two levels below that root.

@@ -16,14 +16,14 @@ Partial Public Class FrmTally
             ' Val keeps only the leading number and Format "0" rounds it, so "8080.6" is sent as
             ' "8081" and non-numeric text as "0".
             jsonString = "{""reqtype"":""updateserverip"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""ipadd"":""" & Trim(txtNewIp.Text) & """,""portno"":""" & Format(Val(txtNewPort.Text), "0") & """}"
-            Dim apiresponse As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "ENCRYPTION_KEY_PLACEHOLDER"), ObjConMod.ApiUrl)
-            Dim jsontokendata As JObject = JObject.Parse(ObjConMod.DecryptWithKey(apiresponse, "ENCRYPTION_KEY_PLACEHOLDER"))
+            Dim apiresponse As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+            Dim jsontokendata As JObject = JObject.Parse(ObjConMod.DecryptWithKey(apiresponse, "YOUR_ENCRYPTION_KEY"))
             Dim resval As String = jsontokendata.SelectToken("response").ToString
 
             ' Success needs the upper-cased "response" token text to equal OK wrapped in double
             ' quotes. A missing token makes ToString throw, which ends in the catch and the same
             ' failure message.
-            If resval.ToUpper = """OK""" Then
+            If resval.Trim(""""c).ToUpper = "OK" Then
                 ' Only the first row with this UserID is updated. When none match, success is
                 ' still shown, but the local table and the IP and port boxes keep their old
                 ' values.
@@ -101,11 +101,11 @@ Partial Public Class FrmTally
             ' The ISD code text and the number are joined with no separator, for example "+91" and
             ' "9876543210".
             jsonString = "{""reqtype"":""updatemobileno"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requserid"":""" & txtUserID.Text & """,""mobileno"":""" & cmbISDCode.Text & TxtMobileNo.Text & """}"
-            Dim apiresponse As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "ENCRYPTION_KEY_PLACEHOLDER"), ObjConMod.ApiUrl)
-            Dim jsontokendata As JObject = JObject.Parse(ObjConMod.DecryptWithKey(apiresponse, "ENCRYPTION_KEY_PLACEHOLDER"))
+            Dim apiresponse As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+            Dim jsontokendata As JObject = JObject.Parse(ObjConMod.DecryptWithKey(apiresponse, "YOUR_ENCRYPTION_KEY"))
             Dim resval As String = jsontokendata.SelectToken("response").ToString
 
-            If resval.ToUpper = """OK""" Then
+            If resval.Trim(""""c).ToUpper = "OK" Then
                 MsgBox("Updated Successfully.")
             Else
                 MsgBox("Sorry! Failed to update. Please check input or check internet.")

@@ -17,11 +17,11 @@ Partial Public Class FrmTally
 #Region "Payment Import"
 
     ''' <summary>
-    ''' Posts each Payment row whose Imported value is N as one voucher, then flags that row Y.
+    ''' Posts each row of the Payment (or Receipt) sheet whose Imported value is N as one voucher, then flags that row Y.
     ''' Several columns are read by position (0, 3 to 6, 12, 13, 15 to 19). Inserting or reordering
     ''' sheet columns changes what is posted, while the named columns still resolve.
     ''' </summary>
-    Sub PaymentImportSub()
+    Sub PaymentImportSub(Optional ByVal SheetName As String = "Payment")
 
         'Declarations 
 
@@ -65,7 +65,7 @@ Partial Public Class FrmTally
 
                 ' UCASE lets 'n' match as well. Rows with a blank Imported cell are not selected,
                 ' so new rows need an explicit N.
-                Str = "Select * FROM [Payment$] where UCASE([IMPORTED])='N'"
+                Str = "Select * FROM [" & SheetName & "$] where UCASE([IMPORTED])='N'"
                 Dim da As New OleDbDataAdapter(Str, ImpConn)
 
                 da.Fill(TrnDs)
@@ -133,7 +133,13 @@ Partial Public Class FrmTally
                         ' followed by VchNo. For voucher 12 that is 17 timestamp digits, then
                         ' "12". A manual voucher number is sent only when IsManualVoucherNo equals
                         ' "Y"; otherwise "0" is sent.
-                        If ObjConMod.PostCashPaymentVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(PartyName), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, VchRefNumber, BillRefName, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNumber), ObjConMod.ConverToEncode(Narration), ChequeNo, ChequeDate, PartyLedgerParent, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, BillRefType, BillRefNo, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillAmt) Then
+                        Dim Posted As Boolean
+                        If SheetName = "Receipt" Then
+                            Posted = ObjConMod.PostCashReceiptVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(PartyName), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, VchRefNumber, BillRefName, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNumber), ObjConMod.ConverToEncode(Narration), ChequeNo, ChequeDate, PartyLedgerParent, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, BillRefType, BillRefNo, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillAmt)
+                        Else
+                            Posted = ObjConMod.PostCashPaymentVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(PartyName), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, VchRefNumber, BillRefName, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNumber), ObjConMod.ConverToEncode(Narration), ChequeNo, ChequeDate, PartyLedgerParent, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, BillRefType, BillRefNo, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillAmt)
+                        End If
+                        If Posted Then
 
                             Dim ExcelCmd As New OleDbCommand
 
@@ -142,7 +148,7 @@ Partial Public Class FrmTally
                             ' VchNo cell match the string parameter, and every row with that VchNo
                             ' is flagged. OleDb binds ? by position, so the parameter name plays
                             ' no part in matching.
-                            ExcelCmd.CommandText = "UPDATE [Payment$]  SET Imported='Y' WHERE Cstr(VchNo)=?"
+                            ExcelCmd.CommandText = "UPDATE [" & SheetName & "$]  SET Imported='Y' WHERE Cstr(VchNo)=?"
                             ExcelCmd.Parameters.AddWithValue("@VchNo", VchNumber.ToString)
                             ExcelCmd.Connection = ImpConn
                             ExcelCmd.ExecuteNonQuery()

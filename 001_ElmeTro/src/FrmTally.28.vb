@@ -387,5 +387,4 @@ Partial Public Class FrmTally
         ' its visibility changes.
         Application.DoEvents()
     End Sub
-    Delegate Sub pnlSales_Delegate()
 End Class

@@ -385,13 +385,13 @@ Aa:
             jsonString = "{""reqtype"":""updatecompname"",""userid"":""" + ObjConMod.GlobleEMail + """,""passwd"":""" + ObjConMod.GloblePass + """,""requserid"":""" + txtUserID.Text + """,""newcompname"":""" + txtCompName.Text + """}"
 
             Dim strJson As String = _
-             ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+             ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
             ' The request goes out encrypted and the reply is decrypted before parsing. A reply
             ' without a "response" token throws and is reported as a failed update.
-            Dim JsonObject As JObject = JObject.Parse(ObjConMod.DecryptWithKey(strJson, "ENCRYPTION_KEY"))
+            Dim JsonObject As JObject = JObject.Parse(ObjConMod.DecryptWithKey(strJson, "YOUR_ENCRYPTION_KEY"))
             Dim newStatus As String = JsonObject.SelectToken("response").ToString
             ' The check ignores case. Any other response keeps the old company name on screen.
-            If newStatus.ToUpper = """OK""" Then
+            If newStatus.Trim(""""c).ToUpper = "OK" Then
                 lblCmpName.Text = txtCompName.Text
                 CmbCompany.Text = txtCompName.Text
                 ' Labels treat "&" as a mnemonic prefix, so it is doubled to show a literal

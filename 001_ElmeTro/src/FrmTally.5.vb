@@ -12,7 +12,6 @@ Partial Public Class FrmTally
 
     Dim JalroRiaFromCode As String
 
-    Friend WithEvents PicLogoZenbenor As System.Windows.Forms.PictureBox
     Friend WithEvents btConfigVouchersJalroRias As System.Windows.Forms.Button
     Friend WithEvents PnlJalroRiasLogin As System.Windows.Forms.Panel
 

@@ -32,14 +32,14 @@ Partial Class FrmTally
     Friend WithEvents lblLoadImg As System.Windows.Forms.Label
     Friend WithEvents Button23 As System.Windows.Forms.Button
     Friend WithEvents btAlterInvoice As System.Windows.Forms.Button
-    Friend WithEvents PicLogoGionee As System.Windows.Forms.PictureBox
+    Friend WithEvents PicLogoZenbenor As System.Windows.Forms.PictureBox
     Friend WithEvents txtZedSalesPWD As System.Windows.Forms.TextBox
     Friend WithEvents lblZedSalesPWD As System.Windows.Forms.Label
     Friend WithEvents txtZedSalesUerID As System.Windows.Forms.TextBox
     Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
     Friend WithEvents Label30 As System.Windows.Forms.Label
-    Friend WithEvents BtZedGionee As System.Windows.Forms.Button
-    Friend WithEvents BtZedGioneeClose As System.Windows.Forms.Button
+    Friend WithEvents BtZedZenbenor As System.Windows.Forms.Button
+    Friend WithEvents BtZedZenbenorClose As System.Windows.Forms.Button
     Friend WithEvents btFetchVoucher As System.Windows.Forms.Button
     Friend WithEvents txtVoucherDate As System.Windows.Forms.DateTimePicker
     Friend WithEvents pnlLoading As System.Windows.Forms.Panel

@@ -255,7 +255,7 @@ Partial Public Class FrmTally
                         Dim dRes As String = dParsed.SelectToken("response").ToString()
                         Dim dic As Integer = 0
 
-                        If dRes.ToUpper = """OK""" Then
+                        If dRes.Trim(""""c).ToUpper = "OK" Then
 
                             Dim compname As String = dParsed.SelectToken("compname").ToString().Replace("""", "")
 
@@ -331,7 +331,7 @@ Partial Public Class FrmTally
                     Dim dRes As String = dParsed.SelectToken("response").ToString()
                     Dim dic As Integer = 0
 
-                    If dRes.ToUpper = """OK""" Then
+                    If dRes.Trim(""""c).ToUpper = "OK" Then
 
                         Dim compname As String = dParsed.SelectToken("compname").ToString().Replace("""", "")
                         Dim ShowText As String = compname
@@ -370,7 +370,7 @@ Partial Public Class FrmTally
                         dParsed = JObject.Parse(ObjConMod.DecryptWithKey(data, "YOUR_ENCRYPTION_KEY"))
                         dRes = dParsed.SelectToken("response").ToString()
 
-                        If dRes.ToUpper = """OK""" Then
+                        If dRes.Trim(""""c).ToUpper = "OK" Then
 
                             Call ObjConMod.AdRoasterTreeView(pres.From.User, compname, txtUserID.Text)
 

@@ -254,7 +254,7 @@ Partial Public Class FrmTally
                         Dim Sthtml As String = HttpUtility.UrlDecode(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("detail").ToString.Replace("""", ""))
                         Dim period As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("period").ToString.Replace("""", "")
                         If LvNotification.InvokeRequired Then
-                            Dim d As New ListViewNotification_Delegate(AddressOf ListViewNotificationHtml)
+                            Dim d As New ListViewNotification_Delegate(AddressOf ListViewNotification)
 
                             LvNotification.BeginInvoke(d, New Object() {MsgId, "Account Statement", period, sdate, sndrNm, Sthtml})
                         Else

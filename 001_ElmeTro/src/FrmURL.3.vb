@@ -218,7 +218,7 @@ Partial Public Class FrmURL
                     Dim json As JObject = JObject.Parse(ObjConMod.DecryptWithKey(result, "YOUR_ENCRYPTION_KEY"))
                     Dim responseval As String = json.SelectToken("response").ToString
                     Dim msgcounterExtraFile As Integer = 0
-                    If responseval.ToUpper = """OK""" Then
+                    If responseval.Trim(""""c).ToUpper = "OK" Then
                         Dim compnm As String = json.SelectToken("compname").ToString.Replace("""", "")
                         Call Thread_Process_Alert("New Connection request received from Company " & json.SelectToken("compname").ToString & vbCrLf & "Kindly check notification.")
 
@@ -281,7 +281,7 @@ Partial Public Class FrmURL
                     Dim responseval As String = json.SelectToken("response").ToString
                     Dim companyname As String
                     Dim msgcounterExtraFile As Integer = 0
-                    If responseval.ToUpper = """OK""" Then
+                    If responseval.Trim(""""c).ToUpper = "OK" Then
                         companyname = json.SelectToken("compname").ToString.Replace("""", "")
 
                         Dim companyname1 As String = companyname
@@ -312,7 +312,7 @@ Partial Public Class FrmURL
                         result = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(bodyjsn, "YOUR_ENCRYPTION_KEY"), ApiUrl)
                         json = JObject.Parse(ObjConMod.DecryptWithKey(result, "YOUR_ENCRYPTION_KEY"))
                         responseval = json.SelectToken("response").ToString
-                        If responseval.ToUpper = """OK""" Then
+                        If responseval.Trim(""""c).ToUpper = "OK" Then
                             Call ObjConMod.AdRoasterTreeView(pres.From.User, companyname, txtUserID.Text)
                             xmpp.PresenceGrabber.Add(New Jid(pres.From.Bare), New agsXMPP.Collections.BareJidComparer, AddressOf PresenceCallback, Nothing)
                             xmpp.MesagageGrabber.Add(New Jid(pres.From.Bare), New agsXMPP.Collections.BareJidComparer, AddressOf MessageCallBack, Nothing)

@@ -478,8 +478,8 @@ Partial Public Class FrmURL
                 End If
             Else
                 Dim Wstr As String = "{""reqtype"":""addfriend"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & accid & """}"
-                Dim RespApi As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(Wstr, "YOUR_SHARED_KEY"), ObjConMod.ApiUrl)
-                Dim getRespJson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(RespApi, "YOUR_SHARED_KEY"))
+                Dim RespApi As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(Wstr, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
+                Dim getRespJson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(RespApi, "YOUR_ENCRYPTION_KEY"))
                 Dim AddFriend As String = (getRespJson).SelectToken("response").ToString()
                 If AddFriend.ToUpper = Chr(34) + "OK" + Chr(34) Then
                     ' The partner is recorded in the roster and hooked with the same callbacks as

@@ -58,15 +58,15 @@ Partial Public Class FrmURL
             ' JsonConvert.ToString emits each value as a quoted, escaped JSON string, so quotes in
             ' the credentials or ID cannot break the request body.
             Dim jsonStringFull As String = "{""reqtype"":""companyname"",""userid"":" & JsonConvert.ToString(GlobleEMail) & ",""passwd"":" & JsonConvert.ToString(GloblePass) & ",""code"":" & JsonConvert.ToString(accid) & "}"
-            Dim WebData As String = GetWebData(EncryptWithKey(jsonStringFull, "ENCRYPTION_KEY"), ApiUrl)
-            Dim responseJSON As JObject = JObject.Parse(DecryptWithKey(WebData, "ENCRYPTION_KEY"))
+            Dim WebData As String = GetWebData(EncryptWithKey(jsonStringFull, "YOUR_ENCRYPTION_KEY"), ApiUrl)
+            Dim responseJSON As JObject = JObject.Parse(DecryptWithKey(WebData, "YOUR_ENCRYPTION_KEY"))
             Dim strResponce As String = responseJSON.SelectToken("response").ToString
 
             i = 0
 
             ' The match needs the token text to read "OK" including its double quotes, in any
             ' letter case. Any other reply counts as a failed lookup.
-            If strResponce.ToUpper = """OK""" Then
+            If strResponce.Trim(""""c).ToUpper = "OK" Then
                 ' A second check by company name catches a partner already listed under a
                 ' different ID.
                 myRows = dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerName='" & Replace(responseJSON.SelectToken("compname").ToString.Replace("""", ""), "'", "''") & "'")
@@ -342,13 +342,13 @@ Partial Public Class FrmURL
             End If
 
             jsonString = "{""reqtype"":""addfriend"",""userid"":" & JsonConvert.ToString(GlobleEMail) & ",""passwd"":" & JsonConvert.ToString(GloblePass) & ",""requestid"":" & JsonConvert.ToString(txtUserID.Text) & ",""friendid"":" & JsonConvert.ToString(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower) & ",""friendname"":" & JsonConvert.ToString(lblCompanyName.Text) & "}"
-            Dim WebData As String = GetWebData(EncryptWithKey(jsonString, "ENCRYPTION_KEY"), ApiUrl)
-            Dim responseJSON As JObject = JObject.Parse(DecryptWithKey(WebData, "ENCRYPTION_KEY"))
+            Dim WebData As String = GetWebData(EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ApiUrl)
+            Dim responseJSON As JObject = JObject.Parse(DecryptWithKey(WebData, "YOUR_ENCRYPTION_KEY"))
             Dim strResponce As String = responseJSON.SelectToken("response").ToString
 
             ' And evaluates all three checks even when the reply is not OK. Any failing check
             ' leaves the request listed with no message shown.
-            If strResponce.ToUpper = """OK""" And IsInternetOn() = True And xmpp.Authenticated = True Then
+            If strResponce.Trim(""""c).ToUpper = "OK" And IsInternetOn() = True And xmpp.Authenticated = True Then
                 ' "subscribed" approves the requester's subscription and "subscribe" asks for
                 ' theirs, so presence flows both ways.
                 p.To = New Jid(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower & UseSrvr)

@@ -136,7 +136,7 @@ Partial Public Class FrmURL
     Dim dtCompany As New DataTable("dtCompany")
     Dim dtCurrency As New DataTable("dtCurrency")
     Dim dtSalesVoucherDetailInbox As New DataTable("dtSalesVoucherDetailInbox")
-    Dim ShKey As String = "SHARED_KEY_PLACEHOLDER"
+    Dim ShKey As String = "YOUR_ENCRYPTION_KEY"
     Dim pnlfriendListWidth As Integer = 0
     Dim ipadd As String = ""
     Dim ListViewWidth As Integer = 0

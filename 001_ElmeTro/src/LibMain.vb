@@ -269,4 +269,10 @@ Public Class LibMain
         End Try
         Return dtCompany
     End Function
+    ''' <summary>
+    ''' Posts an encrypted request to the web API and gives its encrypted answer.
+    ''' </summary>
+    Public Function SendRequest(ByVal request As String) As String
+        Return ObjConMod.GetWebData(request, ObjConMod.ApiUrl)
+    End Function
 End Class

@@ -194,7 +194,7 @@ Public Class MainMDIForm
             Dim last As Boolean = False
             Dim IsCompany As Boolean = False
 
-            If CResponse.ToUpper = """OK""" Then
+            If CResponse.Trim(""""c).ToUpper = "OK" Then
                 For i = 0 To obj.SelectToken("companies").Count - 1
                     ' last becomes True only on the final index and is passed on with that
                     ' company.
@@ -739,7 +739,7 @@ ts:
 
                             Dim obj = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(AResponse, "YOUR_ENCRYPTION_KEY"))
                             Dim CResponse = obj.SelectToken("response").ToString()
-                            If CResponse.ToUpper = """OK""" Then
+                            If CResponse.Trim(""""c).ToUpper = "OK" Then
 
                                 Dim xDIS As DataRow() = ObjConMod.dtRoaster.Select("CompanyID='" & TrevN.Name.Split("#")(0) & "' and LedgerID='" & TrevN.Name.Split("#")(1) & "'")
                                 If xDIS.Length > 0 Then
@@ -788,7 +788,7 @@ ts:
 
                             Dim obj = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(AResponse, "YOUR_ENCRYPTION_KEY"))
                             Dim CResponse = obj.SelectToken("response").ToString()
-                            If CResponse.ToUpper = """OK""" Then
+                            If CResponse.Trim(""""c).ToUpper = "OK" Then
                                 MsgBox("We have sent api key to your mail id. Please check email.")
 
                             Else
@@ -811,7 +811,7 @@ ts:
 
                             Dim obj = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(AResponse, "YOUR_ENCRYPTION_KEY"))
                             Dim CResponse = obj.SelectToken("response").ToString()
-                            If CResponse.ToUpper = """OK""" Then
+                            If CResponse.Trim(""""c).ToUpper = "OK" Then
                                 MsgBox("We have sent api key to your mail id. Please check email.")
 
                             Else
@@ -856,7 +856,7 @@ ts:
 
                             Dim obj = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(AResponse, "YOUR_ENCRYPTION_KEY"))
                             Dim CResponse = obj.SelectToken("response").ToString()
-                            If CResponse.ToUpper = """OK""" Then
+                            If CResponse.Trim(""""c).ToUpper = "OK" Then
 
                                 Dim xDIS As DataRow() = ObjConMod.dtRoaster.Select("CompanyID='" & TrevN.Name.Split("#")(0) & "' and LedgerID='" & TrevN.Name.Split("#")(1) & "'")
                                 If xDIS.Length > 0 Then
@@ -987,7 +987,7 @@ ts:
 
                                 Dim obj = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(FResponse, "YOUR_ENCRYPTION_KEY"))
                                 Dim CResponse = obj.SelectToken("response").ToString()
-                                If CResponse.ToUpper = """OK""" Then
+                                If CResponse.Trim(""""c).ToUpper = "OK" Then
                                     dtRoaster.Rows.Remove(drs(i))
                                 Else
                                     MsgBox("Remove Failed.")

@@ -153,18 +153,5 @@ Partial Module ObjConMod
         Return Flag
     End Function
 
-    ''' <summary>
-    ''' Decodes the five XML entities, then escapes once, so input that is already escaped is not
-    ''' escaped twice. For example, "A &amp;amp; B" and "A &amp; B" both become "A &amp;amp; B".
-    ''' Uppercase &amp;AMP; and &amp;APOS; are normalised first. "&amp;amp;" is decoded last, so
-    ''' "&amp;amp;lt;" comes back as "&amp;amp;lt;" and does not turn into "&lt;". Nothing becomes
-    ''' "".
-    ''' </summary>
-    Private Function TallyXmlText(value As String) As String
-        If value Is Nothing Then Return ""
-        Dim text As String = value.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;")
-        text = text.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&apos;", "'").Replace("&amp;", "&")
-        Return System.Security.SecurityElement.Escape(text)
-    End Function
 
 End Module

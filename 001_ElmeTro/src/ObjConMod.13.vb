@@ -16,7 +16,6 @@ Imports ElmeTro.RTSSessionClass
 Imports MSXML2
 
 Partial Module ObjConMod
-    Public Const encKey As String = "ENCRYPTION_KEY_PLACEHOLDER"
 
     Public Function GetTotalAmount(ByVal aryAmount As String) As Double
         Dim Amount As Double = 0

@@ -5,7 +5,6 @@ Imports Newtonsoft
 Imports System.Data.OleDb
 Imports System.Drawing.Printing
 Partial Module ObjConMod
-    Public Const encKey As String = "ENCRYPTION_KEY_PLACEHOLDER"
 
 
     ''' <summary>

@@ -120,7 +120,7 @@ Partial Module ObjConMod
 
         Dim strhddserial As String = ""
         Try
-
+            GetDriveSerialNumber(strhddserial)
         Catch ex As Exception
         End Try
         Return Trim(strhddserial)

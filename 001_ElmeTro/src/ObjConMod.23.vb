@@ -300,7 +300,7 @@ Partial Module ObjConMod
         Try
             ' Any failure to open a TCP connection to port 80 counts as offline. The constructor
             ' blocks until it connects or fails.
-            Dim tcp As New System.Net.Sockets.TcpClient("www.google.com", 80)
+            Dim tcp As New System.Net.Sockets.TcpClient(InternetHost, 80)
             tcp.Close()
             IsInternetOn = True
         Catch ex As Exception

@@ -78,6 +78,79 @@ Partial Module ObjConMod
         End Try
         Return SaveFile
     End Function
+    Public Function ExportToExcel(ByRef Lv As ListView, ByRef lblStatus As Label) As Boolean
+        ExportToExcel = False
+        Dim SaveFile1 As New SaveFileDialog
+
+        Try
+            SaveFile1.Title = "Save Excel File"
+            SaveFile1.Filter = "Excel files (*.xls)|*.xls|Excel Files (*.xlsx)|*.xlsx"
+            SaveFile1.ShowDialog()
+            ' A cancelled dialog leaves FileName empty, so the export returns False.
+            If SaveFile1.FileName = "" Then
+                Exit Function
+            End If
+
+            lblStatus.Text = "Exporting..."
+            Dim oExcel As New Excel.ApplicationClass
+            Dim oBook As Excel.Workbook
+            Dim oSheet As Excel.Worksheet
+
+            oExcel.Workbooks.Add()
+            oBook = oExcel.ActiveWorkbook
+            oSheet = oBook.ActiveSheet()
+
+            Dim RowCnt As Integer = 1
+            Dim ColCnt As Integer = 1
+
+            Dim Arr As Integer = 1
+            Dim i As Integer = 0
+            ' Zero-width (hidden) columns are skipped, and Arr counts only the visible columns
+            ' written, so sheet columns stay contiguous.
+            For i = 0 To Lv.Columns.Count - 1
+                If Lv.Columns.Item(i).Width > 0 Then
+                    oSheet.Cells(RowCnt, Arr) = Lv.Columns.Item(i).Text
+                    Arr += 1
+                End If
+            Next
+            Arr = 1
+            RowCnt += 1
+
+            For Each objListItem As ListViewItem In Lv.Items
+                For i = 0 To objListItem.SubItems.Count - 1
+                    ' Sub-item i is paired with column i. An item with more sub-items than columns
+                    ' throws and reports the export as failed.
+                    If Lv.Columns.Item(i).Width > 0 Then
+                        oSheet.Cells(RowCnt, Arr) = objListItem.SubItems.Item(i).Text
+                        Arr += 1
+                    End If
+                    ColCnt += 1
+                Next
+                RowCnt = RowCnt + 1
+                ColCnt = 1
+                Arr = 1
+            Next
+
+            oBook.SaveAs(SaveFile1.FileName, Missing.Value, Missing.Value, Missing.Value, Missing.Value, _
+                         Missing.Value, Excel.XlSaveAsAccessMode.xlNoChange, Missing.Value, _
+                         Missing.Value, Missing.Value, Missing.Value, Missing.Value)
+            oExcel.Workbooks.Close()
+            oExcel.Quit()
+
+            ExportToExcel = True
+            lblStatus.Text = "Exported to " & SaveFile1.FileName
+
+            ReleaseObject(oSheet)
+            ReleaseObject(oBook)
+            ReleaseObject(oExcel)
+        Catch ex As Exception
+            lblStatus.Text = "Export Failed."
+            ExportToExcel = False
+            MsgBox(ex.Message)
+        End Try
+        ExportToExcel = ExportToExcel
+    End Function
+
     Private Sub ReleaseObject(ByVal o As Object)
         Try
             While (System.Runtime.InteropServices.Marshal.ReleaseComObject(o) > 0)

@@ -124,7 +124,7 @@ Partial Module ObjConMod
     Public Function DecryptWithKey(ByVal cipherText As String, ByVal key As String) As String
         Dim passPhrase As String = key
         ' can be any string
-        Dim saltValue As String = "SALT-PLACEHOLDER"
+        Dim saltValue As String = "YOUR_SALT_VALUE"
         ' can be any string
         Dim hashAlgorithm As String = "SHA1"
         Dim passwordIterations As Integer = 1

@@ -4,7 +4,6 @@ Imports System.Linq.Expressions
 Imports Microsoft.VisualBasic.FileIO
 Imports System.Data.OleDb
 Imports System.Xml
-Imports Interop
 
 Partial Module ObjConMod
 

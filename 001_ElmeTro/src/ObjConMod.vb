@@ -17,6 +17,7 @@ Partial Module ObjConMod
     Public PortNo As Integer = 5222
     Public UseSrvr As String = "@chat.vendor.example"
     Public ApiUrl As String = "http://api.vendor.example/traveller.aspx"
+    Public InternetHost As String = "www.google.com"
     Public WithEvents xmpp As New XmppClientConnection(Srvr, PortNo)
     Dim jidSender As New Jid("")
     Public p As New Presence(ShowType.chat, "Online")

@@ -688,7 +688,7 @@ Public Class RsCompany
             Dim djson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(webdata, "YOUR_ENCRYPTION_KEY"))
             Dim _msg As String = djson.SelectToken("response").ToString
             ' The token's ToString keeps the JSON quotes, hence the comparison with a quoted OK.
-            If _msg = """OK""" Then
+            If _msg.Trim(""""c) = "OK" Then
                 ' Green is the only record that the ID is free. btChkIDOK_Click reads the colour,
                 ' and txtChkID_TextChanged resets it on any edit.
                 txtChkID.ForeColor = System.Drawing.Color.Green

@@ -41,7 +41,7 @@ Public Class autoupdate2
                 Dim xmlReq As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(strResponse, "YOUR_ENCRYPTION_KEY"))
                 Dim UStatus As String = xmlReq.SelectToken("response").ToString
 
-                If UStatus.ToUpper = """OK""" Then
+                If UStatus.Trim(""""c).ToUpper = "OK" Then
                     Dim VersionCode As Integer = Val(xmlReq.SelectToken("vcode").ToString.Replace("""", ""))
                     Dim VersionName As String = xmlReq.SelectToken("vname").ToString.Replace("""", "")
                     Dim IsRequirdFlag As String = xmlReq.SelectToken("isrequired").ToString.Replace("""", "")

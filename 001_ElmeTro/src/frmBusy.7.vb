@@ -231,7 +231,6 @@ Partial Public Class FrmBusy
 
     End Sub
 
-    Private Delegate Sub ListViewLedgerBalance_Delegate(ByRef Lv As ListView, ByRef dt As DataTable)
 
     Private Function UpdateParty() As Boolean
         Dim blnReply As Boolean = False

@@ -28,17 +28,17 @@ Public Class frmChangePassword
             ' password keep the JSON valid.
             jsonString = "{""reqtype"":""changepasswd"",""email"":" + Newtonsoft.Json.JsonConvert.ToString(GlobleEMail) + ",""passwd"":" + Newtonsoft.Json.JsonConvert.ToString(GloblePass) + ",""newpasswd"":" + Newtonsoft.Json.JsonConvert.ToString(TxtNewPassword.Text) + "}"
             Dim result_post As String
-            result_post = GetWebData(EncryptWithKey(jsonString, "ENCRYPTION_KEY"), ApiUrl)
+            result_post = GetWebData(EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ApiUrl)
 
-            Dim readingJson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(result_post, "ENCRYPTION_KEY"))
+            Dim readingJson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(result_post, "YOUR_ENCRYPTION_KEY"))
             Dim ChkMsg As String = readingJson.SelectToken("response").ToString
             ' Token ToString keeps the JSON quotes, so the match is against "OK" in quotes;
             ' ToUpper also accepts "ok".
-            If ChkMsg.ToUpper = """OK""" Then
+            If ChkMsg.Trim(""""c).ToUpper = "OK" Then
                 regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
                 ' The stored value goes through ClearInject first, so it differs from the typed
                 ' password when that has quotes, tabs or line breaks.
-                regKey.SetValue("passwd", EncryptWithKey(objMaster.ClearInject(TxtNewPassword.Text), "ENCRYPTION_KEY"))
+                regKey.SetValue("passwd", EncryptWithKey(objMaster.ClearInject(TxtNewPassword.Text), "YOUR_ENCRYPTION_KEY"))
                 regKey.Close()
                 GloblePass = TxtNewPassword.Text
             Else

@@ -118,7 +118,7 @@ Partial Public Class FrmODBC
     Dim dtCompany As New DataTable("dtCompany")
     Dim dtCurrency As New DataTable("dtCurrency")
     Dim dtSalesVoucherDetailInbox As New DataTable("dtSalesVoucherDetailInbox")
-    Dim ShKey As String = "YOUR_SHARED_KEY"
+    Dim ShKey As String = "YOUR_ENCRYPTION_KEY"
 
     Dim pnlfriendListWidth As Integer = 0
     Dim ipadd As String = ""
