@@ -14,5 +14,5 @@ mono stubs/WebApi/bin/Debug/net48/WebApi.exe --data "$data/webapi.json" --prosod
 (mono stubs/SalesApi/bin/Debug/net48/SalesApi.exe "$data/salesapi.json" 8086 >"$data/salesapi.log" 2>&1 &)
 mono stubs/Busy/bin/Debug/net48/Busy.exe demo "$data/busy" >/dev/null || true
 sleep 2
-export ELMETRO_API_URL=http://127.0.0.1:8085/traveller.aspx ELMETRO_XMPP_HOST=localhost ELMETRO_INTERNET_HOST=127.0.0.1
+export ELMETRO_API_URL=http://127.0.0.1:8085/traveller.aspx ELMETRO_XMPP_HOST=localhost ELMETRO_INTERNET_HOST=127.0.0.1 ELMETRO_SALES_URL=http://127.0.0.1:8086
 exec mono "$out/ElmeTro.exe"

@@ -17,8 +17,8 @@ Module MainModule
     Public dbConnection As String = "Data Source=" & Path.Combine(ObjConMod.LocalFolder, "ElmeTro.db").Replace("\"c, Path.DirectorySeparatorChar)
 
     ''' <summary>
-    ''' Points the web API, the XMPP host, the host the internet check probes and the local API port at
-    ''' other machines when the environment names them; the defaults in ObjConMod stay otherwise.
+    ''' Points the web API, the XMPP host, the host the internet check probes, the local API port and the
+    ''' sales services at other machines when the environment names them; the defaults in ObjConMod stay otherwise.
     ''' </summary>
     Public Sub ReadSettings()
         Dim value As String = Environment.GetEnvironmentVariable("ELMETRO_API_URL")
@@ -32,7 +32,27 @@ Module MainModule
         If Not String.IsNullOrEmpty(value) Then ObjConMod.InternetHost = value
         value = Environment.GetEnvironmentVariable("ELMETRO_SOCKET_PORT")
         If Not String.IsNullOrEmpty(value) Then ModSocket.SocketPort = CInt(value)
+        value = Environment.GetEnvironmentVariable("ELMETRO_SALES_URL")
+        If Not String.IsNullOrEmpty(value) Then
+            For Each host As String In {"http://webapi.sales-portal.example/", "https://qa.sales-portal.example/", "http://qa.vendor-api.example/", "http://webapi.zedsales.in/", "http://qa.sales-api.example/"}
+                System.Net.WebRequest.RegisterPrefix(host, New SalesServiceRedirect(value))
+            Next
+        End If
     End Sub
+
+    ''' <summary>Sends a request for one of the sales services' hosts to the same path at the set address.</summary>
+    Private Class SalesServiceRedirect
+        Implements System.Net.IWebRequestCreate
+        Private ReadOnly address As String
+
+        Public Sub New(ByVal address As String)
+            Me.address = address
+        End Sub
+
+        Public Function Create(ByVal uri As Uri) As System.Net.WebRequest Implements System.Net.IWebRequestCreate.Create
+            Return System.Net.WebRequest.Create(New Uri(New Uri(address), uri.PathAndQuery))
+        End Function
+    End Class
 
     ''' <summary>
     ''' Opens the local database, then shows the main window for a remembered and valid login, else Register.
