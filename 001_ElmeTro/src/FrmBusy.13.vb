@@ -276,7 +276,7 @@ Partial Public Class FrmBusy
                         Exit Function
                     End If
                     'Post Vocuher
-                    If ObjConMod.PostJournalVchInBusy(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "Sundry Debtors", "Journal", txtIpAdd.Text & ":" & txtPort.Text, LvVoucherInbox.SelectedItems(0).SubItems(13).Text, ObjConMod.ConverToEncode(ledgername), ObjConMod.ConverToEncode(pr), tmpMsg, lblVDateInbox.Text, GUIDInbox.Text, ObjConMod.ConverToEncode(txtNarrationInbox.Text), ln, tt, cd, FIObj) = False Then
+                    If ObjConMod.PostJournalVchInBusy(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "Sundry Debtors", "Journal", ipadd, LvVoucherInbox.SelectedItems(0).SubItems(13).Text, ObjConMod.ConverToEncode(ledgername), ObjConMod.ConverToEncode(pr), tmpMsg, lblVDateInbox.Text, GUIDInbox.Text, ObjConMod.ConverToEncode(txtNarrationInbox.Text), ln, tt, cd, FIObj) = False Then
                         Label2.Text = tmpMsg
                         BtPostVoucherInbox.Enabled = True
                         Exit Function
@@ -318,7 +318,7 @@ Partial Public Class FrmBusy
                     End If
                     LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(0).Index))
                     If chkAsk.Checked = True Then
-                        ObjConMod.UpdatePartyStatus(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "always", ipadd, 1, txtPort.Text)
+                        ObjConMod.UpdatePartyStatusBusy(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "always", ipadd, 1, txtPort.Text, FIObj)
                     End If
                     pnlVoucherInbox.Visible = False
                     BtPostVoucherInbox.Enabled = True

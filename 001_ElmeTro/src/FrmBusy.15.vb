@@ -395,7 +395,7 @@ Partial Public Class FrmBusy
                     ' above reads the selected item's text.
                     LvVoucherInbox.Items.Remove(LvVoucherInbox.Items.Item(LvVoucherInbox.SelectedItems(0).Index))
                     If chkAsk.Checked = True Then
-                        ObjConMod.UpdatePartyStatus(CmbCompany.Text, lblPartyNameInbox.Text, "always", ipadd, 4, txtPort.Text)
+                        ObjConMod.UpdatePartyStatusBusy(CmbCompany.Text, lblPartyNameInbox.Text, "always", ipadd, 4, txtPort.Text, FIObj)
 
                     End If
                     pnlSalesInbox.Visible = False

@@ -385,7 +385,7 @@ Partial Public Class FrmBusy
             If lblPostTypeSales.Text = "Remote" Then
                 Dim SNo As Integer = LvSalesOutBox.SelectedItems(0).Index
                 LvSalesOutBox.Items.Remove(LvSalesOutBox.Items(SNo))
-                If chkAskSales.Checked = True Then UpdatePartyStatus(CmbCompany.Text, lblPartyNameSales.Text, "never", ipadd, 3, txtPort.Text)
+                If chkAskSales.Checked = True Then UpdatePartyStatusBusy(CmbCompany.Text, lblPartyNameSales.Text, "never", ipadd, 3, txtPort.Text, FIObj)
                 pnlSales.Visible = False
             End If
         Catch ex As Exception
@@ -448,7 +448,7 @@ Partial Public Class FrmBusy
                     """,""fromuser"":""" & txtUserID.Text & """}"
                     SendXmppMessage(outMessage, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidRecv), "Notification")
                 End If
-                If chkAskSalesInbox.Checked = True Then UpdatePartyStatus(CmbCompany.Text, lblPartyNameSalesInbox.Text, "never", ipadd, 3, txtPort.Text)
+                If chkAskSalesInbox.Checked = True Then UpdatePartyStatusBusy(CmbCompany.Text, lblPartyNameSalesInbox.Text, "never", ipadd, 3, txtPort.Text, FIObj)
                 LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(SNo))
                 pnlSalesInbox.Visible = False
             End If

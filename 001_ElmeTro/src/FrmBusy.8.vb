@@ -136,12 +136,14 @@ Partial Public Class FrmBusy
             ' Nothing here starts a new thread.
             Dim LoadInvoice_Delegate As New LoadInvoiceThread_Delegate(AddressOf LoadInvoiceThread)
             LoadInvoice_Delegate.Invoke(LedgerName, vDate, vToDate)
+            LoadInvoice = True
         Catch ex As Exception
         End Try
     End Function
 
     Private Function LoadLedger(ByVal LedgerName As String, Optional ByVal vDate As String = "") As Boolean
         Try
+            LoadLedger = True
 
         Catch ex As Exception
         End Try

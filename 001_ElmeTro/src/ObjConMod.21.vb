@@ -53,7 +53,7 @@ Partial Module ObjConMod
                     ' New ledger accounts always go under the fixed parent group "Expenses
                     ' (Indirect/Admn.)". Names pass through SecurityElement.Escape because they
                     ' sit inside XML text.
-                    xmlLedger = xmlLedger + "<Account><Name>" & System.Security.SecurityElement.Escape(LedgerName) & "</Name><ParentGroup>Expenses (Indirect/Admn.)</ParentGroup></Account>" & vbCrLf
+                    xmlLedger = "<Account><Name>" & System.Security.SecurityElement.Escape(LedgerName) & "</Name><ParentGroup>Expenses (Indirect/Admn.)</ParentGroup></Account>" & vbCrLf
                     If ExecuteMasterXMLInBusy(ServerIp, xmlLedger, strout, 2, FI) = False Then
                         MsgBox(strout)
                         ' Exit Function returns False with no voucher posted, but accounts created

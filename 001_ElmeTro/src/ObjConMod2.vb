@@ -55,7 +55,7 @@ Partial Module ObjConMod
                     "from Tran2 as t21 where t21.vchcode = tran2.vchcode And t21.rectype = 1 And t21.value1 < 0 And t21.mastercode1 <>  " & Val(LedgerName) & _
                     " and t21.b1=tran2.b1 order by t21.srno) As DebitMast, (Select top 1 (Select Top 1 NameAlias from Help1 as H1 where H1.NameOrAlias = 1 " & _
                     "and H1.Code = t22.mastercode1) from Tran2 as t22 where t22.vchcode = tran2.vchcode and t22.rectype = 1 and t22.value1 > 0 and t22.mastercode1 <> " & Val(LedgerName) & _
-                    " and t22.b1=tran2.b1 order by t22.srno) AS CreditMast, TRAN2.VCHTYPE, TRAN2.VCHNO, TRAN2.VALUE1 as AMOUNT, " & _
+                    " and t22.b1=tran2.b1 order by t22.srno) AS CreditMast, TRAN2.VCHTYPE, TRAN2.VCHNO, TRAN2.VALUE1 as AMOUNT, TRAN2.VCHCODE, " & _
                     "                Vch.Narration1, Vch.Narration2, vch.purchasebillno, vch.purchasebilldate" & _
                     " FROM TRAN2 Left Join VchOtherInfo as Vch on Vch.Vchcode = Tran2.VchCode WHERE RECTYPE = 1 AND MASTERCODE1 = " & Val(LedgerName) & " AND MASTERCODE2 = 0 AND DATE >= #" & FrmSql & "# AND DATE <= #" & ToSql & "# ORDER BY TRAN2.DATE, TRAN2.VCHTYPE, TRAN2.VCHNO, TRAN2.VCHCODE, TRAN2.SRNO"
             Else
@@ -63,7 +63,7 @@ Partial Module ObjConMod
                     "from Tran2 as t21 where t21.vchcode = tran2.vchcode And t21.rectype = 1 And t21.value1 < 0 And t21.mastercode1 <>  " & Val(LedgerName) & _
                     " and t21.b1=tran2.b1 order by t21.srno) As DebitMast, (Select top 1 (Select Top 1 NameAlias from Help1 as H1 where H1.NameOrAlias = 1 " & _
                     "and H1.Code = t22.mastercode1) from Tran2 as t22 where t22.vchcode = tran2.vchcode and t22.rectype = 1 and t22.value1 > 0 and t22.mastercode1 <> " & Val(LedgerName) & _
-                    " and t22.b1=tran2.b1 order by t22.srno) AS CreditMast, TRAN2.VCHTYPE, TRAN2.VCHNO, TRAN2.VALUE1 as AMOUNT, " & _
+                    " and t22.b1=tran2.b1 order by t22.srno) AS CreditMast, TRAN2.VCHTYPE, TRAN2.VCHNO, TRAN2.VALUE1 as AMOUNT, TRAN2.VCHCODE, " & _
                     "                Vch.Narration1, Vch.Narration2, vch.purchasebillno, vch.purchasebilldate" & _
                     " FROM TRAN2 Left Join VchOtherInfo as Vch on Vch.Vchcode = Tran2.VchCode WHERE RECTYPE = 1 AND MASTERCODE1 = " & Val(LedgerName) & " AND MASTERCODE2 = 0 AND DATE >= '" & FrmSql & "' AND DATE <= '" & ToSql & "' ORDER BY TRAN2.DATE, TRAN2.VCHTYPE, TRAN2.VCHNO, TRAN2.VCHCODE, TRAN2.SRNO"
             End If
@@ -80,7 +80,7 @@ Partial Module ObjConMod
             End If
             Dim XmlStr As String = ""
             XmlStr = "<ENVELOP>" & VchList & "</ENVELOP>"
-            RetStr = ""
+            RetStr = XmlStr
         Catch ex As Exception
             ' Any failure, including from the package, returns this fixed message instead of
             ' throwing.
