@@ -1,0 +1,145 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+''' <summary>
+''' The Busy company window (FrmBusy) and the ObjConMod Busy routines against the Busy stand-in
+''' (Busy.exe beside the program; CreateObject finds it), with a demo company in a temp folder.
+''' </summary>
+Public Class BusyTests
+    Implements IDisposable
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "elmetro-busy-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Conn As String
+    Private ReadOnly Frm As ElmeTro.FrmBusy
+
+    Public Sub New()
+        Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Busy.exe") & """ demo """ & Folder & """") With {.UseShellExecute = False})
+        p.WaitForExit()
+        ' [0] type [1] version [2] Busy path [3] data path [4] server [5] user [6] password [7] code
+        Conn = "msaccessþ17þ" & AppDomain.CurrentDomain.BaseDirectory & "þ" & Folder & "þþþþComp0001"
+        ElmeTro.ObjConMod.LocalFolder = Folder
+        Frm = New ElmeTro.FrmBusy()
+        Frm.txtUserID.Text = "bsytest1"
+        Frm.txtIpAdd.Text = Conn
+        Frm.txtPort.Text = "0"
+        Frm.CmbCompany.Text = "Demo Traders"
+        SetField("ipadd", Conn)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Frm.Dispose()
+        Try
+            Directory.Delete(Folder, True)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Sub SetField(name As String, value As Object)
+        GetType(ElmeTro.FrmBusy).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(Frm, value)
+    End Sub
+
+    Private Function CallForm(name As String, ParamArray args() As Object) As Object
+        Return GetType(ElmeTro.FrmBusy).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Frm, args)
+    End Function
+
+    Private Shared Sub Raise(c As Control, onEvent As String, e As EventArgs)
+        GetType(Control).GetMethod(onEvent, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
+    End Sub
+
+    ''' <summary>The stand-in's data, read through the program's own PullDataFromBusy.</summary>
+    Private Function Pull(table As String, fields As String, where As String) As DataTable
+        Dim dt As New DataTable, msg As String = ""
+        Assert.True(ElmeTro.ObjConMod.PullDataFromBusy(Conn, table, Conn, fields, where, dt, msg, "", "", 17, "msaccess"), msg)
+        Return dt
+    End Function
+
+    <Fact>
+    Public Sub ConnectionStringFieldsOpenTheCompanyAndAPortSuffixBreaksTheCode()
+        Dim fi As Object = Nothing
+        ElmeTro.ObjConMod.LoadBusyObj(fi, Conn)
+        Assert.NotNull(fi)
+        Dim broken As Object = Nothing
+        ElmeTro.ObjConMod.LoadBusyObj(broken, Conn & ":0")
+        Assert.Null(broken)
+        Dim dt As New DataTable, msg As String = ""
+        Assert.True(ElmeTro.ObjConMod.PullDataFromBusy(Conn, "Company", Conn, "Name", " where Name='Demo Traders'", dt, msg, "", "", 17, "msaccess"))
+        Assert.Equal("Demo Traders", dt.Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub ZenbenorLogoAndPanelEventsShowAndHideTheLoginPanel()
+        Frm.Show()
+        Frm.PicLogoZenbenor.Tag = "Register"
+        Raise(Frm.PicLogoZenbenor, "OnMouseHover", EventArgs.Empty)
+        Assert.Equal(Cursors.Hand, Frm.Cursor)
+        Raise(Frm.PicLogoZenbenor, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        Assert.Equal(Cursors.Default, Frm.Cursor)
+        Raise(Frm.PicLogoZenbenor, "OnClick", EventArgs.Empty)
+        Assert.True(Frm.PnlZedSalesLogin.Visible)
+        Raise(Frm.BtZedZenbenorClose, "OnClick", EventArgs.Empty)
+        Assert.False(Frm.PnlZedSalesLogin.Visible)
+        ' The designer places both buttons on the login panel.
+        Assert.Same(Frm.PnlZedSalesLogin, Frm.BtZedZenbenor.Parent)
+    End Sub
+
+    <Fact>
+    Public Sub SalesVouchersOfTheBooksFillTheSalesOutbox()
+        ' The sales fetch looks the party up in the main window's company tree (a shared control).
+        Dim main As New ElmeTro.MainMDIForm()
+        Frm.Show()
+        Frm.txtSalesVoucherDays.Text = "30"
+        Assert.True(CallForm("LoadInvoice", "", "", ""))
+        Application.DoEvents()
+        Dim parties = Frm.LvSalesOutBox.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList()
+        Assert.Contains("Sharma Traders", parties)
+        Assert.Contains("Gupta Stores", parties)
+        main.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub LedgerBalanceIsTheBooksClosingBalance()
+        ' Sharma Traders: sale S-1, 20000 + 3600 tax, debited (negative in the books).
+        Assert.Equal("-23600.00", Frm.GetBalance("Sharma Traders"))
+        Assert.Equal("", Frm.GetBalance("No Such Party"))
+    End Sub
+
+    <Fact>
+    Public Sub ReceivedJournalMakesEachNewLedgerOnceAndPostsTheVoucher()
+        Dim fi As Object = Nothing, msg As String = ""
+        Dim d As String = Date.Today.ToString("yyyyMMdd")
+        Assert.True(ElmeTro.ObjConMod.PostJournalVchInBusy("Demo Traders", "Sharma Traders", "Sundry Debtors", "", Conn, "100,50.5", "Tea,Taxi", "Indirect Expenses", msg, d, "m1", "Staff", "", "", "", fi), msg)
+        Assert.Equal(2, Pull("Master1", "Name", " where Name in ('Tea','Taxi') and MasterType=2").Rows.Count)
+        Dim v As DataTable = Pull("Tran1", "VchCode,Value1", " where VchType=16 order by VchCode desc")
+        Assert.Equal("150.5", v.Rows(0)(1))
+        Dim xml As String = fi.GetVchXML(v.Rows(0)(0))
+        Assert.Contains("<AccountName>Sharma Traders</AccountName><AmountType>2</AmountType><AmtMainCur>150.50</AmtMainCur>", xml)
+        Assert.Contains("<AccountName>Taxi</AccountName><AmountType>1</AmountType><AmtMainCur>50.50</AmtMainCur>", xml)
+    End Sub
+
+    <Fact>
+    Public Sub ReceivedSalesIsPostedAsAPurchaseInTheChosenSeries()
+        Dim fi As Object = Nothing
+        Dim d As String = Date.Today.ToString("yyyyMMdd")
+        Assert.True(ElmeTro.ObjConMod.PostPurchaseVchBusy("Demo Traders", "Mehta Distributors", ElmeTro.ObjConMod.ConverToEncode("Phone X1,Charger C2,"), "1,4", "Nos,Pcs,", "9000,200", "Input GST,", "18", "1764", "11564", Conn, "0", ElmeTro.ObjConMod.ConverToEncode("Stock & more"), d, "m2", "", "9000,800", "", "", "", "", "", "", "", "", "Local Purchase", "Main", "", False, "", False, fi))
+        Dim v As DataTable = Pull("Tran1", "VchCode,Value1,Series", " where VchType=2")
+        Assert.Equal("11564", v.Rows(0)(1))
+        Dim xml As String = fi.GetVchXML(v.Rows(0)(0))
+        Assert.Contains("<ItemName>Charger C2</ItemName><UnitName>Pcs</UnitName><Qty>4</Qty><Price>200.00</Price><Amt>800.00</Amt>", xml)
+        Assert.Contains("<Narration1>Stock &amp; more</Narration1>", xml)
+        ' The party (credited) holds the net amount.
+        Assert.Equal("11564.00", Frm.GetBalance("Mehta Distributors"))
+    End Sub
+
+    <Fact>
+    Public Sub LedgerStatementListsTheLedgersVouchers()
+        Dim fi As Object = Nothing
+        Dim code As String = Pull("Master1", "Code", " where Name='Gupta Stores' and MasterType=2").Rows(0)(0)
+        Dim from As String = Date.Today.AddDays(-5).ToString("yyyyMMdd"), upto As String = Date.Today.ToString("yyyyMMdd")
+        Dim xml As String = ElmeTro.ObjConMod.GetLedgerDetailBusy(Conn, code, from, upto, fi, "XML")
+        Assert.StartsWith("<ENVELOP><Sale>", xml)
+        Assert.Contains("<VchNo>S-2</VchNo>", xml)
+        Assert.Contains("<SaleReturn>", xml)
+        Assert.DoesNotContain("<VchNo>S-1</VchNo>", xml)
+    End Sub
+End Class
