@@ -42,7 +42,10 @@ Public Class MainMDIForm
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         Select Case m.Msg
             Case WM_NCCALCSIZE
-                ShowScrollBar(m.HWnd, SB_BOTH, False)
+                Try
+                    ShowScrollBar(m.HWnd, SB_BOTH, False)
+                Catch ex As Exception
+                End Try
         End Select
         MyBase.WndProc(m)
     End Sub
