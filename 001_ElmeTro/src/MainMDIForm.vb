@@ -293,6 +293,9 @@ Public Class MainMDIForm
 
     Private Sub NotifyIcon1_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
         ' Use a notification icon to activate the form.
+        Me.ShowInTaskbar = True
+        Me.Opacity = 1
+        Me.Show()
         Me.WindowState = FormWindowState.Normal
         NotifyIcon1.Visible = False
     End Sub
@@ -572,6 +575,7 @@ ts:
                 Fc = Application.OpenForms
 
                 Dim tn As TreeNode
+                TvCompany.SelectedNode = TvCompany.GetNodeAt(e.Location)
                 tn = TvCompany.SelectedNode
 
                 ' The session form is found from the part of the node's Name before "#", so both
@@ -1003,9 +1007,9 @@ ts:
                             If FCollection.OfType(Of FrmTally).Any Then
                                 If FCollection(objOK.Parent.Name).Tag = "Tally" Then
 
-                                    CType(FCollection(objOK.Parent.Name), FrmTally).xmpp.Close()
-
                                     ObjConMod.DisconnetUser(CType(FCollection(objOK.Parent.Name), FrmTally).xmpp, TvCompany.SelectedNode.Name.Split("#")(1))
+
+                                    CType(FCollection(objOK.Parent.Name), FrmTally).xmpp.Close()
 
                                 End If
                             End If
@@ -1014,9 +1018,9 @@ ts:
                             If FCollection.OfType(Of FrmODBC).Any Then
                                 If FCollection(objOK.Parent.Name).Tag = "ODBC" Then
 
-                                    CType(FCollection(objOK.Parent.Name), FrmODBC).xmpp.Close()
-
                                     ObjConMod.DisconnetUser(CType(FCollection(objOK.Parent.Name), FrmODBC).xmpp, TvCompany.SelectedNode.Name.Split("#")(1))
+
+                                    CType(FCollection(objOK.Parent.Name), FrmODBC).xmpp.Close()
 
                                 End If
                             End If
@@ -1025,9 +1029,9 @@ ts:
                             If FCollection.OfType(Of FrmURL).Any Then
                                 If FCollection(objOK.Parent.Name).Tag = "URL" Then
 
-                                    CType(FCollection(objOK.Parent.Name), FrmURL).xmpp.Close()
-
                                     ObjConMod.DisconnetUser(CType(FCollection(objOK.Parent.Name), FrmURL).xmpp, TvCompany.SelectedNode.Name.Split("#")(1))
+
+                                    CType(FCollection(objOK.Parent.Name), FrmURL).xmpp.Close()
 
                                 End If
                             End If

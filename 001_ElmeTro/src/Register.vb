@@ -248,7 +248,7 @@ Public Class Register
                         ObjConMod.GloblePass = objMaster.ClearInject(TxtPassword.Text)
                         Splash.Visible = True
                         Me.Hide()
-                        Dim mainMDI As New MainMDIForm
+                        Dim mainMDI As MainMDIForm = MainMDIForm
                         mainMDI.Show()
                     Else
                         MessageBox.Show("Invalid User name or Password.", _Company)

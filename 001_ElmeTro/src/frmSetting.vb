@@ -154,7 +154,7 @@ Public Class frmSetting
 
             ' The tree and roster are renamed only when the service answers OK. On any other
             ' reply, the box stays editable and "Save" remains.
-            If ResponseData.ToUpper = Chr(34) & "OK" & Chr(34) Then
+            If ResponseData.Trim(""""c).ToUpper = "OK" Then
                 Dim searchID As String = lblCompanyID.Text & "#" & LedgerID.Text
                 ' Tree node keys have the form "CompanyID#LedgerID", for example "12#345".
                 Dim searchnode As TreeNode() = MainMDIForm.TvCompany.Nodes.Find(searchID, True)
@@ -198,7 +198,7 @@ Public Class frmSetting
             Dim ActValue As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(Encrypted, "YOUR_ENCRYPTION_KEY"))
             Dim ResponseData As String = ActValue.SelectToken("response").ToString
 
-            If ResponseData.ToUpper = Chr(34) & "OK" & Chr(34) Then
+            If ResponseData.Trim(""""c).ToUpper = "OK" Then
                 MsgBox("We have sent api key to your mail id. Please check email.")
                 ' After a successful request the button stays disabled, so the key cannot be
                 ' requested again from this window.
