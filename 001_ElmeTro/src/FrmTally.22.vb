@@ -245,15 +245,16 @@ Partial Public Class FrmTally
             Dim Response As String = result.SelectToken("response").ToString
             If Response.Trim(""""c).ToUpper = "OK" And ObjConMod.IsInternetOn() And xmpp.Authenticated Then
                 ' "subscribed" approves the partner's request to see our presence. The following
-                ' "subscribe" asks for theirs, so presence flows both ways. The one Presence
-                ' object p is reused, so To is set again before each send.
-                p.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)  'CREATING A STATUS.
-                p.Type = PresenceType.subscribed
-                xmpp.Send(p)
+                ' "subscribe" asks for theirs, so presence flows both ways. They go in a Presence
+                ' of their own: p is the one PhraseBuilder3 re-sends as our status.
+                Dim pSub As New Presence()
+                pSub.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)  'CREATING A STATUS.
+                pSub.Type = PresenceType.subscribed
+                xmpp.Send(pSub)
                 xmpp.SendMyPresence()
-                p.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)  'CREATING A STATUS.
-                p.Type = PresenceType.subscribe
-                xmpp.Send(p)
+                pSub.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)  'CREATING A STATUS.
+                pSub.Type = PresenceType.subscribe
+                xmpp.Send(pSub)
                 xmpp.SendMyPresence()
                 ' A roster row is added only if this company has no row for that partner ID.
                 ' Columns are partner ID, company ID, lowercased name and an empty fourth value.
@@ -310,9 +311,10 @@ Partial Public Class FrmTally
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
         Try
             If xmpp.Authenticated And ObjConMod.IsInternetOn() Then
-                p.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)  'CREATING A STATUS.
-                p.Type = PresenceType.unsubscribed
-                xmpp.Send(p)
+                Dim pSub As New Presence()
+                pSub.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)  'CREATING A STATUS.
+                pSub.Type = PresenceType.unsubscribed
+                xmpp.Send(pSub)
                 xmpp.SendMyPresence()
                 MsgBox("You have rejected request of " & LvNotification.SelectedItems.Item(0).SubItems(1).Text & " to add as your ElmeTro Partner.")
                 Dim NotificationFile As String = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "notification.txt"

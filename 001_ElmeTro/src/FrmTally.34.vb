@@ -1,4 +1,5 @@
 Imports System.IO
+Imports Microsoft.Win32
 Imports System.Data.OleDb
 Imports Newtonsoft.Json.Linq
 
@@ -6,7 +7,7 @@ Partial Public Class FrmTally
     Inherits System.Windows.Forms.Form
 
     ''' <summary>Imports the Receipt sheet as PaymentImportSub imports the Payment sheet.</summary>
-    Sub ReceiptImportSub()
+    Sub ReceiptImportSub() Handles BtnReceiptExcel.Click
         PaymentImportSub("Receipt")
     End Sub
 
@@ -89,5 +90,99 @@ Partial Public Class FrmTally
     Private Sub JalroRiasLogin(UserID As String, Pwd As String, SaleFromCode As String)
         ZedSalesLogin(UserID, Pwd, SaleFromCode)
         JalroRiaFromCode = SaleFromCode
+    End Sub
+
+    Private Sub Button22_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button22.Click
+        If ObjConMod.SaveFile(picProof) = True Then
+            MsgBox("Saved Successfully.")
+        End If
+    End Sub
+
+    ''' <summary>Nothing fills LvExpImageList; a selected entry names an image to show, its file name the cache name.</summary>
+    Private Sub LvExpImageList_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LvExpImageList.SelectedIndexChanged
+        If LvExpImageList.SelectedItems.Count = 0 Then Exit Sub
+        picProof.Tag = Path.GetFileName(LvExpImageList.SelectedItems(0).Text)
+        picProof.LoadAsync(LvExpImageList.SelectedItems(0).Text)
+    End Sub
+
+    ''' <summary>
+    ''' Column 7 is "Yes" for a line with a proof image and column 8 holds its address. The image is
+    ''' loaded into pnlImg; picProof_LoadCompleted keeps a copy in ExpImages under picProof.Tag.
+    ''' </summary>
+    Private Sub LvVoucherDetailInbox_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LvVoucherDetailInbox.DoubleClick
+        Try
+            If LvVoucherDetailInbox.SelectedItems.Item(0).SubItems(7).Text = "Yes" Then
+                Dim ImgUrl As String = LvVoucherDetailInbox.SelectedItems.Item(0).SubItems(8).Text.Trim()
+                picProof.Image = Nothing
+                lblLoadImg.Visible = True
+                pnlImg.BringToFront()
+                pnlImg.Visible = True
+                Directory.CreateDirectory(ObjConMod.LocalFolder & "\ExpImages")
+                picProof.Tag = Path.GetFileName(ImgUrl)
+                picProof.LoadAsync(ImgUrl)
+            End If
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub LvVoucherDetailInbox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles LvVoucherDetailInbox.KeyPress
+        If e.KeyChar = Convert.ToChar(13) Then LvVoucherDetailInbox_DoubleClick(sender, e)
+    End Sub
+
+    ''' <summary>The inverse of UpdateExpEditItem: the selected line fills the fields Button35 writes back.</summary>
+    Private Sub LvVoucherDetailInbox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LvVoucherDetailInbox.SelectedIndexChanged
+        If LvVoucherDetailInbox.SelectedItems.Count = 0 Then Exit Sub
+        cmbExpInboxLedgerName.Text = LvVoucherDetailInbox.SelectedItems(0).Text
+        txtExpInboxAmount.Text = LvVoucherDetailInbox.SelectedItems(0).SubItems(1).Text
+        cmbExpInboxGroupHead.Text = LvVoucherDetailInbox.SelectedItems(0).SubItems(3).Text
+    End Sub
+
+    ''' <summary>Opens the invoice editor in Edit mode, one per user ID (the editor's Name), or brings the open one back.</summary>
+    Private Sub btAlterInvoice_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btAlterInvoice.Click
+        If TypeOf Application.OpenForms.Item(txtUserID.Text) Is FrmNewInvoice Then
+            Application.OpenForms.Item(txtUserID.Text).Activate()
+            Application.OpenForms.Item(txtUserID.Text).BringToFront()
+            Exit Sub
+        End If
+        Dim frmNewOrder As New FrmNewInvoice
+        frmNewOrder.Name = txtUserID.Text
+        frmNewOrder.Text = lblCmpName.Text
+        ' The Tag carries "address:port" for the editor.
+        frmNewOrder.Tag = txtIpAdd.Text & ":" & txtPort.Text
+        frmNewOrder.lblServerUrl.Text = btAlterInvoice.Tag
+        frmNewOrder.lblInvoiceTypeAddEdit.Text = "Edit"
+        frmNewOrder.lblAccID.Text = txtUserID.Text
+        frmNewOrder.WindowState = FormWindowState.Maximized
+        frmNewOrder.TopLevel = True
+        frmNewOrder.Show()
+        frmNewOrder.cmbVoucherType.Focus()
+        frmNewOrder.BringToFront()
+    End Sub
+
+    ''' <summary>The window has no border of its own (FormBorderStyle None); pnlBorder fills it and draws one.</summary>
+    Private Sub pnlBorder_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlBorder.Paint
+        ControlPaint.DrawBorder(e.Graphics, pnlBorder.ClientRectangle, Color.Gray, ButtonBorderStyle.Solid)
+    End Sub
+
+    ''' <summary>
+    ''' The look-back days of sales (svdays) and payment (pvdays) vouchers are kept in the registry
+    ''' under the user ID: Enter moves on and saves, leaving the field saves, only digits and
+    ''' backspace can be typed.
+    ''' </summary>
+    Private Sub txtVoucherDays_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtSalesVoucherDays.KeyDown, txtPaymentVoucherDays.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            SendKeys.Send(vbTab)
+            txtVoucherDays_LostFocus(sender, e)
+        End If
+    End Sub
+
+    Private Sub txtVoucherDays_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSalesVoucherDays.KeyPress, txtPaymentVoucherDays.KeyPress
+        e.Handled = Not (Asc(e.KeyChar) = 8 OrElse (Asc(e.KeyChar) >= 48 And Asc(e.KeyChar) <= 57))
+    End Sub
+
+    Private Sub txtVoucherDays_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSalesVoucherDays.LostFocus, txtPaymentVoucherDays.LostFocus
+        regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
+        regKey.SetValue(txtUserID.Text + If(sender Is txtSalesVoucherDays, "svdays", "pvdays"), Val(CType(sender, TextBox).Text))
     End Sub
 End Class

@@ -167,9 +167,12 @@ Partial Public Class FrmTally
         Dim conCount As Integer
         Try
             conCount = 0
-            ' Each call creates a new connection object, so handlers are attached to that object
-            ' only after it authenticates.
+            ' Each call creates a new connection object, so its handlers are attached before it
+            ' opens: stored messages arrive as soon as it authenticates.
             xmpp = New agsXMPP.XmppClientConnection(Srvr, PortNo)
+            AddHandler xmpp.OnPresence, New PresenceHandler(AddressOf xmpp_Onpresence)
+            AddHandler xmpp.OnRosterItem, New XmppClientConnection.RosterHandler(AddressOf xmpp_roaster)
+            AddHandler xmpp.OnMessage, New MessageHandler(AddressOf xmpp_Message)
 
             Button1.Enabled = False
             Button1.Text = "Connecting..."
@@ -213,9 +216,6 @@ Partial Public Class FrmTally
             Button1.Enabled = False
             cmbStatus.Text = xmpp.Status
 
-            AddHandler xmpp.OnPresence, New PresenceHandler(AddressOf xmpp_Onpresence)
-            AddHandler xmpp.OnRosterItem, New XmppClientConnection.RosterHandler(AddressOf xmpp_roaster)
-            AddHandler xmpp.OnMessage, New MessageHandler(AddressOf xmpp_Message)
 
 
             pnlVoucher.Enabled = True
@@ -241,9 +241,10 @@ Partial Public Class FrmTally
                     ' notification for the user to act on.
                     Dim dr() As DataRow = dtRoaster.Select("CompanyID='" & FilterLiteral(txtUserID.Text) & "' and LedgerID='" & FilterLiteral(pres.From.User) & "'")
                     If dr.Length > 0 Then
-                        p.To = New Jid(pres.From.Bare)
-                        p.Type = PresenceType.subscribed
-                        xmpp.Send(p)
+                        Dim pSub As New Presence()
+                        pSub.To = New Jid(pres.From.Bare)
+                        pSub.Type = PresenceType.subscribed
+                        xmpp.Send(pSub)
                         xmpp.SendMyPresence()
                     Else
 

@@ -61,7 +61,7 @@ Partial Public Class FrmTally
                         Dim client As TcpClient
                         ' Reachability probe: if this connect throws, the catch below waits 5
                         ' seconds before reconnecting instead of retrying straight away.
-                        client = New TcpClient("www.google.com", 80)     ' Connect using a TcpClient.
+                        client = New TcpClient(ObjConMod.InternetHost, 80)     ' Connect using a TcpClient.
 
                         client.Close()
                         OpenConn()
