@@ -69,8 +69,21 @@ Partial Public Class FrmTally
                 ZedSaleFromCode = SaleFromCode
                 ZedApiUrl = PnlZedSalesLogin.Tag
                 AuthPWD = Pwd
-                Call ObjConMod.ExecuteNonQuery("delete from corporate where AccId='" & txtUserID.Text.Replace("'", "''") & "'")
-                If ObjConMod.ExecuteNonQuery("Insert Into corporate(CompanyName,APIUrl,accid,HDDSerial,UserID,Pwd,AuthKey,AccountID,LoginID,ActiveStatus,SaleFromCode) Values('" & BtZedZenbenor.Tag & "','" & ZedApiUrl & "','" & txtUserID.Text.Replace("'", "''") & "','" & ObjConMod.GetHDSno() & "','" & ZedUserID & "','" & AuthPWD.Replace("'", "''") & "','" & AuthKey.Replace("'", "''") & "','" & ZedAccountID & "','" & ZedLoginID.Replace("'", "''") & "','Y','" & ZedSaleFromCode.Replace("'", "''") & "')") = 1 Then
+                Dim DelCmd As New System.Data.SQLite.SQLiteCommand("delete from corporate where AccId=@AccID", ObjConMod.SqlConn)
+                DelCmd.Parameters.AddWithValue("@AccID", txtUserID.Text)
+                DelCmd.ExecuteNonQuery()
+                Dim InsCmd As New System.Data.SQLite.SQLiteCommand("Insert Into corporate(CompanyName,APIUrl,accid,HDDSerial,UserID,Pwd,AuthKey,AccountID,LoginID,ActiveStatus,SaleFromCode) Values(@CompanyName,@APIUrl,@AccID,@HDDSerial,@UserID,@Pwd,@AuthKey,@AccountID,@LoginID,'Y',@SaleFromCode)", ObjConMod.SqlConn)
+                InsCmd.Parameters.AddWithValue("@CompanyName", CStr(BtZedZenbenor.Tag))
+                InsCmd.Parameters.AddWithValue("@APIUrl", ZedApiUrl)
+                InsCmd.Parameters.AddWithValue("@AccID", txtUserID.Text)
+                InsCmd.Parameters.AddWithValue("@HDDSerial", ObjConMod.GetHDSno())
+                InsCmd.Parameters.AddWithValue("@UserID", ZedUserID)
+                InsCmd.Parameters.AddWithValue("@Pwd", AuthPWD)
+                InsCmd.Parameters.AddWithValue("@AuthKey", AuthKey)
+                InsCmd.Parameters.AddWithValue("@AccountID", ZedAccountID)
+                InsCmd.Parameters.AddWithValue("@LoginID", ZedLoginID)
+                InsCmd.Parameters.AddWithValue("@SaleFromCode", ZedSaleFromCode)
+                If InsCmd.ExecuteNonQuery() = 1 Then
                     PnlZedSalesLogin.Visible = False
                     UpdateLabelText("Congratulations! You have successfully configured with Zenbenor-ZedAxis.")
                     PicLogoZenbenor.Image = My.Resources.registeredzedsales

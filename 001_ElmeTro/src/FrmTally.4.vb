@@ -128,6 +128,7 @@ Partial Public Class FrmTally
             ' The address is read once here; later edits to txtIpAdd are not picked up by this
             ' value.
             ipadd = txtIpAdd.Text
+            If ZedUrl <> "" Then PnlZedSalesLogin.Tag = ZedUrl
             ' Single quotes are doubled so an ID such as O'Neil stays a valid DataTable filter
             ' literal ('O''Neil') instead of breaking the expression.
             For Each dr As DataRow In dtRoaster.Select("CompanyID='" & txtUserID.Text.Replace("'", "''") & "'")

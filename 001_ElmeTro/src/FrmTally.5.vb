@@ -12,8 +12,8 @@ Partial Public Class FrmTally
 
     Dim JalroRiaFromCode As String
 
-    Friend WithEvents btConfigVouchersJalroRias As System.Windows.Forms.Button
-    Friend WithEvents PnlJalroRiasLogin As System.Windows.Forms.Panel
+    Friend WithEvents btConfigVouchersJalroRias As New System.Windows.Forms.Button
+    Friend WithEvents PnlJalroRiasLogin As New System.Windows.Forms.Panel
 
     Private Sub ApiAccess()
         Dim AccID As String = txtUserID.Text

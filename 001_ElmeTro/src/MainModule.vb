@@ -14,6 +14,8 @@ Module MainModule
     Public result_post As String
     Public readingJson As JObject
     Public objMaster As New LibMain
+    ''' <summary>The Zed sales service address the Zed panels use instead of their designer one (ELMETRO_ZED_URL); "" keeps theirs.</summary>
+    Public ZedUrl As String = ""
     Public dbConnection As String = "Data Source=" & Path.Combine(ObjConMod.LocalFolder, "ElmeTro.db").Replace("\"c, Path.DirectorySeparatorChar)
 
     ''' <summary>
@@ -32,6 +34,8 @@ Module MainModule
         If Not String.IsNullOrEmpty(value) Then ObjConMod.InternetHost = value
         value = Environment.GetEnvironmentVariable("ELMETRO_SOCKET_PORT")
         If Not String.IsNullOrEmpty(value) Then ModSocket.SocketPort = CInt(value)
+        value = Environment.GetEnvironmentVariable("ELMETRO_ZED_URL")
+        If Not String.IsNullOrEmpty(value) Then ZedUrl = value
     End Sub
 
     ''' <summary>
