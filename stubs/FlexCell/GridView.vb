@@ -76,6 +76,17 @@ Friend Class GridTextCell
         editor.Text = Convert.ToString(initialFormattedValue)
         list.Editor = editor
     End Sub
+
+    ' Mono draws cell texts with "&" as a mnemonic prefix; doubled, an "&" shows as itself.
+    Private Shared ReadOnly OnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
+    Protected Overrides Sub Paint(graphics As Graphics, clipBounds As Rectangle, cellBounds As Rectangle, rowIndex As Integer,
+                                  cellState As DataGridViewElementStates, value As Object, formattedValue As Object, errorText As String,
+                                  cellStyle As DataGridViewCellStyle, advancedBorderStyle As DataGridViewAdvancedBorderStyle,
+                                  paintParts As DataGridViewPaintParts)
+        If OnMono AndAlso TypeOf formattedValue Is String Then formattedValue = CStr(formattedValue).Replace("&", "&&")
+        MyBase.Paint(graphics, clipBounds, cellBounds, rowIndex, cellState, value, formattedValue, errorText, cellStyle, advancedBorderStyle, paintParts)
+    End Sub
 End Class
 
 ''' <summary>Editor of the cells of a ComboBox column: a text box with a drop-down list.</summary>
