@@ -141,6 +141,22 @@ Public Class ComponentTests
     End Sub
 
     <Fact>
+    Public Sub GridExportToExcelWritesEveryCellOfTheGrid()
+        Dim dt As New DataTable()
+        dt.Columns.Add("Party")
+        dt.Rows.Add("Acme")
+        Dim grid As New FlexCell.Grid()
+        ElmeTro.ObjConMod.FillGrid(dt, grid)
+        Dim file = Path.Combine(folder, "grid.xls")
+        AnswerSaveDialog(file)
+        Assert.True(ElmeTro.ObjConMod.GridExportToExcel(grid, New Label()))
+        Dim rows = SheetRows(file)
+        Assert.Equal({"", "Party"}, rows(0))
+        Assert.Equal({"1", "Acme"}, rows(1))
+        Assert.Equal(2, rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub GetHDSnoGivesTheSameSerialTwice()
         Dim serial = ElmeTro.ObjConMod.GetHDSno()
         Assert.Matches("^[1-9][0-9]*$", serial)
