@@ -179,7 +179,7 @@ Aa:
                     nRow("PartyName") = ROW("LedgerName")
                     ' The key binds company, ledger and the value from GetHDSno, joined with "#",
                     ' so a key made on one machine carries that machine's value.
-                    nRow("APIKey") = ObjConMod.EncryptWithKey(ROW("CompanyID") & "#" & ROW("LedgerID") & "#" & ObjConMod.GetHDSno(), "ENCRYPTION_KEY")
+                    nRow("APIKey") = ObjConMod.EncryptWithKey(ROW("CompanyID") & "#" & ROW("LedgerID") & "#" & ObjConMod.GetHDSno(), "YOUR_ENCRYPTION_KEY")
                     dtTempRoaster.Rows.Add(nRow)
                     I = I + 1
                 Next
