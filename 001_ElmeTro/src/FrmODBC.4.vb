@@ -40,6 +40,12 @@ Partial Public Class FrmODBC
             ' Uses And, not AndAlso, so IsInternetOn is called even when not authenticated.
             If xmpp.Authenticated = True And ObjConMod.IsInternetOn() Then
                 ObjConMod.SendXmppMessage(OutStr, xmpp, New Jid(txtUserID.Text + UseSrvr), New Jid(JidRecv), "Notification")
+                Bool = True
+                If LvVoucherOutbox.InvokeRequired Then
+                    LvVoucherOutbox.BeginInvoke(New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load), New Object() {msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
+                Else
+                    LvVoucherOutbox_Load(msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
+                End If
                 Dim LogFileFullPath As String
                 ' The log is appended per sender and receiver pair at
                 ' LocalFolder\<user><ToParty>httpMessage.txt.
@@ -187,6 +193,11 @@ Partial Public Class FrmODBC
             Dim CheckCount As Integer = 0
             ' The form stays disabled until authentication succeeds.
             Me.Enabled = False
+            ' The previous connection is detached and closed before a new one replaces it.
+            RemoveHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
+            RemoveHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
+            RemoveHandler xmpp.OnMessage, AddressOf xmpp_Message
+            xmpp.Close()
             xmpp = New XmppClientConnection(Srvr, PortNo)
             Button1.Enabled = False
             Button1.Text = "Connecting..."
@@ -199,6 +210,10 @@ Partial Public Class FrmODBC
                 .RegisterAccount = False
                 .Show = agsXMPP.protocol.client.ShowType.chat
             End With
+            ' Handlers are attached before Open, so the roster and the first presences are handled.
+            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
+            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
+            AddHandler xmpp.OnMessage, AddressOf xmpp_Message
             xmpp.Open(txtUserID.Text, txtPwd.Text)
             ' Polls 21 times at 500 ms, so the UI thread blocks for up to about 10.5 seconds
             ' waiting for authentication.
@@ -216,11 +231,7 @@ Partial Public Class FrmODBC
             Button1.Text = "Connected"
             lblConnectionState.Text = "Connection Status : Connected"
             Button1.Enabled = False
-            ' Handlers are attached only after authentication, so presence and messages that
-            ' arrive earlier are not handled here.
-            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
-            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
-            AddHandler xmpp.OnMessage, AddressOf xmpp_Message
+            ObjConMod.UpdateStatus(txtUserID.Text, "Online")
             Me.Enabled = True
             cmbStatus.Text = xmpp.Status()
             ReturnValue = True
@@ -248,6 +259,8 @@ Partial Public Class FrmODBC
                     ' A partner already in the roster for this company is approved at once, and
                     ' our presence is sent again so the partner sees us.
                     If RoasterRows.Length > 0 Then
+                        ' A presence of its own, so the shared one the status loop sends keeps no partner address.
+                        Dim p As New Presence
                         p.To = New Jid(pres.From.Bare)
                         p.Type = PresenceType.subscribed
                         xmpp.Send(p)
@@ -393,6 +406,7 @@ Partial Public Class FrmODBC
                                 LvFriendListLoad(pres.From.User, "", pres.Status)
                             End If
                         End If
+                        ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Online")
                         ' Button1 was disabled after connecting and is re-enabled here when a
                         ' peer's presence arrives.
                         Button1.Enabled = True
@@ -405,6 +419,7 @@ Partial Public Class FrmODBC
                                 LvFriendListLoad(pres.From.User, "", pres.Status)
                             End If
                         End If
+                        If pres.Type = PresenceType.unavailable Then ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Offline")
                         Button1.Enabled = True
                     End If
                 End If

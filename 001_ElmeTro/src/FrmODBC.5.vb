@@ -137,7 +137,7 @@ Partial Public Class FrmODBC
                     Dim chkstatus As Boolean = False
                     chkstatus = ObjConMod.CheckData(txtAccID.Text, "Inbox", " FromAccID='" & CType(Msg, System.Object).From.User & "' and ToAccID='" & txtAccID.Text & "' and Msg='" & Replace(res(0), "'", "''") & "' and TotalPart='" & Replace(partno(1), "'", "''") & "' and PartNo='" & Replace(partno(0), "'", "''") & "'", incount)
                     If (incount = 0 And chkstatus) Then
-                        ObjConMod.ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & CType(Msg, System.Object).To.User & "','" & txtAccID.Text & "','" & Replace(res(0), "'", "''") & "','" & Replace(partno(1), "'", "''") & "','" & Replace(partno(0), "'", "''") & "','" & Replace(partno(2), "'", "''") & "')")
+                        ObjConMod.ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & CType(Msg, System.Object).From.User & "','" & txtAccID.Text & "','" & Replace(res(0), "'", "''") & "','" & Replace(partno(1), "'", "''") & "','" & Replace(partno(0), "'", "''") & "','" & Replace(partno(2), "'", "''") & "')")
                     End If
                     chkstatus = ObjConMod.CheckData(txtAccID.Text, "Inbox", " MsgID='" & Replace(partno(2), "'", "''") & "'", incount)
                     If incount = CInt(partno(1)) Then
@@ -201,6 +201,9 @@ Partial Public Class FrmODBC
                             txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & partyname & " ->  " & json.SelectToken("message").ToString.Replace("""", "")
                             Exit Function
                         End If
+                    Else
+                        File.AppendAllText(filepath, fileContent)
+                        txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & partyname & " ->  " & json.SelectToken("message").ToString.Replace("""", "")
                     End If
                     Exit Function
                 End If

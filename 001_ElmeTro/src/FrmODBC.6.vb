@@ -47,12 +47,12 @@ Partial Public Class FrmODBC
                             vt = "Payment"
                         End If
 
-                        If vt = "odbc" Then
+                        If vt = "ODBC" Then
                             If Me.LvVoucherInbox.InvokeRequired Then
                                 Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf Me.ListViewVoucherInboxAddItem)
-                                Me.LvVoucherInbox.BeginInvoke(d, New Object() {mgid, msgjson.SelectToken("from"), msgjson.SelectToken("subject"), msgjson.SelectToken("query")})
+                                Me.LvVoucherInbox.BeginInvoke(d, New Object() {mgid, msgjson.SelectToken("from"), msgjson.SelectToken("subject"), msgjson.SelectToken("message")})
                             Else
-                                Me.ListViewVoucherInboxAddItem(mgid, msgjson.SelectToken("from"), msgjson.SelectToken("subject"), msgjson.SelectToken("query"))
+                                Me.ListViewVoucherInboxAddItem(mgid, msgjson.SelectToken("from"), msgjson.SelectToken("subject"), msgjson.SelectToken("message"))
                             End If
                         End If
 
@@ -119,7 +119,7 @@ Partial Public Class FrmODBC
 
                 Try
                     If Not xmpp.Authenticated Then
-                        Dim tcpClient As New TcpClient("www.google.com", 80)
+                        Dim tcpClient As New TcpClient(ObjConMod.InternetHost, 80)
                         tcpClient.Close()
                         OpenConn()
                     End If
@@ -148,6 +148,7 @@ Partial Public Class FrmODBC
 
         Try
             Dim Thr1 As New Thread(AddressOf PhraseBuilder3)
+            Thr1.IsBackground = True
             Thr1.Priority = ThreadPriority.Lowest
             Thr1.Start()
         Catch ex As Exception
@@ -160,6 +161,7 @@ Partial Public Class FrmODBC
 
         Try
             Dim Thr1 As New Thread(AddressOf PhraseBuilder4)
+            Thr1.IsBackground = True
             Thr1.Priority = ThreadPriority.Lowest
             Thr1.Start()
         Catch ex As Exception
@@ -195,6 +197,7 @@ Line1:
 
         Try
             Dim Thr1 As New Thread(AddressOf PhraseBuilder)
+            Thr1.IsBackground = True
 
             Thr1.Priority = ThreadPriority.Lowest
             Thr1.Start()
@@ -304,6 +307,8 @@ Line1:
                 If query.Substring(0, 1) = """" Then
                     query = query.Substring(1, query.Length - 2)
                 End If
+                ' The sender's routing fields ("&elmetrofromparty=...") are no part of the statement.
+                query = query.Split(New String() {"&elmetrofromparty="}, StringSplitOptions.None)(0)
 
                 Dim sqldw As New OdbcCommand(query, DBConnectionTemp)
                 Dim rt = sqldw.ExecuteNonQuery()

@@ -26,6 +26,12 @@ Partial Public Class FrmURL
 
             If xmpp.Authenticated = True And ObjConMod.IsInternetOn = True Then
                 ObjConMod.SendXmppMessage(tempjson, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidRecv), "Notification")
+                Bool = True
+                If LvVoucherOutbox.InvokeRequired Then
+                    LvVoucherOutbox.BeginInvoke(New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load), New Object() {msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
+                Else
+                    LvVoucherOutbox_Load(msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
+                End If
                 Dim path As String = ObjConMod.LocalFolder & "\" & txtUserID.Text & ToParty & "httpMessage.txt"
 
                 Dim strdetail As String = "You ->  " & txtOutboxMessage.Text & vbCrLf & vbCrLf
@@ -155,6 +161,11 @@ Partial Public Class FrmURL
         Try
             atmpt = 0
             Me.Enabled = False
+            ' The previous connection is detached and closed before a new one replaces it.
+            RemoveHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
+            RemoveHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
+            RemoveHandler xmpp.OnMessage, AddressOf xmpp_Message
+            xmpp.Close()
             xmpp = New XmppClientConnection(Srvr, PortNo)
             Button1.Enabled = False
             Button1.Text = "Connecting..."
@@ -168,6 +179,10 @@ Partial Public Class FrmURL
                 .Show = ShowType.chat
             End With
 
+            ' Handlers are attached before Open, so the roster and the first presences are handled.
+            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
+            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
+            AddHandler xmpp.OnMessage, AddressOf xmpp_Message
             xmpp.Open(txtUserID.Text, txtPwd.Text)
             atmpt = 0
             Do
@@ -185,10 +200,7 @@ Partial Public Class FrmURL
             Button1.Text = "Connected"
             lblConnectionState.Text = "Connection Status : Connected"
             Button1.Enabled = False
-
-            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
-            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
-            AddHandler xmpp.OnMessage, AddressOf xmpp_Message
+            ObjConMod.UpdateStatus(txtUserID.Text, "Online")
             Me.Enabled = True
             cmbStatus.Text = xmpp.Status
             Sucess = True
@@ -206,6 +218,8 @@ Partial Public Class FrmURL
 
                     Dim dr() As DataRow = ObjConMod.dtRoaster.Select("CompanyID='" & EscapeFilterValue(txtUserID.Text) & "' and LedgerID='" & EscapeFilterValue(pres.From.User) & "'")
                     If dr.Length > 0 Then
+                        ' A presence of its own, so the shared one the status loop sends keeps no partner address.
+                        Dim p As New Presence
                         p.To = New Jid(pres.From.Bare)
                         p.Type = PresenceType.subscribed
                         xmpp.Send(p)
@@ -328,6 +342,7 @@ Partial Public Class FrmURL
                             LvFriendListLoad(pres.From.User, "", pres.Status)
                         End If
                     End If
+                    ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Online")
                     Button1.Enabled = True
                 Else
                     If Me.TopMost = True Then
@@ -338,6 +353,7 @@ Partial Public Class FrmURL
                             LvFriendListLoad(pres.From.User, "", pres.Status)
                         End If
                     End If
+                    If pres.Type = PresenceType.unavailable Then ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Offline")
                     Button1.Enabled = True
                 End If
             End If

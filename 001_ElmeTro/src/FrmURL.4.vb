@@ -172,7 +172,7 @@ Partial Public Class FrmURL
                     IsExisting = CheckData(Me.txtAccID.Text, "Inbox", " FromAccID='" & SqlText(Msg.From.User) & "' and ToAccID='" & SqlText(txtAccID.Text) & "' and Msg='" & SqlText(arr(0)) & "' and TotalPart='" & SqlText(arr1(1)) & "' and PartNo='" & SqlText(arr1(0)) & "'", MsgCount)
                     ' A part row is stored only when CheckData returns True with a count of zero.
                     If MsgCount = 0 And IsExisting Then
-                        ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & SqlText(Msg.To.User) & "','" & SqlText(txtAccID.Text) & "','" & SqlText(arr(0)) & "','" & SqlText(arr1(1)) & "','" & SqlText(arr1(0)) & "','" & SqlText(arr1(2)) & "')")
+                        ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & SqlText(Msg.From.User) & "','" & SqlText(txtAccID.Text) & "','" & SqlText(arr(0)) & "','" & SqlText(arr1(1)) & "','" & SqlText(arr1(0)) & "','" & SqlText(arr1(2)) & "')")
                     End If
 
                     IsExisting = CheckData(Me.txtAccID.Text, "Inbox", " MsgID='" & SqlText(arr1(2)) & "'", MsgCount)
@@ -232,8 +232,7 @@ Partial Public Class FrmURL
                 msgid = Replace(msgid, """", "")
 
                 ' Chat text is appended to a per-partner file as "msgid ø name -> text" lines. The
-                ' part before ø is used to detect a repeat. Only an existing file is checked and
-                ' written.
+                ' part before ø is used to detect a repeat. A missing file is made by the first line.
                 If vtype.ToUpper = "MESSAGE" Then
                     Call UpdateTreeViewDetail(txtUserID.Text & "#" & Msg.From.User, Color.DarkMagenta, FontStyle.Bold)
                     Call UpdateTreeViewDetail(txtUserID.Text, Color.DarkMagenta, FontStyle.Bold)
@@ -267,6 +266,10 @@ Partial Public Class FrmURL
                             txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & JsonLedgerName & " ->  " & json.SelectToken("message").ToString.Replace("""", "")
                             Exit Function
                         End If
+                    Else
+                        File.AppendAllText(strFilePath, strMessage)
+                        txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & JsonLedgerName & " ->  " & json.SelectToken("message").ToString.Replace("""", "")
+                        Exit Function
                     End If
                 End If
 

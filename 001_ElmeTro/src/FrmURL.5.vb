@@ -39,16 +39,16 @@ Partial Public Class FrmURL
                         If (ToLoadBanner = "Payment Voucher") Then
                             ToLoadBanner = "Payment"
                         End If
-                        ' Only entries whose vtype is "odbc" reach the inbox list; every other
+                        ' Only entries whose vtype is "URL" reach the inbox list; every other
                         ' type, Payment included, is read and dropped here.
-                        If (ToLoadBanner = "odbc") Then
+                        If (ToLoadBanner = "URL") Then
                             ' When called off the UI thread, the add is queued with BeginInvoke
                             ' and this loop does not wait for it.
                             If Me.LvVoucherInbox.InvokeRequired Then
                                 Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                                Me.LvVoucherInbox.BeginInvoke(d, New Object() {MsgID, (QueryResponce).SelectToken("from"), (QueryResponce).SelectToken("subject"), (QueryResponce).SelectToken("query")})
+                                Me.LvVoucherInbox.BeginInvoke(d, New Object() {MsgID, (QueryResponce).SelectToken("from"), (QueryResponce).SelectToken("subject"), (QueryResponce).SelectToken("message")})
                             Else
-                                ListViewVoucherInboxAddItem(MsgID, (QueryResponce).SelectToken("from"), (QueryResponce).SelectToken("subject"), (QueryResponce).SelectToken("query"))
+                                ListViewVoucherInboxAddItem(MsgID, (QueryResponce).SelectToken("from"), (QueryResponce).SelectToken("subject"), (QueryResponce).SelectToken("message"))
                             End If
                         End If
                     End If
@@ -125,10 +125,10 @@ Partial Public Class FrmURL
                 Threading.Thread.Sleep(500)
                 Try
                     If xmpp.Authenticated = False Then
-                        ' Opening a connection to an outside host on port 80 serves as a network
+                        ' Opening a connection to the internet-check host on port 80 serves as a network
                         ' check. OpenConn runs only if it succeeds, and failure of either resets
                         ' Button1 to "Connect".
-                        Dim tc As New TcpClient("www.google.com", 80)
+                        Dim tc As New TcpClient(ObjConMod.InternetHost, 80)
                         tc.Close()
                         OpenConn()
                     End If
@@ -148,9 +148,8 @@ Partial Public Class FrmURL
     End Sub
     Sub PhraseBuilder_Thread_xmpp()
         Try
-            ' Unlike the update thread, this thread is not marked as background, so the process
-            ' stays alive while it runs.
             Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder3)
+            point_in_space_thread.IsBackground = True
             point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
             point_in_space_thread.Start()
         Catch ex As Exception
@@ -159,6 +158,7 @@ Partial Public Class FrmURL
     Sub PhraseBuilder_Thread_LoadFrom()
         Try
             Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder4)
+            point_in_space_thread.IsBackground = True
             point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
             point_in_space_thread.Start()
         Catch ex As Exception
@@ -184,6 +184,7 @@ Partial Public Class FrmURL
     Sub PhraseBuilder_Thread()
         Try
             Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder)
+            point_in_space_thread.IsBackground = True
             point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
             point_in_space_thread.Start()
         Catch ex As Exception

@@ -341,7 +341,7 @@ Partial Public Class FrmURL
                 NameChange(lblCompanyName.Text)
             End If
 
-            jsonString = "{""reqtype"":""addfriend"",""userid"":" & JsonConvert.ToString(GlobleEMail) & ",""passwd"":" & JsonConvert.ToString(GloblePass) & ",""requestid"":" & JsonConvert.ToString(txtUserID.Text) & ",""friendid"":" & JsonConvert.ToString(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower) & ",""friendname"":" & JsonConvert.ToString(lblCompanyName.Text) & "}"
+            Dim jsonString As String = "{""reqtype"":""addfriend"",""userid"":" & JsonConvert.ToString(GlobleEMail) & ",""passwd"":" & JsonConvert.ToString(GloblePass) & ",""requestid"":" & JsonConvert.ToString(txtUserID.Text) & ",""friendid"":" & JsonConvert.ToString(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower) & ",""friendname"":" & JsonConvert.ToString(lblCompanyName.Text) & "}"
             Dim WebData As String = GetWebData(EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ApiUrl)
             Dim responseJSON As JObject = JObject.Parse(DecryptWithKey(WebData, "YOUR_ENCRYPTION_KEY"))
             Dim strResponce As String = responseJSON.SelectToken("response").ToString
@@ -350,7 +350,8 @@ Partial Public Class FrmURL
             ' leaves the request listed with no message shown.
             If strResponce.Trim(""""c).ToUpper = "OK" And IsInternetOn() = True And xmpp.Authenticated = True Then
                 ' "subscribed" approves the requester's subscription and "subscribe" asks for
-                ' theirs, so presence flows both ways.
+                ' theirs, so presence flows both ways, on a Presence of its own (not the status loop's).
+                Dim p As New agsXMPP.protocol.client.Presence
                 p.To = New Jid(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower & UseSrvr)
                 p.Type = agsXMPP.protocol.client.PresenceType.subscribed
                 xmpp.Send(p)
@@ -426,6 +427,7 @@ Partial Public Class FrmURL
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
         Try
             If xmpp.Authenticated = True And IsInternetOn() = True Then
+                Dim p As New agsXMPP.protocol.client.Presence
                 p.To = New Jid(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower & UseSrvr)
                 p.Type = agsXMPP.protocol.client.PresenceType.unsubscribe
                 xmpp.Send(p)

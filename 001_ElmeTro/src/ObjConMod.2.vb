@@ -65,10 +65,9 @@ Partial Module ObjConMod
                             Dim detail = jsonObj.SelectToken("detail").ToString().Replace("""", "")
                             Dim remark = jsonObj.SelectToken("remark").ToString().Replace("""", "")
                             Dim C As System.Windows.Forms.FormCollection = Application.OpenForms
-                            ' The sender's window is looked up only while at least one FrmTally is
-                            ' open, even when that window is an ODBC or URL form. Otherwise the
-                            ' reply stays the echoed vtype.
-                            If C.OfType(Of FrmTally).Any Then
+                            ' The sender's window is looked up among the open forms, whatever its
+                            ' kind (Tally, ODBC or URL).
+                            If C.OfType(Of Form).Any Then
                                 ' FormCollection.Item finds a form by its Name, so the sender's
                                 ' connector window must be named exactly as the "from" value. A
                                 ' missing form or an empty Tag throws here, and the reply becomes
@@ -110,7 +109,7 @@ Partial Module ObjConMod
                             Dim detail = jsonObj.SelectToken("detail").ToString().Replace("""", "")
                             Dim remark = jsonObj.SelectToken("remark").ToString().Replace("""", "")
                             Dim C As System.Windows.Forms.FormCollection = Application.OpenForms
-                            If C.OfType(Of FrmTally).Any Then
+                            If C.OfType(Of Form).Any Then
                                 If C.Item(from).Tag.ToString.ToUpper = "TALLY" Then
                                     Dim Tfrm As FrmTally = CType(C.Item(from), FrmTally)
                                     Tfrm.Label12.Text = sRequest & " is sending to " & [to]
@@ -147,7 +146,7 @@ Partial Module ObjConMod
                             ' Voucher types pass the whole parsed request on, not just selected
                             ' fields.
                             Dim C As System.Windows.Forms.FormCollection = Application.OpenForms
-                            If C.OfType(Of FrmTally).Any Then
+                            If C.OfType(Of Form).Any Then
                                 If C.Item(from).Tag.ToString.ToUpper = "TALLY" Then
                                     Dim Tfrm As FrmTally = CType(C.Item(from), FrmTally)
                                     Tfrm.Label12.Text = sRequest & " is sending to " & [to]
@@ -181,7 +180,7 @@ Partial Module ObjConMod
                             End If
                         ElseIf vtype.ToUpper = "RECEIPT" Then
                             Dim C As System.Windows.Forms.FormCollection = Application.OpenForms
-                            If C.OfType(Of FrmTally).Any Then
+                            If C.OfType(Of Form).Any Then
                                 If C.Item(from).Tag.ToString.ToUpper = "TALLY" Then
                                     Dim Tfrm As FrmTally = CType(C.Item(from), FrmTally)
                                     Tfrm.Label12.Text = sRequest & " is sending to " & [to]
@@ -215,7 +214,7 @@ Partial Module ObjConMod
                             End If
                         ElseIf vtype.ToUpper = "SALES" Or vtype.ToUpper = "PURCHASE" Then
                             Dim C As System.Windows.Forms.FormCollection = Application.OpenForms
-                            If C.OfType(Of FrmTally).Any Then
+                            If C.OfType(Of Form).Any Then
                                 If C.Item(from).Tag.ToString.ToUpper = "TALLY" Then
                                     Dim Tfrm As FrmTally = CType(C.Item(from), FrmTally)
                                     Tfrm.Label12.Text = sRequest & " is sending to " & [to]
