@@ -50,7 +50,7 @@ Partial Public Class FrmODBC
         Bool = False
         Try
             JidRecv = json.SelectToken("to").ToString.Replace("""", "") & "@" & Srvr
-            Dim str As String = ObjConMod.DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "YOUR_SHARED_KEY")
+            Dim str As String = ObjConMod.DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "YOUR_ENCRYPTION_KEY")
             Dim Strs As String() = str.Split("#")
             Dim drConn As DataRow() = ObjConMod.dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerID='" & json.SelectToken("to").ToString.Replace("""", "") & "'")
             Dim partyname As String = ""

@@ -50,7 +50,7 @@ Partial Public Class FrmURL
         Bool = False
         Try
             JidRecv = json.SelectToken("to").ToString.Replace("""", "") & "@" & Srvr
-            Dim strdecrypted As String = DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "SHARED_KEY_PLACEHOLDER")
+            Dim strdecrypted As String = DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "YOUR_ENCRYPTION_KEY")
             Dim strStrings() As String = strdecrypted.Split("#")
 
             Dim DrowP() As DataRow = dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerID='" & json.SelectToken("to").ToString.Replace("""", "") & "'")
