@@ -55,7 +55,7 @@ Partial Public Class FrmBusy
                     If xmpp.Authenticated = False Then
                         ' Internet reachability is tested before reconnecting. A failed connect
                         ' re-enables the Connect button instead of calling OpenConn.
-                        Dim client As New TcpClient("www.google.com", 80)
+                        Dim client As New TcpClient(ObjConMod.InternetHost, 80)
                         client.Close()
                         OpenConn()
 
