@@ -19,6 +19,8 @@ Public Class BusyTests
         ' [0] type [1] version [2] Busy path [3] data path [4] server [5] user [6] password [7] code
         Conn = "msaccessþ17þ" & AppDomain.CurrentDomain.BaseDirectory & "þ" & Folder & "þþþþComp0001"
         ElmeTro.ObjConMod.LocalFolder = Folder
+        ' The window takes the XMPP host when it is made.
+        ElmeTro.ObjConMod.Srvr = "localhost" : ElmeTro.ObjConMod.UseSrvr = "@localhost"
         Frm = New ElmeTro.FrmBusy()
         Frm.txtUserID.Text = "bsytest1"
         Frm.txtIpAdd.Text = Conn
@@ -141,5 +143,69 @@ Public Class BusyTests
         Assert.Contains("<VchNo>S-2</VchNo>", xml)
         Assert.Contains("<SaleReturn>", xml)
         Assert.DoesNotContain("<VchNo>S-1</VchNo>", xml)
+    End Sub
+    ''' <summary>An XMPP account on the local prosody for a test company (password "pw").</summary>
+    Private Shared Sub Register(user As String)
+        Dim cfg As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/prosody/prosody.cfg.lua"))
+        Process.Start(New ProcessStartInfo("prosodyctl", "--config """ & cfg & """ register " & user & " localhost pw") With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
+    Private Shared Sub AddRoster(company As String, partner As String, name As String)
+        Dim dt As DataTable = ElmeTro.ObjConMod.dtRoaster
+        If dt.Columns.Count = 0 Then
+            For Each c As String In {"LedgerID", "CompanyID", "LedgerName", "Software", "IsApi", "MobileNo"}
+                dt.Columns.Add(c, GetType(String))
+            Next
+        End If
+        dt.Rows.Add(partner, company, name, "Busy", "N", "")
+    End Sub
+
+    Private Shared Sub WaitFor(done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(20)
+        Do While Not done() AndAlso Now < until
+            Application.DoEvents() : Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub SalesVoucherSentOnlineArrivesInThePartnersInbox()
+        ElmeTro.ObjConMod.InternetHost = "127.0.0.1"
+        ' The internet check opens port 80 on that host: listen there unless something already does.
+        Dim web As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 80)
+        Try
+            web.Start()
+        Catch ex As Net.Sockets.SocketException
+        End Try
+        Register("bsytest1") : Register("bsytest2")
+        AddRoster("bsytest1", "bsytest2", "Sharma Traders") : AddRoster("bsytest2", "bsytest1", "Demo Traders")
+        Dim main As New ElmeTro.MainMDIForm()
+        Dim partner As New ElmeTro.FrmBusy()
+        partner.txtUserID.Text = "bsytest2" : partner.txtPwd.Text = "pw" : partner.CmbCompany.Text = "Sharma Traders"
+        partner.Show()
+        Frm.txtPwd.Text = "pw"
+        Frm.Show()
+        Try
+            ' Each window's connection loop brings it online.
+            WaitFor(Function() Frm.lblConnectionState.Text.EndsWith(": Connected") And partner.lblConnectionState.Text.EndsWith(": Connected"))
+            Assert.True(Frm.xmpp.Authenticated And partner.xmpp.Authenticated)
+            Threading.Thread.Sleep(300)
+            Assert.True(CallForm("LoadInvoice", "", "", ""))
+            Application.DoEvents()
+            Dim sent As ListViewItem = Frm.LvSalesOutBox.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Sharma Traders")
+            Frm.TabControl1.SelectedTab = CType(Frm.LvSalesOutBox.Parent, TabPage)
+            sent.Selected = True
+            CallForm("ShowInvoice", Frm.LvSalesOutBox, False, False)
+            CallForm("PostSales", "Remote", False)
+            Assert.Equal(Drawing.Color.LimeGreen, sent.BackColor)
+            WaitFor(Function() partner.LvVoucherInbox.Items.Count > 0)
+            Dim row As ListViewItem = partner.LvVoucherInbox.Items(0)
+            Assert.Equal("Demo Traders", row.SubItems(1).Text)
+            Assert.Equal("Purchase", row.SubItems(2).Text)
+            ' The books mark the voucher as sent.
+            Assert.StartsWith("***Two phones", CStr(Pull("VchOtherInfo", "Narration1", " where Narration1 like '***%'").Rows(0)(0)))
+        Finally
+            Frm.xmpp.Close() : partner.xmpp.Close()
+            partner.Dispose() : main.Dispose() : web.Stop()
+        End Try
     End Sub
 End Class
