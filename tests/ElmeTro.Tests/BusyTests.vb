@@ -181,6 +181,7 @@ Public Class BusyTests
         Dim main As New ElmeTro.MainMDIForm()
         Dim partner As New ElmeTro.FrmBusy()
         partner.txtUserID.Text = "bsytest2" : partner.txtPwd.Text = "pw" : partner.CmbCompany.Text = "Sharma Traders"
+        partner.txtIpAdd.Text = Conn : partner.txtPort.Text = "0"
         partner.Show()
         Frm.txtPwd.Text = "pw"
         Frm.Show()
@@ -203,6 +204,15 @@ Public Class BusyTests
             Assert.Equal("Purchase", row.SubItems(2).Text)
             ' The books mark the voucher as sent.
             Assert.StartsWith("***Two phones", CStr(Pull("VchOtherInfo", "Narration1", " where Narration1 like '***%'").Rows(0)(0)))
+            ' Rejecting it takes it out of the inbox and of the inbox file.
+            Dim inbox As String = Path.Combine(Folder, ElmeTro.ObjConMod.FileNameEncode("bsytest2") & "VoucherInbox.txt")
+            Assert.True(File.ReadAllText(inbox).Length > 0)
+            partner.TabControl1.SelectedTab = CType(partner.LvVoucherInbox.Parent, TabPage)
+            row.Selected = True
+            Assert.Equal(1, partner.LvVoucherInbox.SelectedItems.Count)
+            GetType(ElmeTro.FrmBusy).GetMethod("ShowVoucherInbox", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(partner, {"Del"})
+            Assert.Equal(0, partner.LvVoucherInbox.Items.Count)
+            Assert.Equal("", File.ReadAllText(inbox))
         Finally
             Frm.xmpp.Close() : partner.xmpp.Close()
             partner.Dispose() : main.Dispose() : web.Stop()
