@@ -27,6 +27,7 @@ Partial Public Class FrmBusy
                 ZedLoginID = UserID
                 ZedSaleFromCode = SaleFromCode
                 AuthPWD = Pwd
+                ZedApiUrl = PnlZedSalesLogin.Tag
                 Call ExecuteNonQuery("delete from corporate where AccId='" & txtUserID.Text.Replace("'", "''") & "'")
                 If ExecuteNonQuery("Insert Into corporate(CompanyName,APIUrl,accid,HDDSerial,UserID,Pwd,AuthKey,AccountID,LoginID,ActiveStatus,SaleFromCode) Values('" & BtZedZenbenor.Tag & "','" & PnlZedSalesLogin.Tag & "','" & txtUserID.Text.Replace("'", "''") & "','" & GetHDSno() & "','" & ZedUserID & "','" & AuthPWD.Replace("'", "''") & "','" & AuthKey.Replace("'", "''") & "','" & ZedAccountID & "','" & ZedLoginID.Replace("'", "''") & "','Y','" & ZedSaleFromCode.Replace("'", "''") & "')") = 1 Then
                     PnlZedSalesLogin.Visible = False

@@ -218,4 +218,61 @@ Public Class BusyTests
             partner.Dispose() : main.Dispose() : web.Stop()
         End Try
     End Sub
+    ''' <summary>Runs work; a message box it shows is closed at once and its text returned ("" if none).</summary>
+    Private Shared Function MessageOf(work As Action) As String
+        Dim shown As String = ""
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If f.GetType().Name = "MessageBoxForm" Then
+                                       shown = CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f))
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            work()
+        Finally
+            t.Stop()
+        End Try
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub ZedLoginThenImeiCheckAgainstTheSalesService()
+        If ElmeTro.ObjConMod.SqlConn.State <> ConnectionState.Open Then
+            ElmeTro.ObjConMod.SqlConn.ConnectionString = "Data Source=" & Path.Combine(Folder, "ElmeTro.db")
+            ElmeTro.ObjConMod.SqlConn.Open()
+        End If
+        ElmeTro.MainModule.OpenLocalDatabase()
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0) : probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port : probe.Stop()
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SalesApi/bin/Debug/net48/SalesApi.exe")
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & Path.Combine(Folder, "sales.json") & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Frm.Show()
+        Frm.txtZedSalesUerID.Text = "zenbenor01" : Frm.txtZedSalesPWD.Text = "zen123" : Frm.txtZedSaleCode.Text = "RDS001"
+        ' No service there: the window asks to check the internet.
+        Frm.PnlZedSalesLogin.Tag = "http://127.0.0.1:" & port & "/api/User/"
+        Assert.Equal("Please check internet.", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
+        Using sales As Process = Process.Start(info)
+            sales.StandardOutput.ReadLine()
+            Try
+                Frm.txtZedSalesPWD.Text = "wrong"
+                Assert.Equal("", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
+                Assert.True(Frm.PnlZedSalesLogin.Visible)
+                Frm.txtZedSalesPWD.Text = "zen123"
+                Assert.Equal("", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
+                Assert.False(Frm.PnlZedSalesLogin.Visible)
+                ' The IMEI check asks the service the login named.
+                Frm.PnlZedReport.Visible = True
+                Frm.txtImeiNosVerify.Text = "356000000000009"
+                Assert.Equal("", MessageOf(Sub() Raise(Frm.Button28, "OnClick", EventArgs.Empty)))
+                Assert.Equal("356000000000009", Frm.gvZedItemDetail.Cell(1, 1).Text)
+                Assert.Equal("RDS002", Frm.gvZedItemDetail.Cell(1, 3).Text)
+            Finally
+                sales.Kill()
+            End Try
+        End Using
+    End Sub
 End Class
