@@ -246,17 +246,13 @@ Public Class BusyTests
             ElmeTro.ObjConMod.SqlConn.Open()
         End If
         ElmeTro.MainModule.OpenLocalDatabase()
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0) : probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port : probe.Stop()
-        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SalesApi/bin/Debug/net48/SalesApi.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & Path.Combine(Folder, "sales.json") & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim port As Integer = FreePort()
         Frm.Show()
         Frm.txtZedSalesUerID.Text = "zenbenor01" : Frm.txtZedSalesPWD.Text = "zen123" : Frm.txtZedSaleCode.Text = "RDS001"
         ' No service there: the window asks to check the internet.
         Frm.PnlZedSalesLogin.Tag = "http://127.0.0.1:" & port & "/api/User/"
         Assert.Equal("Please check internet.", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
-        Using sales As Process = Process.Start(info)
-            sales.StandardOutput.ReadLine()
+        Using sales As Process = StartSales(port)
             Try
                 Frm.txtZedSalesPWD.Text = "wrong"
                 Assert.Equal("", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
@@ -270,6 +266,36 @@ Public Class BusyTests
                 Assert.Equal("", MessageOf(Sub() Raise(Frm.Button28, "OnClick", EventArgs.Empty)))
                 Assert.Equal("356000000000009", Frm.gvZedItemDetail.Cell(1, 1).Text)
                 Assert.Equal("RDS002", Frm.gvZedItemDetail.Cell(1, 3).Text)
+            Finally
+                sales.Kill()
+            End Try
+        End Using
+    End Sub
+    Private Shared Function FreePort() As Integer
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0) : probe.Start()
+        FreePort = CType(probe.LocalEndpoint, Net.IPEndPoint).Port : probe.Stop()
+    End Function
+
+    ''' <summary>The sales-service stand-in (Zed and IMEI trust service) on the port, with fresh seed data.</summary>
+    Private Function StartSales(port As Integer) As Process
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SalesApi/bin/Debug/net48/SalesApi.exe")
+        StartSales = Process.Start(New ProcessStartInfo("mono", """" & exe & """ """ & Path.Combine(Folder, "sales.json") & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        StartSales.StandardOutput.ReadLine()
+    End Function
+
+    <Fact>
+    Public Sub ImeiTrustServiceChecksBoxesAndTakesASale()
+        Dim port As Integer = FreePort()
+        Dim url As String = "http://127.0.0.1:" & port & "/trust/"
+        Assert.Equal("FAILED", ElmeTro.ObjConMod.CheckIMEI("356000000000001", url))
+        Using sales As Process = StartSales(port)
+            Try
+                Assert.Contains("""available"":""Y""", ElmeTro.ObjConMod.CheckIMEI("356000000000001", url))
+                Assert.Contains("356000000000001,356000000000002,356000000000003", ElmeTro.ObjConMod.GetBoxIMEI("BOX1", url))
+                Dim sent As String = ""
+                Assert.Contains("OK", ElmeTro.ObjConMod.SaveIMEIinvoice("356000000000001||356000000000002", url, "20261214", "Sharma Traders", "S-9", sent))
+                Assert.StartsWith("{""reqtype"":""submitsale"",""imei"":""356000000000001,356000000000002""", sent)
+                Assert.Contains("""available"":""N""", ElmeTro.ObjConMod.CheckIMEI("356000000000002", url))
             Finally
                 sales.Kill()
             End Try
