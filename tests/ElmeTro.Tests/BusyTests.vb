@@ -19,6 +19,8 @@ Public Class BusyTests
         ' [0] type [1] version [2] Busy path [3] data path [4] server [5] user [6] password [7] code
         Conn = "msaccessþ17þ" & AppDomain.CurrentDomain.BaseDirectory & "þ" & Folder & "þþþþComp0001"
         ElmeTro.ObjConMod.LocalFolder = Folder
+        ' The window takes the XMPP host when it is made.
+        ElmeTro.ObjConMod.Srvr = "localhost" : ElmeTro.ObjConMod.UseSrvr = "@localhost"
         Frm = New ElmeTro.FrmBusy()
         Frm.txtUserID.Text = "bsytest1"
         Frm.txtIpAdd.Text = Conn
@@ -141,5 +143,162 @@ Public Class BusyTests
         Assert.Contains("<VchNo>S-2</VchNo>", xml)
         Assert.Contains("<SaleReturn>", xml)
         Assert.DoesNotContain("<VchNo>S-1</VchNo>", xml)
+    End Sub
+    ''' <summary>An XMPP account on the local prosody for a test company (password "pw").</summary>
+    Private Shared Sub Register(user As String)
+        Dim cfg As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/prosody/prosody.cfg.lua"))
+        Process.Start(New ProcessStartInfo("prosodyctl", "--config """ & cfg & """ register " & user & " localhost pw") With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
+    Private Shared Sub AddRoster(company As String, partner As String, name As String)
+        Dim dt As DataTable = ElmeTro.ObjConMod.dtRoaster
+        If dt.Columns.Count = 0 Then
+            For Each c As String In {"LedgerID", "CompanyID", "LedgerName", "Software", "IsApi", "MobileNo"}
+                dt.Columns.Add(c, GetType(String))
+            Next
+        End If
+        dt.Rows.Add(partner, company, name, "Busy", "N", "")
+    End Sub
+
+    Private Shared Sub WaitFor(done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(20)
+        Do While Not done() AndAlso Now < until
+            Application.DoEvents() : Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub SalesVoucherSentOnlineArrivesInThePartnersInbox()
+        ElmeTro.ObjConMod.InternetHost = "127.0.0.1"
+        ' The internet check opens port 80 on that host: listen there unless something already does.
+        Dim web As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 80)
+        Try
+            web.Start()
+        Catch ex As Net.Sockets.SocketException
+        End Try
+        Register("bsytest1") : Register("bsytest2")
+        AddRoster("bsytest1", "bsytest2", "Sharma Traders") : AddRoster("bsytest2", "bsytest1", "Demo Traders")
+        Dim main As New ElmeTro.MainMDIForm()
+        Dim partner As New ElmeTro.FrmBusy()
+        partner.txtUserID.Text = "bsytest2" : partner.txtPwd.Text = "pw" : partner.CmbCompany.Text = "Sharma Traders"
+        partner.txtIpAdd.Text = Conn : partner.txtPort.Text = "0"
+        partner.Show()
+        Frm.txtPwd.Text = "pw"
+        Frm.Show()
+        Try
+            ' Each window's connection loop brings it online.
+            WaitFor(Function() Frm.lblConnectionState.Text.EndsWith(": Connected") And partner.lblConnectionState.Text.EndsWith(": Connected"))
+            Assert.True(Frm.xmpp.Authenticated And partner.xmpp.Authenticated)
+            Threading.Thread.Sleep(300)
+            Assert.True(CallForm("LoadInvoice", "", "", ""))
+            Application.DoEvents()
+            Dim sent As ListViewItem = Frm.LvSalesOutBox.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Sharma Traders")
+            Frm.TabControl1.SelectedTab = CType(Frm.LvSalesOutBox.Parent, TabPage)
+            sent.Selected = True
+            CallForm("ShowInvoice", Frm.LvSalesOutBox, False, False)
+            CallForm("PostSales", "Remote", False)
+            Assert.Equal(Drawing.Color.LimeGreen, sent.BackColor)
+            WaitFor(Function() partner.LvVoucherInbox.Items.Count > 0)
+            Dim row As ListViewItem = partner.LvVoucherInbox.Items(0)
+            Assert.Equal("Demo Traders", row.SubItems(1).Text)
+            Assert.Equal("Purchase", row.SubItems(2).Text)
+            ' The books mark the voucher as sent.
+            Assert.StartsWith("***Two phones", CStr(Pull("VchOtherInfo", "Narration1", " where Narration1 like '***%'").Rows(0)(0)))
+            ' Rejecting it takes it out of the inbox and of the inbox file.
+            Dim inbox As String = Path.Combine(Folder, ElmeTro.ObjConMod.FileNameEncode("bsytest2") & "VoucherInbox.txt")
+            Assert.True(File.ReadAllText(inbox).Length > 0)
+            partner.TabControl1.SelectedTab = CType(partner.LvVoucherInbox.Parent, TabPage)
+            row.Selected = True
+            Assert.Equal(1, partner.LvVoucherInbox.SelectedItems.Count)
+            GetType(ElmeTro.FrmBusy).GetMethod("ShowVoucherInbox", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(partner, {"Del"})
+            Assert.Equal(0, partner.LvVoucherInbox.Items.Count)
+            Assert.Equal("", File.ReadAllText(inbox))
+        Finally
+            Frm.xmpp.Close() : partner.xmpp.Close()
+            partner.Dispose() : main.Dispose() : web.Stop()
+        End Try
+    End Sub
+    ''' <summary>Runs work; a message box it shows is closed at once and its text returned ("" if none).</summary>
+    Private Shared Function MessageOf(work As Action) As String
+        Dim shown As String = ""
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If f.GetType().Name = "MessageBoxForm" Then
+                                       shown = CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f))
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            work()
+        Finally
+            t.Stop()
+        End Try
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub ZedLoginThenImeiCheckAgainstTheSalesService()
+        If ElmeTro.ObjConMod.SqlConn.State <> ConnectionState.Open Then
+            ElmeTro.ObjConMod.SqlConn.ConnectionString = "Data Source=" & Path.Combine(Folder, "ElmeTro.db")
+            ElmeTro.ObjConMod.SqlConn.Open()
+        End If
+        ElmeTro.MainModule.OpenLocalDatabase()
+        Dim port As Integer = FreePort()
+        Frm.Show()
+        Frm.txtZedSalesUerID.Text = "zenbenor01" : Frm.txtZedSalesPWD.Text = "zen123" : Frm.txtZedSaleCode.Text = "RDS001"
+        ' No service there: the window asks to check the internet.
+        Frm.PnlZedSalesLogin.Tag = "http://127.0.0.1:" & port & "/api/User/"
+        Assert.Equal("Please check internet.", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
+        Using sales As Process = StartSales(port)
+            Try
+                Frm.txtZedSalesPWD.Text = "wrong"
+                Assert.Equal("", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
+                Assert.True(Frm.PnlZedSalesLogin.Visible)
+                Frm.txtZedSalesPWD.Text = "zen123"
+                Assert.Equal("", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
+                Assert.False(Frm.PnlZedSalesLogin.Visible)
+                ' The IMEI check asks the service the login named.
+                Frm.PnlZedReport.Visible = True
+                Frm.txtImeiNosVerify.Text = "356000000000009"
+                Assert.Equal("", MessageOf(Sub() Raise(Frm.Button28, "OnClick", EventArgs.Empty)))
+                Assert.Equal("356000000000009", Frm.gvZedItemDetail.Cell(1, 1).Text)
+                Assert.Equal("RDS002", Frm.gvZedItemDetail.Cell(1, 3).Text)
+            Finally
+                sales.Kill()
+            End Try
+        End Using
+    End Sub
+    Private Shared Function FreePort() As Integer
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0) : probe.Start()
+        FreePort = CType(probe.LocalEndpoint, Net.IPEndPoint).Port : probe.Stop()
+    End Function
+
+    ''' <summary>The sales-service stand-in (Zed and IMEI trust service) on the port, with fresh seed data.</summary>
+    Private Function StartSales(port As Integer) As Process
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SalesApi/bin/Debug/net48/SalesApi.exe")
+        StartSales = Process.Start(New ProcessStartInfo("mono", """" & exe & """ """ & Path.Combine(Folder, "sales.json") & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        StartSales.StandardOutput.ReadLine()
+    End Function
+
+    <Fact>
+    Public Sub ImeiTrustServiceChecksBoxesAndTakesASale()
+        Dim port As Integer = FreePort()
+        Dim url As String = "http://127.0.0.1:" & port & "/trust/"
+        Assert.Equal("FAILED", ElmeTro.ObjConMod.CheckIMEI("356000000000001", url))
+        Using sales As Process = StartSales(port)
+            Try
+                Assert.Contains("""available"":""Y""", ElmeTro.ObjConMod.CheckIMEI("356000000000001", url))
+                Assert.Contains("356000000000001,356000000000002,356000000000003", ElmeTro.ObjConMod.GetBoxIMEI("BOX1", url))
+                Dim sent As String = ""
+                Assert.Contains("OK", ElmeTro.ObjConMod.SaveIMEIinvoice("356000000000001||356000000000002", url, "20261214", "Sharma Traders", "S-9", sent))
+                Assert.StartsWith("{""reqtype"":""submitsale"",""imei"":""356000000000001,356000000000002""", sent)
+                Assert.Contains("""available"":""N""", ElmeTro.ObjConMod.CheckIMEI("356000000000002", url))
+            Finally
+                sales.Kill()
+            End Try
+        End Using
     End Sub
 End Class
