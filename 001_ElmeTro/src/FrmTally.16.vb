@@ -14,7 +14,7 @@ Partial Public Class FrmTally
 
         Try
             JidRecv = json.SelectToken("to").ToString.Replace("""", "") & "@" & Srvr
-            Dim apiKey As String = ObjConMod.DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "YOUR_API_KEY_SECRET")
+            Dim apiKey As String = ObjConMod.DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "YOUR_ENCRYPTION_KEY")
             Dim ary() As String
             Dim VchList() As DataRow
             ary = apiKey.Split("#"c)
