@@ -176,7 +176,7 @@ Partial Public Class FrmTally
         Catch ex As Exception
             ' An exception anywhere, including while writing a flag after a successful post, stops
             ' the remaining rows. Vouchers already flagged stay Y.
-            If ImpConn.State = ConnectionState.Open Then ImpConn.Close()
+            If ImpConn IsNot Nothing AndAlso ImpConn.State = ConnectionState.Open Then ImpConn.Close()
             UpdateLabelText("Error Raised : '" + ex.Message + "'")
         End Try
 
@@ -336,7 +336,7 @@ Partial Public Class FrmTally
 
 
         Catch ex As Exception
-            If ImpConn.State = ConnectionState.Open Then ImpConn.Close()
+            If ImpConn IsNot Nothing AndAlso ImpConn.State = ConnectionState.Open Then ImpConn.Close()
             UpdateLabelText("Error Raised : '" + ex.Message + "'")
         End Try
 
@@ -564,7 +564,7 @@ Partial Public Class FrmTally
             End If
 
         Catch ex As Exception
-            If ImpConn.State = ConnectionState.Open Then ImpConn.Close()
+            If ImpConn IsNot Nothing AndAlso ImpConn.State = ConnectionState.Open Then ImpConn.Close()
         End Try
 
     End Sub
