@@ -168,7 +168,12 @@ Partial Public Class FrmTally
         frmNewOrder.lblAccID.Text = txtUserID.Text
         frmNewOrder.WindowState = FormWindowState.Maximized
         frmNewOrder.TopLevel = True
-        frmNewOrder.Show()
+        Try
+            frmNewOrder.Show()
+        Catch ex As ObjectDisposedException
+            ' The editor closes itself in its Load, after its own message, when Tally does not answer.
+            Exit Sub
+        End Try
         frmNewOrder.cmbVoucherType.Focus()
         frmNewOrder.BringToFront()
     End Sub
