@@ -12,7 +12,7 @@ Imports Xunit
 ''' Dialogs are answered by a timer that runs inside their modal loop.
 ''' </summary>
 Public Class TallyJobsTests
-    Implements IClassFixture(Of ApiFixture)
+    Implements IClassFixture(Of ApiFixture), IDisposable
 
     Private Const Co As String = "et100001", Partner As String = "et100002"
     Private ReadOnly api As ApiFixture, frm As ElmeTro.FrmTally
@@ -53,6 +53,11 @@ Public Class TallyJobsTests
             Dim ok As Button = all.OfType(Of Button)().FirstOrDefault(Function(b) {"Yes", "OK", "Open", "Save"}.Contains(b.Text.Replace("&", "")))
             If ok IsNot Nothing Then ok.PerformClick()
         Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        answer.Stop()
+        answer.Dispose()
     End Sub
 
     Private Shared Function Flatten(ByVal parent As Control) As List(Of Control)
