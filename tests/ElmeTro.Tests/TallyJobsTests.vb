@@ -123,6 +123,21 @@ Public Class TallyJobsTests
     End Sub
 
     <Fact>
+    Public Sub StatementFromThePartnerIsShownInTheGrid()
+        Dim xml As String = "<ENVELOPE><DSPVCHDATE>1-Apr-24</DSPVCHDATE><DSPVCHLEDACCOUNT>Cash</DSPVCHLEDACCOUNT><DSPVCHTYPE>Rcpt</DSPVCHTYPE><DSPVCHDRAMT>-1500</DSPVCHDRAMT><DSPVCHCRAMT></DSPVCHCRAMT><DSPVCHLEDBALANCE>-1500</DSPVCHLEDBALANCE><DSPEXPLVCHNUMBER>R1</DSPEXPLVCHNUMBER></ENVELOPE>"
+        Dim json As String = "{""msgid"":""st" & Guid.NewGuid().ToString("N") & """,""vtype"":""statement"",""period"":""1-Apr-2024 to 30-Apr-2024"",""detail"":""" & Uri.EscapeDataString(xml) & """,""fromuser"":""" & Partner & """}"
+        Dim msg As New agsXMPP.protocol.client.Message(New agsXMPP.Jid(Co & "@localhost"), agsXMPP.protocol.client.MessageType.chat, ElmeTro.ObjConMod.EncryptWithKey(json, "YOUR_ENCRYPTION_KEY"))
+        msg.From = New agsXMPP.Jid(Partner & "@localhost/x") : msg.Id = Guid.NewGuid().ToString("N")
+        Run(frm, "ManageMessage", Nothing, msg)
+        Application.DoEvents()
+        Dim created As IntPtr = frm.LvNotification.Handle
+        frm.LvNotification.Items(0).Selected = True
+        Run(frm, "NotificationClick")
+        Assert.Equal("Cash", frm.gvAccountStatement.Cell(1, 2).Text)
+        Assert.Equal("1500.00 Dr", frm.gvAccountStatement.Cell(1, 6).Text)
+    End Sub
+
+    <Fact>
     Public Sub LocalApiVoucherIsReadWithTheKeyItsApiKeyWasMadeWith()
         Dim apikey As String = ElmeTro.ObjConMod.EncryptWithKey(Co & "#" & Partner & "#" & ElmeTro.ObjConMod.GetHDSno(), ElmeTro.ObjConMod.encKey)
         Dim json = Newtonsoft.Json.Linq.JObject.Parse("{""id"":""q9z"",""vtype"":""Payment"",""from"":""" & Co & """,""to"":""" & Partner & """,""apikey"":""" & apikey & """,""partyname"":""Partner Stores"",""amount"":""750""}")
