@@ -3,8 +3,6 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Xunit
 
-' The tests share the program's globals (ObjConMod.ApiUrl, the signed-in user): one test at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Jobs of the Tally company window that end in a message box or a file dialog: the settings panel
