@@ -17,7 +17,7 @@ Partial Public Class FrmBusy
         Try
             JidRecv = json.SelectToken("to").ToString.Replace("""", "") + "@" + Srvr
             Dim apikey As String
-            apikey = ObjConMod.DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "YOUR_DECRYPTION_KEY")
+            apikey = ObjConMod.DecryptWithKey(json.SelectToken("apikey").ToString.Replace("""", ""), "YOUR_ENCRYPTION_KEY")
             Dim apiarr() As String
             apiarr = apikey.Split("#")
             Dim dr As DataRow()

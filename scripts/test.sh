@@ -1,0 +1,12 @@
+#!/bin/bash
+# Builds everything and runs the tests. The program's forms and modules keep process-wide state (open forms,
+# the XMPP roster, the web API address), so each test class of ElmeTro.Tests runs in a test host of its own.
+set -e
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all
+dotnet build ElmeTro.slnx
+dotnet test --no-build tests/RTSlinkDLL.Tests
+dotnet test --no-build tests/agsXMPP.Tests
+for class in $(grep -ho "^Public Class [A-Za-z]*Tests" tests/ElmeTro.Tests/*.vb | awk '{print $3}'); do
+    timeout 600 dotnet test --no-build tests/ElmeTro.Tests --filter "FullyQualifiedName~ElmeTro.Tests.$class."
+done
