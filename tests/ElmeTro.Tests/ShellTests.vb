@@ -182,6 +182,42 @@ Public Class ShellTests
         Assert.Equal("newpass1", ObjConMod.DecryptWithKey(stored, ObjConMod.encKey))
     End Sub
 
+    <Fact>
+    Public Sub TallyStepRefusesWhileTallyRunsThenRewritesTallyIniAndWritesTheTdlFiles()
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "tally" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Dim ini As String = IO.Path.Combine(folder, "tally.ini")
+        IO.File.WriteAllText(ini, "[Tally]" & vbCrLf & "User TDL = No" & vbCrLf & "Port=9000" & vbCrLf)
+        IO.File.Copy("/bin/sleep", IO.Path.Combine(folder, "tally"))
+        Dim running As Process = Process.Start(New ProcessStartInfo("chmod", "+x " & IO.Path.Combine(folder, "tally")))
+        running.WaitForExit()
+        running = Process.Start(IO.Path.Combine(folder, "tally"), "30")
+        Using boxes As New Answerer()
+            Dim form As New RsCompany(ObjConMod.GlobleEMail, ObjConMod.GloblePass)
+            form.Show()
+            form.CmbSoftware.Text = "Tally Solutions"
+            Assert.True(form.pnlConfig.Visible)
+            form.txtFilePath.Text = folder
+            Run(form, "Button2_Click")
+            Assert.Contains("Tally is Running. Please close tally first.", boxes.Said)
+            Assert.False(IO.File.Exists(IO.Path.Combine(folder, "partyvch.txt")))
+            running.Kill()
+            running.WaitForExit()
+            Run(form, "Button2_Click")
+            Dim once As String = IO.File.ReadAllText(ini)
+            Run(form, "Button2_Click")
+            Assert.Equal(once, IO.File.ReadAllText(ini))
+            Assert.True(form.Button1.Enabled)
+            form.Close()
+        End Using
+        Dim tdl As String() = {"filtered-vouchers", "partyvch", "VchHavingSpecificGuid", "VchOfSpecificLedgerAll", "ElmeTroAllVoucher", "ElmeTroAllBatch"}
+        Assert.Equal({"[Tally]", "User TDL=Yes"}.Concat(tdl.Select(Function(n) "tdl=" & folder & "\" & n & ".txt")).Concat({"Port=9000"}), IO.File.ReadAllLines(ini))
+        For Each name As String In tdl
+            Assert.Equal(Global.ElmeTro.My.Resources.ResourceManager.GetString(name.Replace("-", "_")), IO.File.ReadAllText(IO.Path.Combine(folder, name & ".txt")))
+        Next
+        IO.Directory.Delete(folder, True)
+    End Sub
+
 #Region "Helpers"
     Private Shared ReadOnly Property Window As MainMDIForm
         Get
