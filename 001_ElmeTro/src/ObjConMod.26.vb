@@ -9,6 +9,11 @@ Partial Module ObjConMod
     Public Function PostPurchaseVchBusy(ByVal CmpName As String, ByVal PartyName As String, ByVal ItemName As String, ByVal Qty As String, ByVal Unit As String, ByVal Rate As String, ByVal LedgerName As String, ByVal TaxRate As String, ByVal TaxAmount As String, ByVal NetAmount As String, ByVal ServerIp As String, ByVal TallyPort As String, ByVal Narration As String, ByVal vDate As String, ByVal MsgID As String, ByVal TaxParent As String, ByVal ItemAmount As String, ByVal BatchName As String, ByVal GodownName As String, ByVal Address1 As String, ByVal Address2 As String, ByVal StateName As String, ByVal PinCode As String, ByVal TinNo As String, ByVal ItemDesc As String, ByVal PurchaseLedger As String, ByVal VoucherType As String, ByVal DefaultGodown As String, ByVal DescToBatch As Boolean, ByVal ItemUnit As String, ByVal BatchToDesc As Boolean, ByRef FI As Object) As Boolean
         Dim strout As String = ""
         Try
+            ' A party new to the books is made under Sundry Creditors first, as the Tally post does.
+            If IsExistBusy(CmpName, "Master1", "Name", "'" & PartyName.Replace("'", "''") & "'", ServerIp, " and MasterType=2", FI) = False AndAlso ExecuteMasterXMLInBusy(ServerIp, "<Account><Name>" & System.Security.SecurityElement.Escape(PartyName) & "</Name><ParentGroup>Sundry Creditors</ParentGroup></Account>", strout, 2, FI) = False Then
+                MsgBox(strout)
+                Return False
+            End If
             Dim Items() As String = ItemName.TrimEnd(","c).Split(","c)
             Dim Qtys() As String = Qty.Split(","c)
             Dim Rates() As String = Rate.Split(","c)

@@ -167,8 +167,8 @@ Public Class BusyTests
         Loop
     End Sub
 
-    <Fact>
-    Public Sub SalesVoucherSentOnlineArrivesInThePartnersInbox()
+    ''' <summary>Sends sale S-1 online to bsytest2 (Sharma Traders); work gets the partner's window and its selected inbox row.</summary>
+    Private Sub SendToPartner(work As Action(Of ElmeTro.FrmBusy, ListViewItem))
         ElmeTro.ObjConMod.InternetHost = "127.0.0.1"
         ' The internet check opens port 80 on that host: listen there unless something already does.
         Dim web As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 80)
@@ -204,19 +204,39 @@ Public Class BusyTests
             Assert.Equal("Purchase", row.SubItems(2).Text)
             ' The books mark the voucher as sent.
             Assert.StartsWith("***Two phones", CStr(Pull("VchOtherInfo", "Narration1", " where Narration1 like '***%'").Rows(0)(0)))
-            ' Rejecting it takes it out of the inbox and of the inbox file.
-            Dim inbox As String = Path.Combine(Folder, ElmeTro.ObjConMod.FileNameEncode("bsytest2") & "VoucherInbox.txt")
-            Assert.True(File.ReadAllText(inbox).Length > 0)
             partner.TabControl1.SelectedTab = CType(partner.LvVoucherInbox.Parent, TabPage)
             row.Selected = True
-            Assert.Equal(1, partner.LvVoucherInbox.SelectedItems.Count)
-            GetType(ElmeTro.FrmBusy).GetMethod("ShowVoucherInbox", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(partner, {"Del"})
-            Assert.Equal(0, partner.LvVoucherInbox.Items.Count)
-            Assert.Equal("", File.ReadAllText(inbox))
+            work(partner, row)
         Finally
             Frm.xmpp.Close() : partner.xmpp.Close()
             partner.Dispose() : main.Dispose() : web.Stop()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SalesVoucherSentOnlineArrivesInThePartnersInbox()
+        SendToPartner(Sub(partner, row)
+            ' Rejecting it takes it out of the inbox and of the inbox file.
+            Dim inbox As String = Path.Combine(Folder, ElmeTro.ObjConMod.FileNameEncode("bsytest2") & "VoucherInbox.txt")
+            Assert.True(File.ReadAllText(inbox).Length > 0)
+            Assert.Equal(1, partner.LvVoucherInbox.SelectedItems.Count)
+            GetType(ElmeTro.FrmBusy).GetMethod("ShowVoucherInbox", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(partner, {"Del"})
+            Assert.Equal(0, partner.LvVoucherInbox.Items.Count)
+            Assert.Equal("", File.ReadAllText(inbox))
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReceivedSalesApprovedInTheWindowIsAPurchaseInTheBooks()
+        SendToPartner(Sub(partner, row)
+            ' F2 on the inbox row approves it.
+            Assert.Equal("", MessageOf(Sub() Raise(partner.LvVoucherInbox, "OnKeyDown", New KeyEventArgs(Keys.F2))))
+            Assert.Equal("Posted Successfully.", partner.Label2.Text)
+            Assert.Equal(0, partner.LvVoucherInbox.Items.Count)
+            ' Sale S-1 (20000 + 3600 tax) is a purchase from Demo Traders in the books.
+            Assert.Equal("23600", Pull("Tran1", "Value1", " where VchType=2").Rows(0)(0))
+            Assert.Equal("23600.00", partner.GetBalance("Demo Traders"))
+        End Sub)
     End Sub
     ''' <summary>Runs work; a message box it shows is closed at once and its text returned ("" if none).</summary>
     Private Shared Function MessageOf(work As Action) As String
