@@ -199,6 +199,10 @@ Partial Public Class FrmBusy
 
             End With
             Dim m_MyJID As String = txtUserID.Text
+            ' Handlers are attached before Open, so the roster and the first presences are handled.
+            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
+            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
+            AddHandler xmpp.OnMessage, AddressOf xmpp_Message
             xmpp.Open(txtUserID.Text, txtPwd.Text)
             Dim m_MyID As String = txtUserID.Text
             Iter = 0
@@ -221,11 +225,7 @@ Partial Public Class FrmBusy
             lblConnectionState.Text = "Connection Status : Connected"
             Button1.Enabled = False
             cmbStatus.Text = xmpp.Status
-            ' Handlers are attached only after authentication succeeds. Presence and messages that
-            ' arrive earlier are not handled here.
-            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
-            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
-            AddHandler xmpp.OnMessage, AddressOf xmpp_Message
+            ObjConMod.UpdateStatus(txtUserID.Text, "Online")
             pnlVoucher.Enabled = True
             OpenConn = True
         Catch ex As Exception
@@ -411,6 +411,7 @@ Partial Public Class FrmBusy
 
                         End If
                     End If
+                    ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Online")
                     Button1.Enabled = True
 
                 Else
@@ -425,6 +426,7 @@ Partial Public Class FrmBusy
 
                         End If
                     End If
+                    If pres.Type = agsXMPP.protocol.client.PresenceType.unavailable Then ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Offline")
                     Button1.Enabled = True
 
                 End If

@@ -215,6 +215,7 @@ Partial Public Class FrmTally
             ' again.
             Button1.Enabled = False
             cmbStatus.Text = xmpp.Status
+            ObjConMod.UpdateStatus(txtUserID.Text, "Online")
 
 
 
@@ -392,6 +393,7 @@ Partial Public Class FrmTally
                             Me.LvFriendListLoad(pres.From.User, "", pres.Status)
                         End If
                     End If
+                    ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Online")
                     Button1.Enabled = True
                 Else
                     If Me.TopMost Then
@@ -402,6 +404,7 @@ Partial Public Class FrmTally
                             Me.LvFriendListLoad(pres.From.User, "", pres.Status)
                         End If
                     End If
+                    If pres.Type = PresenceType.unavailable Then ObjConMod.UpdateStatus(txtUserID.Text & "#" & pres.From.User, "Offline")
                     Button1.Enabled = True
                 End If
             End If

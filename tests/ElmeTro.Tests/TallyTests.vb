@@ -69,6 +69,20 @@ Public Class TallyTests
     End Sub
 
     <Fact>
+    Public Sub PartnersPresenceMarksItsTreeNode()
+        Dim main As New ElmeTro.MainMDIForm()
+        Dim node As New TreeNode("Test Partner") With {.Name = Me1 & "#" & Partner, .Tag = "Test Partner"}
+        ElmeTro.MainMDIForm.TvCompany.Nodes.Add(node)
+        Dim pres As New Presence(ShowType.chat, "Online") With {.From = New Jid(Partner & "@localhost/x"), .To = New Jid(Me1 & "@localhost")}
+        frm.xmpp_Onpresence(Nothing, pres)
+        Assert.Equal("Test Partner" & Environment.NewLine & " (Online)", node.Text)
+        pres.Type = PresenceType.unavailable
+        frm.xmpp_Onpresence(Nothing, pres)
+        Assert.Equal("Test Partner", node.Text)
+        main.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub DaysFieldsTakeDigitsOnlyAndAreKeptInTheRegistry()
         Dim letter As New KeyPressEventArgs("a"c), digit As New KeyPressEventArgs("5"c), back As New KeyPressEventArgs(ChrW(8))
         For Each e As KeyPressEventArgs In {letter, digit, back}
