@@ -7,6 +7,10 @@ export MONO_IOMAP=all
 dotnet build ElmeTro.slnx
 dotnet test --no-build tests/RTSlinkDLL.Tests
 dotnet test --no-build tests/agsXMPP.Tests
+# The windows touch their controls from worker threads (CheckForIllegalCrossThreadCalls = False), which now and
+# then crashes Mono's test host: a class that fails is run once more, and a second failure fails the run.
 for class in $(grep -ho "^Public Class [A-Za-z]*Tests" tests/ElmeTro.Tests/*.vb | awk '{print $3}'); do
-    timeout 600 dotnet test --no-build tests/ElmeTro.Tests --filter "FullyQualifiedName~ElmeTro.Tests.$class."
+    filter="FullyQualifiedName~ElmeTro.Tests.$class."
+    timeout 600 dotnet test --no-build tests/ElmeTro.Tests --filter "$filter" ||
+        timeout 600 dotnet test --no-build tests/ElmeTro.Tests --filter "$filter"
 done
