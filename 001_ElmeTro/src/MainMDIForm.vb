@@ -42,10 +42,7 @@ Public Class MainMDIForm
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         Select Case m.Msg
             Case WM_NCCALCSIZE
-                Try
-                    ShowScrollBar(m.HWnd, SB_BOTH, False)
-                Catch ex As Exception
-                End Try
+                ShowScrollBar(m.HWnd, SB_BOTH, False)
         End Select
         MyBase.WndProc(m)
     End Sub
