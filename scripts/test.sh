@@ -5,6 +5,9 @@ set -e
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build ElmeTro.slnx
+# The tests run in a home of their own: Mono keeps the file dialogs' last folder (~/.mono/mwf_config) and the
+# registry there, and a last folder that no longer exists stops the save dialog the export tests answer.
+export HOME="$(mktemp -d)"
 dotnet test --no-build tests/RTSlinkDLL.Tests
 dotnet test --no-build tests/agsXMPP.Tests
 # The windows touch their controls from worker threads (CheckForIllegalCrossThreadCalls = False), which now and

@@ -21,6 +21,8 @@ Public Class BusyTests
         ElmeTro.ObjConMod.LocalFolder = Folder
         ' The window takes the XMPP host when it is made.
         ElmeTro.ObjConMod.Srvr = "localhost" : ElmeTro.ObjConMod.UseSrvr = "@localhost"
+        ' Main makes the program's registry key before any company window (the window's flags live there).
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey(ElmeTro.MainModule._RegPath).Close()
         Frm = New ElmeTro.FrmBusy()
         Frm.txtUserID.Text = "bsytest1"
         Frm.txtIpAdd.Text = Conn

@@ -5,6 +5,7 @@ Imports Xunit
 Public Class FormsTests
     <Fact>
     Public Sub EveryFormIsMadeFromItsResources()
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey(ElmeTro.MainModule._RegPath).Close()
         Dim forms As Func(Of Form)() = {
             Function() New ElmeTro.autoupdate2, Function() New ElmeTro.Splash, Function() New ElmeTro.Register,
             Function() New ElmeTro.RsCompany("", ""), Function() New ElmeTro.frmSetting, Function() New ElmeTro.frmChangePassword,

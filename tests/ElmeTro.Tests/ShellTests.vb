@@ -23,6 +23,8 @@ Public Class ShellTests
         ObjConMod.Srvr = "localhost"
         ObjConMod.UseSrvr = "@localhost"
         MainModule._RegPath = "SOFTWARE\elmeTro-shelltests"
+        ' Main makes the program's registry key before any company window (the windows' flags live there).
+        Registry.CurrentUser.CreateSubKey(MainModule._RegPath).Close()
         MainModule.OpenLocalDatabase()
     End Sub
 
