@@ -3,7 +3,7 @@
 # (use: xvfb-run -a bash scripts/start.sh, or with a real display). Data of the stand-ins goes to $ELMETRO_DATA.
 set -e
 cd "$(dirname "$0")/.."
-export MONO_IOMAP=all
+export MONO_IOMAP=all LANG=en_IN.UTF-8
 data="${ELMETRO_DATA:-/tmp/elmetro-data}"; mkdir -p "$data"
 bash scripts/services.sh
 out=001_ElmeTro/src/bin/Debug/net48

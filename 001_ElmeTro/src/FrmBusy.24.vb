@@ -192,7 +192,7 @@ Partial Public Class FrmBusy
             UpdateLabelText("Loading detail from Zed-Sales")
             ' Only CRLF line breaks become commas. A bare line feed stays inside the value sent to
             ' the service.
-            Dim StrInput As String = ObjConMod.GetZedValidIMEI(AuthKey, ZedAccountID, txtImeiNosVerify.Text.Trim.Replace(vbNewLine, ","), ZedApiUrl)
+            Dim StrInput As String = ObjConMod.GetZedValidIMEI(AuthKey, ZedAccountID, txtImeiNosVerify.Text.Trim.Replace(vbCr, "").Replace(vbLf, ","), ZedApiUrl)
 
             If StrInput = "FAILED" Then Exit Try
             Try

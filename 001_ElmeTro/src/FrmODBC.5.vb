@@ -116,7 +116,8 @@ Partial Public Class FrmODBC
             Else
                 Dim strreceipt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & CType(Msg, System.Object).From.ToString() & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & CType(Msg, System.Object).Id & "'></received></message>"
                 xmpp.Send(strreceipt)
-                If Not ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Replace(CType(Msg, System.Object).Id, "'", "''") & "'") Then
+                If CType(Msg, System.Object).Id Is Nothing Then ' an acknowledgement carries no Id: no repeat check
+                ElseIf Not ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Replace(CType(Msg, System.Object).Id, "'", "''") & "'") Then
                     ObjConMod.ExecuteNonQuery("Insert into [" & txtUserID.Text & "](msgid,transid) values('" & Replace(CType(Msg, System.Object).Id, "'", "''") & "','" & Replace(CType(Msg, System.Object).Id, "'", "''") & "')")
                 Else
                     Exit Function

@@ -116,9 +116,10 @@ Partial Public Class FrmODBC
                 p.Status = cmbStatus.Text
                 xmpp.Send(p)
                 Thread.Sleep(500)
+                OK = Me.IsDisposed ' the window is closed: the loop ends with it
 
                 Try
-                    If Not xmpp.Authenticated Then
+                    If Not OK AndAlso Not xmpp.Authenticated Then
                         Dim tcpClient As New TcpClient(ObjConMod.InternetHost, 80)
                         tcpClient.Close()
                         OpenConn()

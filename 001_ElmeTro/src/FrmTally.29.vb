@@ -209,9 +209,9 @@ Partial Public Class FrmTally
             pnlLoading.Visible = True
             UpdateLabelText("Loading detail from Zed-Sales")
             Dim JsonResponse As String
-            ' IMEIs are entered one per line and sent comma-joined. Trim runs first so a trailing
-            ' newline adds no empty entry.
-            JsonResponse = ObjConMod.GetZedValidIMEI(AuthKey, ZedAccountID, txtImeiNosVerify.Text.Trim().Replace(vbCrLf, ","), ZedApiUrl)
+            ' IMEIs are entered one per line (vbCrLf, or vbLf under Mono) and sent comma-joined. Trim
+            ' runs first so a trailing newline adds no empty entry.
+            JsonResponse = ObjConMod.GetZedValidIMEI(AuthKey, ZedAccountID, txtImeiNosVerify.Text.Trim().Replace(vbCr, "").Replace(vbLf, ","), ZedApiUrl)
 
             If JsonResponse = "FAILED" Then
                 Exit Try

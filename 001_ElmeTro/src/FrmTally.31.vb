@@ -309,11 +309,11 @@ Aa:
 
     Private Sub picProof_LoadCompleted(sender As Object, e As AsyncCompletedEventArgs) Handles picProof.LoadCompleted
         Try
-            Dim fl As String = picProof.Tag
+            Dim fl As String = Path.Combine(ObjConMod.LocalFolder, "ExpImages", picProof.Tag).Replace("\"c, Path.DirectorySeparatorChar)
             ' The loaded image is cached under ExpImages by the file name in picProof.Tag and
             ' saved only once. The picture box is resized to the image only on that first save.
-            If Not System.IO.File.Exists(ObjConMod.LocalFolder & "\ExpImages\" & fl) Then
-                picProof.Image.Save(ObjConMod.LocalFolder & "\ExpImages\" & fl)
+            If Not System.IO.File.Exists(fl) Then
+                picProof.Image.Save(fl)
                 picProof.Width = picProof.Image.Width
                 picProof.Height = picProof.Image.Height
             End If

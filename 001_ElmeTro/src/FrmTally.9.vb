@@ -41,8 +41,8 @@ Partial Public Class FrmTally
     End Sub
 
     ''' <summary>
-    ''' Keeps presence alive and reconnects; StopThread is never set, so this runs for the life of
-    ''' the thread unless an exception escapes the inner handler.
+    ''' Keeps presence alive and reconnects while the window is open; StopThread is set once it is
+    ''' closed, so the loop ends with its window.
     ''' </summary>
     Public Sub PhraseBuilder3()
         Try
@@ -56,8 +56,9 @@ Partial Public Class FrmTally
                     xmpp.Send(p)
                 End If
                 System.Threading.Thread.Sleep(500)
+                StopThread = Me.IsDisposed
                 Try
-                    If Not xmpp.Authenticated Then
+                    If Not StopThread AndAlso Not xmpp.Authenticated Then
                         Dim client As TcpClient
                         ' Reachability probe: if this connect throws, the catch below waits 5
                         ' seconds before reconnecting instead of retrying straight away.

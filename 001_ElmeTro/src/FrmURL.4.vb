@@ -143,8 +143,9 @@ Partial Public Class FrmURL
                 Dim outMessage As String = "<message from='" & System.Security.SecurityElement.Escape(txtUserID.Text & [UseSrvr]) & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id) & "'></received></message>"
                 xmpp.Send(outMessage)
                 ' The per-user table records each message Id once; a second arrival with the same
-                ' Id stops here.
-                If Not ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & SqlText(Msg.Id) & "'") Then
+                ' Id stops here. A message without an Id (an acknowledgement) is not checked.
+                If Msg.Id Is Nothing Then
+                ElseIf Not ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & SqlText(Msg.Id) & "'") Then
                     ExecuteNonQuery("Insert into [" & txtUserID.Text & "](msgid,transid) values('" & SqlText(Msg.Id) & "','" & SqlText(Msg.Id) & "')")
                 Else
                     Exit Function

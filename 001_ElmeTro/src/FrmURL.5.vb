@@ -117,14 +117,15 @@ Partial Public Class FrmURL
     Sub PhraseBuilder3()
         Dim flagExitloop As Boolean = False
         Try
-            ' flagExitloop is never set, so this loop ends only when an exception escapes the
-            ' inner Try. It resends presence with the current status every 500 ms.
+            ' flagExitloop is set once the window is closed, so the loop ends with its window. It
+            ' resends presence with the current status every 500 ms.
             Do Until flagExitloop
                 p.Status = cmbStatus.Text
                 xmpp.Send(p)
                 Threading.Thread.Sleep(500)
+                flagExitloop = Me.IsDisposed
                 Try
-                    If xmpp.Authenticated = False Then
+                    If Not flagExitloop AndAlso xmpp.Authenticated = False Then
                         ' Opening a connection to the internet-check host on port 80 serves as a network
                         ' check. OpenConn runs only if it succeeds, and failure of either resets
                         ' Button1 to "Connect".

@@ -625,7 +625,7 @@ ts:
                     If Drr.Length > 0 Then
                         Dim SettingForm As New frmSetting
                         SettingForm.lblIpAdd.Text = Drr(0).Item(2).ToString
-                        SettingForm.lblCompanyName.Text = TrevN.Text
+                        SettingForm.lblCompanyName.Text = TrevN.Tag
                         SettingForm.LedgerID.Text = TrevN.Name.Split("#")(1)
                         SettingForm.lblCompanyID.Text = TrevN.Name.Split("#")(0)
                         SettingForm.lblPortNo.Text = Drr(0).Item(3).ToString
@@ -847,7 +847,7 @@ ts:
                     Drr = ObjConMod.DtOnlineCompany.Select("UserID='" & TrevN.Parent.Name & "'")
                     If Drr.Length > 0 Then
 
-                        If MsgBox("Are you sure, you want to disable api key for " & TrevN.Text & ".", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                        If MsgBox("Are you sure, you want to disable api key for " & TrevN.Tag & ".", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
 
 
                             jsonString = "{""reqtype"":""disableapi"",""userid"":""" & GlobleEMail &
@@ -1092,7 +1092,7 @@ ts:
                                 frm.pnlLedgerPeriod.Visible = True
                                 frm.pnlLedgerPeriod.Visible = True
                                 frm.pnlLedgerPeriod.Tag = LtID
-                                frm.cmbLedgerName.Text = TrevN.Text
+                                frm.cmbLedgerName.Text = TrevN.Tag
                                 frm.BtSendStatement.Tag = LtID
                                 frm.BtLedgerDisplay.Visible = False
                                 frm.BtSendStatement.Visible = True
@@ -1108,7 +1108,7 @@ ts:
                                 busyForm.pnlLedgerPeriod.Visible = True
                                 busyForm.pnlLedgerPeriod.Visible = True
                                 busyForm.pnlLedgerPeriod.Tag = LtID
-                                busyForm.cmbLedgerName.Text = TrevN.Text
+                                busyForm.cmbLedgerName.Text = TrevN.Tag
                                 busyForm.BtSendStatement.Tag = LtID
                                 busyForm.BtLedgerDisplay.Visible = False
                                 busyForm.BtSendStatement.Visible = True

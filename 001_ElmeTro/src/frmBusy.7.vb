@@ -43,16 +43,17 @@ Partial Public Class FrmBusy
     Public Sub PhraseBuilder3() 'update Connection
         Try
             Dim blnStop As Boolean = False
-            ' blnStop is never set, so only an exception leaves this loop. Presence with the
-            ' current status is resent every 500 ms while online.
+            ' blnStop is set once the window is closed, so the loop ends with its window. Presence
+            ' with the current status is resent every 500 ms while online.
             While blnStop = False
                 If ObjConMod.IsOnline = "Y" Then
                     p.Status = cmbStatus.Text
                     xmpp.Send(p)
                 End If
                 Threading.Thread.Sleep(500)
+                blnStop = Me.IsDisposed
                 Try
-                    If xmpp.Authenticated = False Then
+                    If Not blnStop AndAlso xmpp.Authenticated = False Then
                         ' Internet reachability is tested before reconnecting. A failed connect
                         ' re-enables the Connect button instead of calling OpenConn.
                         Dim client As New TcpClient(ObjConMod.InternetHost, 80)

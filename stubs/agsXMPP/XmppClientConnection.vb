@@ -47,7 +47,8 @@ Namespace agsXMPP
         Public Property Status As String = ""
         Public Property Show As ShowType = ShowType.NONE
         Public Property Priority As Integer
-        ''' <summary>Ask for the roster after login and raise OnRosterItem for each item.</summary>
+        ''' <summary>Raise OnRosterItem for each item of the roster. The roster is asked for at login in any
+        ''' case: the server hands subscription approvals only to sessions that have asked for it.</summary>
         Public Property AutoRoster As Boolean = True
         ''' <summary>Send a whitespace ping every minute so idle connections stay open.</summary>
         Public Property KeepAlive As Boolean = True
@@ -164,11 +165,7 @@ Namespace agsXMPP
                 _presenceSent = False
                 Volatile.Write(_authenticated, True)
                 If KeepAlive Then _pingTimer = New Timer(Sub(o) WriteRaw(" "), Nothing, KeepAliveSeconds * 1000, KeepAliveSeconds * 1000)
-                If AutoRoster Then
-                    WriteRaw("<iq type=""get"" id=""roster_1""><query xmlns=""" & NsRoster & """/></iq>")
-                Else
-                    SendInitialPresence()
-                End If
+                WriteRaw("<iq type=""get"" id=""roster_1""><query xmlns=""" & NsRoster & """/></iq>")
 
                 Do
                     Dim el = NextElement(r)
@@ -313,6 +310,7 @@ Namespace agsXMPP
         End Function
 
         Private Sub RaiseRosterItems(ByVal query As Element)
+            If Not AutoRoster Then Return
             For Each item In query.ChildElements
                 Dim ri = TryCast(item, RosterItem)
                 If ri Is Nothing Then Continue For
