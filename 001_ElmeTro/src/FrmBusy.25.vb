@@ -214,6 +214,8 @@ Partial Public Class FrmBusy
             Dim CoName As String
             Dim DetailBusy As String = ""
             CoName = cmbLedgerName.Text
+            ' A name handed on by the tree has no ledger code yet: it is looked up as Select does.
+            If cmbLedgerName.SelectedValue Is Nothing Then btSelectLedger_Click(btSelectLedger, EventArgs.Empty)
             DetailBusy = GetLedgerDetailBusy(txtIpAdd.Text, cmbLedgerName.SelectedValue.ToString, Format(CDate(txtFrmLedgerDate.Text.ToString), "yyyyMMdd"), Format(CDate(txtToLedgerDate.Text.ToString), "yyyyMMdd"), FIObj, "XML")
             ' Sending happens only when the detail is neither "FAILED" nor contains "LINEERROR".
             If Not DetailBusy = "FAILED" And Not DetailBusy.Contains("LINEERROR") Then

@@ -956,7 +956,7 @@ ts:
 
 
                             If FCollection.OfType(Of FrmODBC).Any Then
-                                If FCollection(objOK.Name).Tag = "ODBC" Then
+                                If FCollection(objOK.Name) IsNot Nothing AndAlso FCollection(objOK.Name).Tag = "ODBC" Then
 
                                     CType(FCollection(objOK.Name), FrmODBC).xmpp.Close()
                                     FCollection(objOK.Name).Close()
@@ -966,7 +966,7 @@ ts:
 
 
                             If FCollection.OfType(Of FrmURL).Any Then
-                                If FCollection(objOK.Name).Tag = "URL" Then
+                                If FCollection(objOK.Name) IsNot Nothing AndAlso FCollection(objOK.Name).Tag = "URL" Then
 
                                     CType(FCollection(objOK.Name), FrmURL).xmpp.Close()
 

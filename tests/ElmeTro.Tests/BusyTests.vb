@@ -169,8 +169,8 @@ Public Class BusyTests
         Loop
     End Sub
 
-    ''' <summary>Sends sale S-1 online to bsytest2 (Sharma Traders); work gets the partner's window and its selected inbox row.</summary>
-    Private Sub SendToPartner(work As Action(Of ElmeTro.FrmBusy, ListViewItem))
+    ''' <summary>Both windows online, partners of each other; work gets the partner's window (bsytest2, Sharma Traders).</summary>
+    Private Sub Online(work As Action(Of ElmeTro.FrmBusy))
         ElmeTro.ObjConMod.InternetHost = "127.0.0.1"
         ' The internet check opens port 80 on that host: listen there unless something already does.
         Dim web As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 80)
@@ -192,6 +192,16 @@ Public Class BusyTests
             WaitFor(Function() Frm.lblConnectionState.Text.EndsWith(": Connected") And partner.lblConnectionState.Text.EndsWith(": Connected"))
             Assert.True(Frm.xmpp.Authenticated And partner.xmpp.Authenticated)
             Threading.Thread.Sleep(300)
+            work(partner)
+        Finally
+            Frm.xmpp.Close() : partner.xmpp.Close()
+            partner.Dispose() : main.Dispose() : web.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>Sends sale S-1 online to bsytest2 (Sharma Traders); work gets the partner's window and its selected inbox row.</summary>
+    Private Sub SendToPartner(work As Action(Of ElmeTro.FrmBusy, ListViewItem))
+        Online(Sub(partner)
             Assert.True(CallForm("LoadInvoice", "", "", ""))
             Application.DoEvents()
             Dim sent As ListViewItem = Frm.LvSalesOutBox.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Sharma Traders")
@@ -209,10 +219,32 @@ Public Class BusyTests
             partner.TabControl1.SelectedTab = CType(partner.LvVoucherInbox.Parent, TabPage)
             row.Selected = True
             work(partner, row)
-        Finally
-            Frm.xmpp.Close() : partner.xmpp.Close()
-            partner.Dispose() : main.Dispose() : web.Stop()
-        End Try
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StatementAskedFromTheTreeReachesThePartnerForThePeriod()
+        Online(Sub(partner)
+            ' The partner's node shows its presence; its Tag keeps the plain name. The menu opens the panel only
+            ' while some Tally window is open.
+            Dim window As ElmeTro.MainMDIForm = Global.ElmeTro.My.MyProject.Forms.MainMDIForm ' its tree is the shared one from here on
+            Dim node As TreeNode = ElmeTro.MainMDIForm.TvCompany.Nodes.Add("bsytest1", "Demo Traders").Nodes.Add("bsytest1#bsytest2", "Sharma Traders" & Environment.NewLine & " (Online)")
+            node.Tag = "Sharma Traders"
+            ElmeTro.MainMDIForm.TvCompany.SelectedNode = node
+            If ElmeTro.ObjConMod.DtOnlineCompany.Columns.Count = 0 Then ElmeTro.ObjConMod.DtOnlineCompany.Columns.Add("UserID")
+            ElmeTro.ObjConMod.DtOnlineCompany.Rows.Add("bsytest1")
+            Frm.Name = "bsytest1" : Frm.Tag = "Busy"
+            Using tally As New ElmeTro.FrmTally()
+                tally.Show()
+                GetType(ElmeTro.MainMDIForm).GetMethod("StatementRequestToolStripMenuItem1_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(window, {Nothing, EventArgs.Empty})
+            End Using
+            Assert.Equal("Sharma Traders", Frm.cmbLedgerName.Text)
+            ' India's short date, as the program reads it (LANG=en_IN.UTF-8).
+            Frm.txtFrmLedgerDate.Text = "01-04-2026" : Frm.txtToLedgerDate.Text = "15-12-2026"
+            Assert.Equal("Sent Successfully", MessageOf(Sub() CallForm("Button20_Click", Frm.BtSendStatement, EventArgs.Empty)))
+            WaitFor(Function() partner.LvNotification.Items.Count > 0)
+            Assert.Contains(partner.LvNotification.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)(), Function(s) s.Text = "20260401->20261215")
+        End Sub)
     End Sub
 
     <Fact>

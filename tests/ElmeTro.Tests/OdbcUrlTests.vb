@@ -53,7 +53,7 @@ Public Class OdbcUrlFixture
     End Sub
 
     ''' <summary>Fills the window as ObjConMod.PhraseBuilder_Thread_xmpp does (user, password, company, DSN or URL) and shows it.</summary>
-    Private Shared Sub Open(ByVal f As Form, ByVal c As Control(), ByVal id As String, ByVal kind As String, ByVal dsn As String, ByVal uid As String, ByVal pwd As String)
+    Friend Shared Sub Open(ByVal f As Form, ByVal c As Control(), ByVal id As String, ByVal kind As String, ByVal dsn As String, ByVal uid As String, ByVal pwd As String)
         Dim psi As New ProcessStartInfo("prosodyctl", "--config " & OdbcUrlTests.RepoFile("stubs/prosody/prosody.cfg.lua") & " register " & id & " localhost pw" & id)
         psi.UseShellExecute = False
         Process.Start(psi).WaitForExit()
@@ -84,11 +84,12 @@ Public Class OdbcUrlFixture
 End Class
 
 Public Class OdbcUrlTests
-    Implements IClassFixture(Of OdbcUrlFixture)
-    Private ReadOnly fx As OdbcUrlFixture
+    Implements IClassFixture(Of OdbcUrlFixture), IClassFixture(Of ApiFixture)
+    Private ReadOnly fx As OdbcUrlFixture, api As ApiFixture
 
-    Public Sub New(ByVal fixture As OdbcUrlFixture)
+    Public Sub New(ByVal fixture As OdbcUrlFixture, ByVal api As ApiFixture)
         fx = fixture
+        Me.api = api
     End Sub
 
     Public Shared Function FreePort() As Integer
@@ -152,12 +153,67 @@ Public Class OdbcUrlTests
     End Sub
 
     <Fact>
-    Public Sub LocalApiSqlReachesTheOdbcPartnerAndIsAcknowledged()
-        Dim item As String = fx.Tag & "api"
-        Assert.Equal("<RESPONSE>Success</RESPONSE>", Request("ODBC", fx.Url.Name, fx.Odbc.Name, "insert into orders (party,item,qty) values ('Url Shop','" & item & "',7)"))
-        WaitFor(Function() Orders(item) = 1 AndAlso fx.Odbc.LvVoucherInbox.Items.Count > 0)
-        WaitFor(Function() fx.Url.LvVoucherOutbox.Items.Cast(Of ListViewItem).Any(Function(i) i.BackColor = Drawing.Color.LightGreen)) ' DELVACK
+    Public Sub LocalApiSqlReachesTheOdbcPartnerAndEachIsAcknowledged()
+        Dim green As Func(Of Integer) = Function() fx.Url.LvVoucherOutbox.Items.Cast(Of ListViewItem).Count(Function(i) i.BackColor = Drawing.Color.LightGreen)
+        Dim before As Integer = green()
+        For Each item As String In {fx.Tag & "api", fx.Tag & "api2"}
+            Assert.Equal("<RESPONSE>Success</RESPONSE>", Request("ODBC", fx.Url.Name, fx.Odbc.Name, "insert into orders (party,item,qty) values ('Url Shop','" & item & "',7)"))
+            WaitFor(Function() Orders(item) = 1 AndAlso fx.Odbc.LvVoucherInbox.Items.Count > 0)
+        Next
+        WaitFor(Function() green() = before + 2) ' a DELVACK for each, though acknowledgements carry no message Id
     End Sub
+
+    ''' <summary>
+    ''' Two new ODBC companies of one user of the web API, their windows logged in to prosody as new accounts: the
+    ''' first invites the second, whose user says Yes once in its notifications.
+    ''' </summary>
+    <Fact>
+    Public Sub InvitationAnsweredYesOnceMakesEachThePartnerOfTheOther()
+        Dim email As String = fx.Tag & "@example.com"
+        ShellTests.Ask("{""reqtype"":""reqotp"",""email"":""" & email & """}")
+        ShellTests.Ask("{""reqtype"":""validotp"",""email"":""" & email & """,""otpcode"":""" & Mail(email, "OTP") & """}")
+        ShellTests.Ask("{""reqtype"":""setpasswd"",""email"":""" & email & """,""passwd"":""pass123"",""hdsno"":""1""}")
+        ObjConMod.GlobleEMail = email : ObjConMod.GloblePass = "pass123"
+        Dim ids As String() = Mail(email, "ElmeTro IDs").Split(" "c)
+        Dim inviter As New FrmODBC, invited As New FrmODBC
+        For Each w As FrmODBC In {inviter, invited}
+            Dim id As String = ids(If(w Is inviter, 0, 1))
+            ShellTests.Ask(ShellTests.Login("register").TrimEnd("}"c) & ",""compname"":""Co " & id & """,""software"":""ODBC"",""dsn"":""ElmeTroODBC"",""actvcode"":""" & id & """}")
+            OdbcUrlFixture.Open(w, {w.txtUserID, w.txtPwd, w.CmbCompany, w.lblDsnName, w.lblUid, w.lblPwd}, id, "ODBC", "ElmeTroODBC", "elmetro", "elmetro")
+        Next
+        Try
+            WaitFor(Function() inviter.xmpp.Authenticated AndAlso invited.xmpp.Authenticated, 30)
+            Assert.True(inviter.AddContact(ids(1)))
+            Dim request As Func(Of FrmODBC, ListViewItem) = Function(w) w.LvNotification.Items.Cast(Of ListViewItem).FirstOrDefault(Function(i) i.SubItems(3).Text = "Add ElmeTro Partner Request")
+            WaitFor(Function() request(invited) IsNot Nothing)
+            request(invited).Selected = True
+            Call_(invited, "LvNotification_MouseDoubleClick", Nothing, Nothing)
+            Using New ShellTests.Answerer()
+                Call_(invited, "Button9_Click", Nothing, EventArgs.Empty)
+            End Using
+            ' The inviter hears the Yes ("subscribed") and adds the partner at the web API; the partner's own request
+            ' that follows is then taken without asking its user.
+            WaitFor(Function() Partners().Contains(ids(0) & " " & ids(1)))
+            Assert.Contains(ids(1) & " " & ids(0), Partners())
+            Thread.Sleep(1000) : Application.DoEvents()
+            Assert.Null(request(inviter))
+        Finally
+            inviter.Close() : invited.Close()
+            ' The request's alert (frmProcess, on a thread of its own) closes itself after about 10 seconds.
+            WaitFor(Function() Not Application.OpenForms.OfType(Of frmProcess)().Any(), 20)
+        End Try
+    End Sub
+
+    Private Function Mail(ByVal address As String, ByVal subject As String) As String
+        Return Text.RegularExpressions.Regex.Match(api.MailLog(), Text.RegularExpressions.Regex.Escape(address & " | " & subject & " | ") & "(.*)").Groups(1).Value.Trim()
+    End Function
+
+    ''' <summary>"company partner" for each partner link of the user's companies at the web API.</summary>
+    Private Shared Function Partners() As List(Of String)
+        Dim ds As New DataSet
+        ds.ReadXml(New StringReader(ObjConMod.DecryptWithKey(ObjConMod.GetWebData(ObjConMod.EncryptWithKey(ShellTests.Login("friendlistnew"), ObjConMod.encKey), ObjConMod.ApiUrl), ObjConMod.encKey)))
+        Return ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CompanyID")) & " " & CStr(r("LedgerID"))).ToList()
+    End Function
 
     <Fact>
     Public Sub LocalApiUrlMessageIsPostedAndTheAnswerShown()

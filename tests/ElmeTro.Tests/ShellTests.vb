@@ -259,11 +259,11 @@ Public Class ShellTests
         End Using
     End Sub
 
-    Private Shared Function Login(ByVal reqtype As String) As String
+    Friend Shared Function Login(ByVal reqtype As String) As String
         Return "{""reqtype"":""" & reqtype & """,""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """}"
     End Function
 
-    Private Shared Function Ask(ByVal json As String) As JObject
+    Friend Shared Function Ask(ByVal json As String) As JObject
         Return JObject.Parse(ObjConMod.DecryptWithKey(ObjConMod.GetWebData(ObjConMod.EncryptWithKey(json, ObjConMod.encKey), ObjConMod.ApiUrl), ObjConMod.encKey))
     End Function
 
@@ -288,7 +288,7 @@ Public Class ShellTests
     End Sub
 
     ''' <summary>Answers every message box with its Yes or OK button while in use, keeping the texts.</summary>
-    Private Class Answerer
+    Friend Class Answerer
         Implements IDisposable
         Public ReadOnly Said As New List(Of String)
         Private WithEvents clock As New Timer With {.Interval = 50}
