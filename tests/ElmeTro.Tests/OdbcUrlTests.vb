@@ -84,12 +84,11 @@ Public Class OdbcUrlFixture
 End Class
 
 Public Class OdbcUrlTests
-    Implements IClassFixture(Of OdbcUrlFixture), IClassFixture(Of ApiFixture)
-    Private ReadOnly fx As OdbcUrlFixture, api As ApiFixture
+    Implements IClassFixture(Of OdbcUrlFixture)
+    Private ReadOnly fx As OdbcUrlFixture
 
-    Public Sub New(ByVal fixture As OdbcUrlFixture, ByVal api As ApiFixture)
+    Public Sub New(ByVal fixture As OdbcUrlFixture)
         fx = fixture
-        Me.api = api
     End Sub
 
     Public Shared Function FreePort() As Integer
@@ -117,7 +116,7 @@ Public Class OdbcUrlTests
         Assert.True(condition())
     End Sub
 
-    Private Shared Function Call_(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
+    Friend Shared Function Call_(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
     End Function
 
@@ -163,58 +162,6 @@ Public Class OdbcUrlTests
         WaitFor(Function() green() = before + 2) ' a DELVACK for each, though acknowledgements carry no message Id
     End Sub
 
-    ''' <summary>
-    ''' Two new ODBC companies of one user of the web API, their windows logged in to prosody as new accounts: the
-    ''' first invites the second, whose user says Yes once in its notifications.
-    ''' </summary>
-    <Fact>
-    Public Sub InvitationAnsweredYesOnceMakesEachThePartnerOfTheOther()
-        Dim email As String = fx.Tag & "@example.com"
-        ShellTests.Ask("{""reqtype"":""reqotp"",""email"":""" & email & """}")
-        ShellTests.Ask("{""reqtype"":""validotp"",""email"":""" & email & """,""otpcode"":""" & Mail(email, "OTP") & """}")
-        ShellTests.Ask("{""reqtype"":""setpasswd"",""email"":""" & email & """,""passwd"":""pass123"",""hdsno"":""1""}")
-        ObjConMod.GlobleEMail = email : ObjConMod.GloblePass = "pass123"
-        Dim ids As String() = Mail(email, "ElmeTro IDs").Split(" "c)
-        Dim inviter As New FrmODBC, invited As New FrmODBC
-        For Each w As FrmODBC In {inviter, invited}
-            Dim id As String = ids(If(w Is inviter, 0, 1))
-            ShellTests.Ask(ShellTests.Login("register").TrimEnd("}"c) & ",""compname"":""Co " & id & """,""software"":""ODBC"",""dsn"":""ElmeTroODBC"",""actvcode"":""" & id & """}")
-            OdbcUrlFixture.Open(w, {w.txtUserID, w.txtPwd, w.CmbCompany, w.lblDsnName, w.lblUid, w.lblPwd}, id, "ODBC", "ElmeTroODBC", "elmetro", "elmetro")
-        Next
-        Try
-            WaitFor(Function() inviter.xmpp.Authenticated AndAlso invited.xmpp.Authenticated, 30)
-            Assert.True(inviter.AddContact(ids(1)))
-            Dim request As Func(Of FrmODBC, ListViewItem) = Function(w) w.LvNotification.Items.Cast(Of ListViewItem).FirstOrDefault(Function(i) i.SubItems(3).Text = "Add ElmeTro Partner Request")
-            WaitFor(Function() request(invited) IsNot Nothing)
-            request(invited).Selected = True
-            Call_(invited, "LvNotification_MouseDoubleClick", Nothing, Nothing)
-            Using New ShellTests.Answerer()
-                Call_(invited, "Button9_Click", Nothing, EventArgs.Empty)
-            End Using
-            ' The inviter hears the Yes ("subscribed") and adds the partner at the web API; the partner's own request
-            ' that follows is then taken without asking its user.
-            WaitFor(Function() Partners().Contains(ids(0) & " " & ids(1)))
-            Assert.Contains(ids(1) & " " & ids(0), Partners())
-            Thread.Sleep(1000) : Application.DoEvents()
-            Assert.Null(request(inviter))
-        Finally
-            inviter.Close() : invited.Close()
-            ' The request's alert (frmProcess, on a thread of its own) closes itself after about 10 seconds.
-            WaitFor(Function() Not Application.OpenForms.OfType(Of frmProcess)().Any(), 20)
-        End Try
-    End Sub
-
-    Private Function Mail(ByVal address As String, ByVal subject As String) As String
-        Return Text.RegularExpressions.Regex.Match(api.MailLog(), Text.RegularExpressions.Regex.Escape(address & " | " & subject & " | ") & "(.*)").Groups(1).Value.Trim()
-    End Function
-
-    ''' <summary>"company partner" for each partner link of the user's companies at the web API.</summary>
-    Private Shared Function Partners() As List(Of String)
-        Dim ds As New DataSet
-        ds.ReadXml(New StringReader(ObjConMod.DecryptWithKey(ObjConMod.GetWebData(ObjConMod.EncryptWithKey(ShellTests.Login("friendlistnew"), ObjConMod.encKey), ObjConMod.ApiUrl), ObjConMod.encKey)))
-        Return ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CompanyID")) & " " & CStr(r("LedgerID"))).ToList()
-    End Function
-
     <Fact>
     Public Sub LocalApiUrlMessageIsPostedAndTheAnswerShown()
         Assert.Equal("<RESPONSE>Success</RESPONSE>", Request("URL", fx.Odbc.Name, fx.Url.Name, "item=nuts&qty=5"))
@@ -246,4 +193,71 @@ Public Class OdbcUrlTests
         ObjConMod.CheckData("", "Inbox", "FromAccID='" & fx.Url.Name & "'", parts)
         Assert.Equal(0, parts) ' the parts were joined and removed
     End Sub
+End Class
+
+''' <summary>Partners made by an invitation, beside the company windows of OdbcUrlFixture, against the web API stand-in.</summary>
+Public Class InvitationTests
+    Implements IClassFixture(Of OdbcUrlFixture), IClassFixture(Of ApiFixture)
+    Private ReadOnly fx As OdbcUrlFixture, api As ApiFixture
+
+    Public Sub New(ByVal fixture As OdbcUrlFixture, ByVal api As ApiFixture)
+        fx = fixture
+        Me.api = api
+    End Sub
+
+    ''' <summary>
+    ''' Two new companies of one user of the web API, a Tally one (its window asks for no roster items) and an ODBC
+    ''' one, their windows logged in to prosody as new accounts: the first invites the second, whose user says Yes once
+    ''' in its notifications.
+    ''' </summary>
+    <Fact>
+    Public Sub InvitationAnsweredYesOnceMakesEachThePartnerOfTheOther()
+        Dim email As String = fx.Tag & "@example.com"
+        ShellTests.Ask("{""reqtype"":""reqotp"",""email"":""" & email & """}")
+        ShellTests.Ask("{""reqtype"":""validotp"",""email"":""" & email & """,""otpcode"":""" & Mail(email, "OTP") & """}")
+        ShellTests.Ask("{""reqtype"":""setpasswd"",""email"":""" & email & """,""passwd"":""pass123"",""hdsno"":""1""}")
+        ObjConMod.GlobleEMail = email : ObjConMod.GloblePass = "pass123"
+        Dim ids As String() = Mail(email, "ElmeTro IDs").Split(" "c)
+        ShellTests.Ask(ShellTests.Login("register").TrimEnd("}"c) & ",""compname"":""Co " & ids(0) & """,""software"":""Tally Solutions"",""softpath"":""127.0.0.1:9"",""actvcode"":""" & ids(0) & """}")
+        ShellTests.Ask(ShellTests.Login("register").TrimEnd("}"c) & ",""compname"":""Co " & ids(1) & """,""software"":""ODBC"",""dsn"":""ElmeTroODBC"",""actvcode"":""" & ids(1) & """}")
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey(MainModule._RegPath).Close() ' Main makes it before any company window
+        Dim inviter As New FrmTally, invited As New FrmODBC
+        Dim alert As Date
+        Try
+            OdbcUrlFixture.Open(inviter, {inviter.txtUserID, inviter.txtPwd, inviter.CmbCompany, inviter.txtIpAdd, inviter.txtPort, inviter.txtPort}, ids(0), "Tally", "127.0.0.1", "9", "9")
+            OdbcUrlFixture.Open(invited, {invited.txtUserID, invited.txtPwd, invited.CmbCompany, invited.lblDsnName, invited.lblUid, invited.lblPwd}, ids(1), "ODBC", "ElmeTroODBC", "elmetro", "elmetro")
+            OdbcUrlTests.WaitFor(Function() inviter.xmpp.Authenticated AndAlso invited.xmpp.Authenticated, 30)
+            Assert.True(inviter.AddContact(ids(1)))
+            Dim request As Func(Of ListView, ListViewItem) = Function(l) l.Items.Cast(Of ListViewItem).FirstOrDefault(Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Any(Function(s) s.Text = "Add ElmeTro Partner Request"))
+            OdbcUrlTests.WaitFor(Function() request(invited.LvNotification) IsNot Nothing)
+            alert = Now
+            request(invited.LvNotification).Selected = True
+            OdbcUrlTests.Call_(invited, "LvNotification_MouseDoubleClick", Nothing, Nothing)
+            Using New ShellTests.Answerer()
+                OdbcUrlTests.Call_(invited, "Button9_Click", Nothing, EventArgs.Empty)
+            End Using
+            ' The inviter hears the Yes ("subscribed") and adds the partner at the web API; the partner's own request
+            ' that follows is then taken without asking its user.
+            OdbcUrlTests.WaitFor(Function() Partners().Contains(ids(0) & " " & ids(1)))
+            Assert.Contains(ids(1) & " " & ids(0), Partners())
+            Thread.Sleep(1000) : Application.DoEvents()
+            Assert.Null(request(inviter.LvNotification))
+        Finally
+            inviter.Close() : invited.Close()
+            ' The request's alert (frmProcess, on a thread of its own, started just before) closes itself after 10 seconds
+            ' of its own; a test host that ends while it is still open hangs.
+            OdbcUrlTests.WaitFor(Function() Now > alert.AddSeconds(20), 25)
+        End Try
+    End Sub
+
+    Private Function Mail(ByVal address As String, ByVal subject As String) As String
+        Return Text.RegularExpressions.Regex.Match(api.MailLog(), Text.RegularExpressions.Regex.Escape(address & " | " & subject & " | ") & "(.*)").Groups(1).Value.Trim()
+    End Function
+
+    ''' <summary>"company partner" for each partner link of the user's companies at the web API.</summary>
+    Private Shared Function Partners() As List(Of String)
+        Dim ds As New DataSet
+        ds.ReadXml(New StringReader(ObjConMod.DecryptWithKey(ObjConMod.GetWebData(ObjConMod.EncryptWithKey(ShellTests.Login("friendlistnew"), ObjConMod.encKey), ObjConMod.ApiUrl), ObjConMod.encKey)))
+        Return ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CompanyID")) & " " & CStr(r("LedgerID"))).ToList()
+    End Function
 End Class
