@@ -36,6 +36,12 @@ Public Class ApiFixture
         Return If(IO.File.Exists(file), IO.File.ReadAllText(file), "")
     End Function
 
+    ''' <summary>The text of the last mail of that subject to that address in the mail log.</summary>
+    Public Function LastMail(ByVal address As String, ByVal subject As String) As String
+        Dim found As Text.RegularExpressions.MatchCollection = Text.RegularExpressions.Regex.Matches(MailLog(), Text.RegularExpressions.Regex.Escape(address) & " \| " & Text.RegularExpressions.Regex.Escape(subject) & " \| (.*)")
+        Return found(found.Count - 1).Groups(1).Value.Trim()
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             server.Kill()

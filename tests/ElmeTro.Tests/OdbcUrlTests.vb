@@ -214,10 +214,10 @@ Public Class InvitationTests
     Public Sub InvitationAnsweredYesOnceMakesEachThePartnerOfTheOther()
         Dim email As String = fx.Tag & "@example.com"
         ShellTests.Ask("{""reqtype"":""reqotp"",""email"":""" & email & """}")
-        ShellTests.Ask("{""reqtype"":""validotp"",""email"":""" & email & """,""otpcode"":""" & Mail(email, "OTP") & """}")
+        ShellTests.Ask("{""reqtype"":""validotp"",""email"":""" & email & """,""otpcode"":""" & api.LastMail(email, "OTP") & """}")
         ShellTests.Ask("{""reqtype"":""setpasswd"",""email"":""" & email & """,""passwd"":""pass123"",""hdsno"":""1""}")
         ObjConMod.GlobleEMail = email : ObjConMod.GloblePass = "pass123"
-        Dim ids As String() = Mail(email, "ElmeTro IDs").Split(" "c)
+        Dim ids As String() = api.LastMail(email, "ElmeTro IDs").Split(" "c)
         ShellTests.Ask(ShellTests.Login("register").TrimEnd("}"c) & ",""compname"":""Co " & ids(0) & """,""software"":""Tally Solutions"",""softpath"":""127.0.0.1:9"",""actvcode"":""" & ids(0) & """}")
         ShellTests.Ask(ShellTests.Login("register").TrimEnd("}"c) & ",""compname"":""Co " & ids(1) & """,""software"":""ODBC"",""dsn"":""ElmeTroODBC"",""actvcode"":""" & ids(1) & """}")
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey(MainModule._RegPath).Close() ' Main makes it before any company window
@@ -249,10 +249,6 @@ Public Class InvitationTests
             OdbcUrlTests.WaitFor(Function() Now > alert.AddSeconds(20), 25)
         End Try
     End Sub
-
-    Private Function Mail(ByVal address As String, ByVal subject As String) As String
-        Return Text.RegularExpressions.Regex.Match(api.MailLog(), Text.RegularExpressions.Regex.Escape(address & " | " & subject & " | ") & "(.*)").Groups(1).Value.Trim()
-    End Function
 
     ''' <summary>"company partner" for each partner link of the user's companies at the web API.</summary>
     Private Shared Function Partners() As List(Of String)

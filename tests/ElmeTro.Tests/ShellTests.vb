@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Newtonsoft.Json.Linq
@@ -75,7 +74,7 @@ Public Class ShellTests
             form.TextBox1.Text = "signup" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
             Run(form, "BtnActivate_Click")
             Assert.True(form.PnlOTP.Visible)
-            Dim otp As String = LastMail(form.TextBox1.Text, "OTP")
+            Dim otp As String = api.LastMail(form.TextBox1.Text, "OTP")
             form.TxtOTP.Text = If(otp = "123456", "654321", "123456")
             Run(form, "BtnVerify_Click")
             Assert.Contains("Invalid Attempt", boxes.Said)
@@ -236,11 +235,11 @@ Public Class ShellTests
         If tally Is Nothing Then
             email = "shell" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
             Ask("{""reqtype"":""reqotp"",""email"":""" & email & """}")
-            Ask("{""reqtype"":""validotp"",""email"":""" & email & """,""otpcode"":""" & LastMail(email, "OTP") & """}")
+            Ask("{""reqtype"":""validotp"",""email"":""" & email & """,""otpcode"":""" & api.LastMail(email, "OTP") & """}")
             Ask("{""reqtype"":""setpasswd"",""email"":""" & email & """,""passwd"":""pass123"",""hdsno"":""1""}")
             ObjConMod.GlobleEMail = email
             ObjConMod.GloblePass = password
-            Dim ids As String() = LastMail(email, "ElmeTro IDs").Split(" "c)
+            Dim ids As String() = api.LastMail(email, "ElmeTro IDs").Split(" "c)
             tally = ids(0)
             odbc = ids(1)
             Ask(Login("register").TrimEnd("}"c) & ",""compname"":""Shell Tally"",""software"":""Tally Solutions"",""softpath"":""127.0.0.1:9000"",""actvcode"":""" & tally & """}")
@@ -265,12 +264,6 @@ Public Class ShellTests
 
     Friend Shared Function Ask(ByVal json As String) As JObject
         Return JObject.Parse(ObjConMod.DecryptWithKey(ObjConMod.GetWebData(ObjConMod.EncryptWithKey(json, ObjConMod.encKey), ObjConMod.ApiUrl), ObjConMod.encKey))
-    End Function
-
-    ''' <summary>The text of the last mail of that subject to that address in the stand-in's mail log.</summary>
-    Private Function LastMail(ByVal address As String, ByVal subject As String) As String
-        Dim found As MatchCollection = Regex.Matches(api.MailLog(), Regex.Escape(address) & " \| " & Regex.Escape(subject) & " \| (.*)")
-        Return found(found.Count - 1).Groups(1).Value.Trim()
     End Function
 
     Private Shared Function Roster(ByVal ledger As String) As DataRow
