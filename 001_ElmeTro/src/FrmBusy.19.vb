@@ -223,7 +223,7 @@ Partial Public Class FrmBusy
     End Sub
 
     Private Sub txtAccID_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtAccID.LostFocus
-        If txtAccID.Text.Trim = "" Then txtAccID.Text = "Enter ElmeTroID or MobileNo" : txtAccID.ForeColor = Color.LightGray
+        If txtAccID.Text.Trim = "" Then txtAccID.Text = "ElmeTroID or MobileNo" : txtAccID.ForeColor = Color.LightGray
     End Sub
 
     Private Sub NotificationClick()

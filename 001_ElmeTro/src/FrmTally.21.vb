@@ -342,7 +342,7 @@ Partial Public Class FrmTally
     Private Sub txtAccID_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtAccID.LostFocus
         ' The placeholder is restored only when the box is left blank.
         If txtAccID.Text.Trim = "" Then
-            txtAccID.Text = "Enter ElmeTroID or MobileNo"
+            txtAccID.Text = "ElmeTroID or MobileNo"
             txtAccID.ForeColor = Color.LightGray
         End If
     End Sub

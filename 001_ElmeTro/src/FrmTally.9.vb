@@ -152,7 +152,8 @@ Partial Public Class FrmTally
     End Sub
 
     ''' <summary>
-    ''' Pumps the message queue every 50 ms while waiting; the remaining time is measured before the
+    ''' Pumps the message queue every 50 ms while waiting, on the window's own thread only (under Mono a worker's
+    ''' DoEvents can take the UI thread's X events); the remaining time is measured before the
     ''' sleep, so the wait can overrun by up to 50 ms.
     ''' </summary>
     Private Sub Delay(ByVal DelayInSeconds As Integer)
@@ -161,7 +162,7 @@ Partial Public Class FrmTally
         dblWaitTil = Date.Now.AddSeconds(DelayInSeconds)
         Do
             Remaining = dblWaitTil.Subtract(Date.Now)
-            System.Windows.Forms.Application.DoEvents()
+            If Not InvokeRequired Then System.Windows.Forms.Application.DoEvents()
             System.Threading.Thread.Sleep(50)
         Loop While Remaining.TotalSeconds > 0
     End Sub

@@ -126,7 +126,8 @@ Partial Public Class FrmBusy
     End Sub
 
     ''' <summary>
-    ''' Messages are pumped every 50 ms while waiting. The remaining time is checked after each
+    ''' Messages are pumped every 50 ms while waiting, on the window's own thread only (under Mono a worker's
+    ''' DoEvents can take the UI thread's X events). The remaining time is checked after each
     ''' sleep, so it ends within about 50 ms past the target.
     ''' </summary>
     Private Sub Delay(ByVal DelayInSeconds As Integer)
@@ -134,7 +135,7 @@ Partial Public Class FrmBusy
         Dim ts As TimeSpan
         Do
             ts = DelayTo.Subtract(DateTime.Now)
-            System.Windows.Forms.Application.DoEvents()
+            If Not InvokeRequired Then System.Windows.Forms.Application.DoEvents()
             Threading.Thread.Sleep(50)
         Loop While ts.TotalSeconds > 0
     End Sub

@@ -100,6 +100,14 @@ Public Class TallyJobsTests
     End Sub
 
     <Fact>
+    Public Sub InviteWithTheBoxEmptiedAndLeftAsksTheWebApiNothing()
+        frm.txtAccID.Text = ""
+        Run(frm, "txtAccID_LostFocus", frm.txtAccID, EventArgs.Empty)
+        Run(frm, "btVerify_Click", frm.btVerify, EventArgs.Empty)
+        Assert.Empty(said)
+        Assert.NotEqual("Retry", frm.btVerify.Text)
+    End Sub
+    <Fact>
     Public Sub ProofImageIsSavedToTheChosenFile()
         fileName = Path.Combine(api.Folder, "proof.png")
         frm.picProof.Image = New Drawing.Bitmap(12, 8)
