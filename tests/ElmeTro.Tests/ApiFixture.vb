@@ -42,6 +42,19 @@ Public Class ApiFixture
         Return found(found.Count - 1).Groups(1).Value.Trim()
     End Function
 
+    ''' <summary>Puts the partner in the company's roster (ObjConMod.dtRoaster) once, with the columns the windows read.</summary>
+    Friend Shared Sub AddPartner(ByVal company As String, ByVal partner As String, ByVal name As String)
+        Dim roster As DataTable = ElmeTro.ObjConMod.dtRoaster
+        For Each col As String In {"LedgerID", "CompanyID", "LedgerName", "Software", "IsApi", "MobileNo", "RegID"}
+            If Not roster.Columns.Contains(col) Then roster.Columns.Add(col)
+        Next
+        If roster.Select("CompanyID='" & company & "' and LedgerID='" & partner & "'").Length = 0 Then
+            Dim row As DataRow = roster.NewRow()
+            row("LedgerID") = partner : row("CompanyID") = company : row("LedgerName") = name
+            roster.Rows.Add(row)
+        End If
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             server.Kill()

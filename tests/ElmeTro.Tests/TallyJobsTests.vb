@@ -24,15 +24,7 @@ Public Class TallyJobsTests
         ElmeTro.ObjConMod.GlobleEMail = "demo@example.com" : ElmeTro.ObjConMod.GloblePass = "demo123"
         ElmeTro.MainModule.OpenLocalDatabase()
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey(ElmeTro.MainModule._RegPath).Close()
-        Dim roster As DataTable = ElmeTro.ObjConMod.dtRoaster
-        For Each col As String In {"LedgerID", "CompanyID", "LedgerName", "Software", "IsApi", "MobileNo", "RegID"}
-            If Not roster.Columns.Contains(col) Then roster.Columns.Add(col)
-        Next
-        If roster.Select("CompanyID='" & Co & "' and LedgerID='" & Partner & "'").Length = 0 Then
-            Dim row As DataRow = roster.NewRow()
-            row("LedgerID") = Partner : row("CompanyID") = Co : row("LedgerName") = "Partner Stores"
-            roster.Rows.Add(row)
-        End If
+        ApiFixture.AddPartner(Co, Partner, "Partner Stores")
         frm = New ElmeTro.FrmTally()
         frm.txtUserID.Text = Co : frm.txtIpAdd.Text = "127.0.0.1" : frm.txtPort.Text = "9" : frm.CmbCompany.Text = "Demo Traders"
         answer.Start()

@@ -19,15 +19,7 @@ Public Class TallyTests
         ElmeTro.ObjConMod.ApiUrl = api.Url
         ElmeTro.MainModule.OpenLocalDatabase()
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey(ElmeTro.MainModule._RegPath).Close()
-        Dim roster As DataTable = ElmeTro.ObjConMod.dtRoaster
-        For Each col As String In {"LedgerID", "CompanyID", "LedgerName", "Software", "IsApi", "MobileNo", "RegID"}
-            If Not roster.Columns.Contains(col) Then roster.Columns.Add(col)
-        Next
-        If roster.Select("CompanyID='" & Me1 & "'").Length = 0 Then
-            Dim row As DataRow = roster.NewRow()
-            row("LedgerID") = Partner : row("CompanyID") = Me1 : row("LedgerName") = "Test Partner"
-            roster.Rows.Add(row)
-        End If
+        ApiFixture.AddPartner(Me1, Partner, "Test Partner")
         File.Delete(Path.Combine(ElmeTro.ObjConMod.LocalFolder, ElmeTro.ObjConMod.FileNameEncode(Me1) & "VoucherInbox.txt"))
         frm = New ElmeTro.FrmTally()
         frm.txtUserID.Text = Me1 : frm.txtIpAdd.Text = "127.0.0.1" : frm.txtPort.Text = "9" : frm.CmbCompany.Text = "Test Co"
