@@ -71,8 +71,8 @@ namespace RTSlinkDLL
                     return -1;
                 }
                 strXMLRequest = strXMLPart0;
-                // Table and filter are inserted without XML escaping, so a quote or angle bracket
-                // in either changes the request structure.
+                // The table and a voucher filter are inserted without XML escaping, so a quote or
+                // angle bracket in either changes the request structure.
                 strXMLRequest = strXMLRequest + lpcszTable;
                 // Voucher deletes put the filter inside the element's opening tag as raw attribute
                 // text, with no NAME attribute and no NAME element; other tables wrap it in
@@ -86,7 +86,7 @@ namespace RTSlinkDLL
                 {
                     strXMLRequest = strXMLRequest + " NAME='";
                 }
-                strXMLRequest = strXMLRequest + lpcszFilter;
+                strXMLRequest = strXMLRequest + (lpcszTable.StartsWith("VOUCHER") ? lpcszFilter : System.Security.SecurityElement.Escape(lpcszFilter));
                 if (lpcszTable.StartsWith("VOUCHER"))
                 {
                     strXMLRequest = strXMLRequest + " ";
@@ -110,7 +110,7 @@ namespace RTSlinkDLL
                     }
                 if (!lpcszTable.StartsWith("VOUCHER"))
                 {
-                    strXMLRequest = strXMLRequest + lpcszFilter;
+                    strXMLRequest = strXMLRequest + System.Security.SecurityElement.Escape(lpcszFilter);
                 }
                 if (lpcszTable.StartsWith("VOUCHER"))
                 {
