@@ -112,8 +112,8 @@ Partial Public Class FrmBusy
                                     ' instead of run directly. It receives the 1-based row number
                                     ' and -1.
                                     If LvVoucherDetailSales.InvokeRequired Then
-                                        Dim Lksdksl As New ListViewSalesOutboxCount_Delegate(AddressOf ListViewSalesOutboxCount)
-                                        .BeginInvoke(Lksdksl, I + 1, -1)
+                                        Dim d As New ListViewSalesOutboxCount_Delegate(AddressOf ListViewSalesOutboxCount)
+                                        .BeginInvoke(d, I + 1, -1)
                                     Else
                                         ListViewSalesOutboxCount(I + 1, -1)
                                     End If
@@ -126,8 +126,8 @@ Partial Public Class FrmBusy
                                     Else
                                         DaySumm(I).BackColor = Color.OrangeRed
                                         If LvVoucherDetailSales.InvokeRequired Then
-                                            Dim Lksdksl As New ListViewSalesOutboxCount_Delegate(AddressOf ListViewSalesOutboxCount)
-                                            .BeginInvoke(Lksdksl, I + 1, -1)
+                                            Dim d As New ListViewSalesOutboxCount_Delegate(AddressOf ListViewSalesOutboxCount)
+                                            .BeginInvoke(d, I + 1, -1)
                                         Else
                                             ListViewSalesOutboxCount(I + 1, -1)
                                         End If
@@ -140,8 +140,8 @@ Partial Public Class FrmBusy
                             End If
                         Else
                             If LvVoucherDetailSales.InvokeRequired Then
-                                Dim Lksdksl As New ListViewSalesOutboxCount_Delegate(AddressOf ListViewSalesOutboxCount)
-                                .BeginInvoke(Lksdksl, I + 1, -1)
+                                Dim d As New ListViewSalesOutboxCount_Delegate(AddressOf ListViewSalesOutboxCount)
+                                .BeginInvoke(d, I + 1, -1)
                             Else
                                 ListViewSalesOutboxCount(I + 1, -1)
                             End If

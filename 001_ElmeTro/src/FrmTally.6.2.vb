@@ -73,14 +73,14 @@ Partial Public Class FrmTally
                             vamount = vamount + (Val(aa(vkk).Trim))
                         Next
 
-                        Dim fgh1 As String = solve.SelectToken("vdate").ToString.Replace("""", "")
-                        fgh1 = fgh1.Substring(6, 2) & "-" & MonthName(Val(fgh1.Substring(4, 2))) & "-" & fgh1.Substring(0, 4)
+                        Dim vdate2 As String = solve.SelectToken("vdate").ToString.Replace("""", "")
+                        vdate2 = vdate2.Substring(6, 2) & "-" & MonthName(Val(vdate2.Substring(4, 2))) & "-" & vdate2.Substring(0, 4)
 
                         If LvVoucherDetail.InvokeRequired Then
                             Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                            LvVoucherDetailSales.BeginInvoke(d, New Object() {solve.SelectToken("msgid").ToString, suny1, "Exp", solve.SelectToken("vdate").ToString, Format(vamount, "0.00"), solve.SelectToken("currency").ToString, solve.SelectToken("eledger").ToString, solve.SelectToken("narration").ToString, solve.SelectToken("parent").ToString, solve.SelectToken("transby").ToString, solve.SelectToken("chno").ToString, solve.SelectToken("chdate").ToString, fgh1, solve.SelectToken("amount").ToString, "", "", Msg.From.User, "", ""})
+                            LvVoucherDetailSales.BeginInvoke(d, New Object() {solve.SelectToken("msgid").ToString, suny1, "Exp", solve.SelectToken("vdate").ToString, Format(vamount, "0.00"), solve.SelectToken("currency").ToString, solve.SelectToken("eledger").ToString, solve.SelectToken("narration").ToString, solve.SelectToken("parent").ToString, solve.SelectToken("transby").ToString, solve.SelectToken("chno").ToString, solve.SelectToken("chdate").ToString, vdate2, solve.SelectToken("amount").ToString, "", "", Msg.From.User, "", ""})
                         Else
-                            ListViewVoucherInboxAddItem(solve.SelectToken("msgid").ToString, suny1, "Exp", solve.SelectToken("vdate").ToString, Format(vamount, "0.00"), solve.SelectToken("currency").ToString, solve.SelectToken("eledger").ToString, solve.SelectToken("narration").ToString, solve.SelectToken("parent").ToString, solve.SelectToken("transby").ToString, solve.SelectToken("chno").ToString, solve.SelectToken("chdate").ToString, fgh1, solve.SelectToken("amount").ToString, "", "", Msg.From.User, "", "")
+                            ListViewVoucherInboxAddItem(solve.SelectToken("msgid").ToString, suny1, "Exp", solve.SelectToken("vdate").ToString, Format(vamount, "0.00"), solve.SelectToken("currency").ToString, solve.SelectToken("eledger").ToString, solve.SelectToken("narration").ToString, solve.SelectToken("parent").ToString, solve.SelectToken("transby").ToString, solve.SelectToken("chno").ToString, solve.SelectToken("chdate").ToString, vdate2, solve.SelectToken("amount").ToString, "", "", Msg.From.User, "", "")
                         End If
                         Dim mine As String = txtUserID.Text
                         ObjConMod.UpdateTreeViewDetail(Msg.To.User & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
