@@ -6,7 +6,7 @@ cd "$(dirname "$0")/.."
 export MONO_IOMAP=all LANG=en_IN.UTF-8
 data="${ELMETRO_DATA:-/tmp/elmetro-data}"; mkdir -p "$data"
 bash scripts/services.sh
-out=001_ElmeTro/src/bin/Debug/net48
+out=ElmeTro/src/bin/Debug/net48
 [ -f "$out/ElmeTro.exe" ] || dotnet build ElmeTro.slnx >/dev/null
 cfg="$PWD/stubs/prosody/prosody.cfg.lua"
 mono stubs/WebApi/bin/Debug/net48/WebApi.exe --data "$data/webapi.json" --prosody-config "$cfg" --register-xmpp >/dev/null || true
