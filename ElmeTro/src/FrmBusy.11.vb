@@ -21,7 +21,7 @@ Partial Public Class FrmBusy
     ''' <summary>
     ''' Builds the voucher detail grid from parallel lists: items, quantities, units, rates and
     ''' amounts are comma separated, and entry i of each list belongs to item i. Any exception is
-    ''' swallowed, leaving the table part-filled and the grid on its previous binding.
+    ''' shown to the user; the table may be left part-filled and the grid on its previous binding.
     ''' </summary>
     Private Sub ListViewSalesDetailInboxAddItem(ByVal Item As String, ByVal Qty As String, ByVal Unit As String, ByVal Rate As String, ByVal TaxName As String, ByVal TaxRate As String, ByVal TaxAmount As String, ByRef lblNetAmountParam As Label, ByRef lblItemAmount As Label, ByRef lblItemDesc As Label)
         Try
@@ -112,10 +112,12 @@ Partial Public Class FrmBusy
                         End Try
                         row1(1) = arr(i).ToString
                     Else
-                        ' A mapped item must exist in dtItems, because dr(0) is read without a
-                        ' guard here.
                         Dim dr() As DataRow = dtItems.Select("$Name='" + Replace(MappedItemName, "'", "''") + "'")
-                        MappedItemGroup1 = dr(0).Item(2).ToString
+                        Try
+                            MappedItemGroup1 = dr(0).Item(2).ToString
+                        Catch ex As Exception
+                            MappedItemGroup1 = ""
+                        End Try
                         row1(1) = MappedItemName
                     End If
 
@@ -266,7 +268,7 @@ Partial Public Class FrmBusy
             End With
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
     ''' <summary>
@@ -467,7 +469,7 @@ Partial Public Class FrmBusy
                 End If
             Next x
         Catch ex As Exception
-
+            Label2.Text = ex.Message
         End Try
     End Sub
 End Class
