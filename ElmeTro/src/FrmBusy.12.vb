@@ -171,7 +171,7 @@ Partial Public Class FrmBusy
 
         ' Only the first detail row is sent; the recipient comes from column 10 of the selected
         ' partner, and an empty narration goes as "-".
-        outMessage = "{""msgid"":""" + msgId + """,""from"":""" + CmbCompany.Text + """,""to"":""" + ListView2.SelectedItems(0).SubItems(10).Text + """,""vtype"":""" + lblVoucherType.Text + """,""vdate"":""" + lblVDate.Text + """,""eledger"":""" + LvVoucherDetail.Items(0).Text.ToString() + """,""parent"":""" + LvVoucherDetail.Items(0).SubItems(3).Text.ToString() + """,""transby"":""" + LvVoucherDetail.Items(0).SubItems(4).Text.ToString() + """,""chdate"":""" + LvVoucherDetail.Items(0).SubItems(6).Text.ToString() + """,""chno"":""" + LvVoucherDetail.Items(0).SubItems(5).Text.ToString() + """,""amount"":""" + LvVoucherDetail.Items(0).SubItems(1).Text.ToString() + """,""currency"":""" + dtCurrency.Rows(0)(0).ToString() + """,""narration"":""" + CStr(IIf(txtNarration.Text.ToString() = "", "-", txtNarration.Text)) + """}"
+        outMessage = "{""msgid"":""" + msgId + """,""from"":""" + JsonText(CmbCompany.Text) + """,""to"":""" + JsonText(ListView2.SelectedItems(0).SubItems(10).Text) + """,""vtype"":""" + JsonText(lblVoucherType.Text) + """,""vdate"":""" + JsonText(lblVDate.Text) + """,""eledger"":""" + JsonText(LvVoucherDetail.Items(0).Text.ToString()) + """,""parent"":""" + JsonText(LvVoucherDetail.Items(0).SubItems(3).Text.ToString()) + """,""transby"":""" + JsonText(LvVoucherDetail.Items(0).SubItems(4).Text.ToString()) + """,""chdate"":""" + JsonText(LvVoucherDetail.Items(0).SubItems(6).Text.ToString()) + """,""chno"":""" + JsonText(LvVoucherDetail.Items(0).SubItems(5).Text.ToString()) + """,""amount"":""" + JsonText(LvVoucherDetail.Items(0).SubItems(1).Text.ToString()) + """,""currency"":""" + JsonText(dtCurrency.Rows(0)(0).ToString()) + """,""narration"":""" + JsonText(CStr(IIf(txtNarration.Text.ToString() = "", "-", txtNarration.Text))) + """}"
         ' The whole JSON text is encrypted with ShKey, so the message body carries only
         ' ciphertext.
         outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
@@ -182,7 +182,13 @@ Partial Public Class FrmBusy
         ' Without an authenticated session nothing is sent and no error is raised.
         If xmpp.Authenticated Then
             xmpp.Send(New agsXMPP.protocol.client.Message(New Jid(JidRecv), agsXMPP.protocol.client.MessageType.chat, outMessage))
+            Return True
         End If
+        Return False
+    End Function
+
+    Private Function JsonText(ByVal s As String) As String
+        Return s.Replace("\", "\\").Replace("""", "\""")
     End Function
 #End Region
 
