@@ -23,14 +23,14 @@ Partial Public Class FrmBusy
     End Sub
     Private Sub UpdateLoadingLabel()
 
-        If pnlLoading.Visible = True Then
+        While pnlLoading.Visible = True
 
             Dim d As New UpdateLabelText_Delegate(AddressOf UpdateLabelText)
 
-            ' BeginInvoke runs the update on the thread that owns lblLoading.
-            lblLoading.BeginInvoke(d, New Object() {lblLoading.Text})
-            UpdateLoadingLabel()
-        End If
+            ' Invoke runs the update on the thread that owns lblLoading and waits for it.
+            lblLoading.Invoke(d, New Object() {lblLoading.Text})
+            Thread.Sleep(500)
+        End While
     End Sub
 
     Private Sub UpdateLabelText(ByRef lblText As String)
@@ -88,16 +88,16 @@ Partial Public Class FrmBusy
                 ReturnStream = ObjConMod.PostSalesVch(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameSalesInbox.Text.Replace("&&", "&")), ObjConMod.ConverToEncode(itemlist), qty, unit, rate, ObjConMod.ConverToEncode(TaxName), TaxRate, TaxAmount, lblNetAmountInbox.Text, ipadd, txtPort.Text, ObjConMod.ConverToEncode(txtNarrationSalesInbox.Text), lblVDateSalesInbox.Text, GUIDSalesInbox.Text, ObjConMod.ConverToEncode(TaxParentName), ItemName, BatchName, GodownName, "", "", "", "", "", "", "Sales", "", "", "INDIA", "", "")
 
                 If Not ReturnStream Then
-                    Label2.Text = ReturnMessage
+                    Label2.Text = IIf(ReturnMessage <> "", ReturnMessage, "Posting failed.")
                 Else
                     Label2.Text = "Posted Successfully."
                     Dim PosterrStr As String
                     ' The inbox file is per user, named from the encoded user ID.
                     PosterrStr = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
                     If File.Exists(PosterrStr) Then
-                        Dim sr As New StreamReader(PosterrStr)
                         Dim sTempString As String
                         Dim BafterString As String = ""
+                        Using sr As New StreamReader(PosterrStr)
 
                         While sr.Peek <> -1
 
@@ -122,7 +122,7 @@ Partial Public Class FrmBusy
                         End While
                         ' The reader must be closed before the writer opens the same path, or the
                         ' file is still locked. The writer then overwrites the whole file.
-                        sr.Close()
+                        End Using
                         Dim sw As New StreamWriter(PosterrStr)
                         sw.Write(BafterString)
                         sw.Close()
