@@ -307,7 +307,7 @@ Partial Public Class FrmBusy
                 ' strError, so a failure in the second pull can overwrite the message from the
                 ' first. The first part of txtIpAdd before the separator is passed as a string,
                 ' and the part after it goes through CInt. If the separator is missing,
-                ' Split(...)(1) throws, the empty Catch swallows it, and the form is never shown.
+                ' Split(...)(1) throws, the Catch logs it, and the form is never shown.
                 If ObjConMod.PullDataFromBusy(ipadd, "Company", ipadd, "Name", " where Name='" + ObjConMod.ConverToEncodeBusy(CmbCompany.Text) + "'", dtCompany, strError, "", "", CInt(txtIpAdd.Text.Split("þ")(1)), txtIpAdd.Text.Split("þ")(0), "", FIObj) = False Or ObjConMod.PullDataFromBusy(ipadd, "Master1", ipadd, "Code as [$GUID],Name as [$Name]", " where MasterType=2 and ParentGrp=112", dtBank, strError, "", "", CInt(txtIpAdd.Text.Split("þ")(1)), txtIpAdd.Text.Split("þ")(0), "", FIObj) = False Then
                     Label2.Text = strError + "! Retrying.."
                     Delay(60)
@@ -333,10 +333,14 @@ Partial Public Class FrmBusy
                 End If
             Loop
         Catch ex As Exception
-
+            Dim objWriter As New System.IO.StreamWriter(ObjConMod.LocalFolder + "\" + ObjConMod.FileNameEncode(txtUserID.Text) + "errorlog.txt", True)
+            objWriter.Write("LoadCompany" + ex.Message + vbNewLine)
+            objWriter.Close()
+            Label2.Text = ex.Message
+            Return ex.Message
         End Try
-        ' The return value is always the empty string, whether the load succeeded, is still
-        ' retrying or threw.
+        ' The return value is the empty string when the load succeeded or is still retrying; after
+        ' an exception it is the error message.
         Return ""
     End Function
 #End Region
