@@ -35,9 +35,11 @@ Partial Public Class FrmBusy
                 ' The friend list's width is handed to the message panels before it is set to 0.
                 ' Reversing these steps would give them a width of 0. LinkLabel1 swaps the widths
                 ' back.
-                pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlFriendList.Width = 0
+                If pnlFriendList.Width > 0 Then
+                    pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlFriendList.Width = 0
+                End If
             End If
             txtOutboxMessage.Select(0, 0)
             txtOutboxMessage.Focus()
@@ -104,7 +106,7 @@ Partial Public Class FrmBusy
             If xmpp.Authenticated And IsInternetOn() Then
                 ObjConMod.SendXmppMessage(urMessage, xmpp, New agsXMPP.Jid(txtUserID.Text & UseSrvr), New agsXMPP.Jid(JidRecv), "Notification")
                 Dim filename As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text & ToParty) & "httpMessage.txt"
-                Dim content As String = "You ->  " & txtOutboxMessage.Text & vbNewLine & vbNewLine
+                Dim content As String = "You ->  " & MsgStr & vbNewLine & vbNewLine
                 Dim sw As New StreamWriter(filename, True)
                 sw.Write(content)
                 sw.Close()
@@ -123,7 +125,7 @@ Partial Public Class FrmBusy
         ' Ctrl+B toggles bold on the selection. Any non-regular style, italic included, becomes
         ' regular.
         If e.KeyCode = Keys.B And e.Modifiers = Keys.Control Then
-            If txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
+            If txtOutboxMessage.SelectionFont Is Nothing OrElse txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Bold)
             Else
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Regular)
@@ -154,6 +156,7 @@ Partial Public Class FrmBusy
     End Sub
 
     Private Sub txtOutboxMessage_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOutboxMessage.TextChanged
+        If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
     Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
