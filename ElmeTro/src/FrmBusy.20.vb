@@ -22,7 +22,7 @@ Partial Public Class FrmBusy
             End If
             ' The partner ID is lowercased from column 5, and the same form keys the chat JID, the
             ' roster filter and the tree node.
-            jsonString = "{""reqtype"":""addfriend"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & LvNotification.SelectedItems(0).SubItems(5).Text.ToLower & """,""friendname"":""" & lblCompanyName.Text & """}"
+            jsonString = "{""reqtype"":""addfriend"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & LvNotification.SelectedItems(0).SubItems(5).Text.ToLower & """,""friendname"":" & Newtonsoft.Json.JsonConvert.ToString(lblCompanyName.Text) & "}"
 
             Dim reps As String
             Dim SendDtring As String
@@ -87,6 +87,7 @@ Partial Public Class FrmBusy
                 FLname = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "notification.txt"
                 If File.Exists(FLname) Then
                     objReader = New StreamReader(FLname)
+                    Try
                     writeString = ""
                     Do While objReader.Peek <> -1
                         readString = objReader.ReadLine()
@@ -97,8 +98,10 @@ Partial Public Class FrmBusy
                             End If
                         End If
                     Loop
+                    Finally
                     ' The reader must be closed before a writer opens the same file.
                     objReader.Close()
+                    End Try
                     objWriter = New StreamWriter(FLname)
                     objWriter.Write(writeString)
                     objWriter.Close()
@@ -141,6 +144,7 @@ Partial Public Class FrmBusy
                 FLname = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "notification.txt"
                 If File.Exists(FLname) Then
                     objReader = New StreamReader(FLname)
+                    Try
                     writeString = ""
                     Do While objReader.Peek <> -1
                         readString = objReader.ReadLine()
@@ -151,7 +155,9 @@ Partial Public Class FrmBusy
                             End If
                         End If
                     Loop
+                    Finally
                     objReader.Close()
+                    End Try
                     objWriter = New StreamWriter(FLname)
                     objWriter.Write(writeString)
                     objWriter.Close()
@@ -164,7 +170,7 @@ Partial Public Class FrmBusy
                 MsgBox("Please check Internet.")
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
 
@@ -184,7 +190,7 @@ Partial Public Class FrmBusy
                 Dim fndrName As String = LvNotification.SelectedItems(0).SubItems(5).Text.ToLower
                 ' The new name is sent to the server first, and the tree and roster change only on
                 ' an OK reply.
-                jsonString = "{""reqtype"":""updatefriendname"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & fndrName & """,""friendname"":""" & lblCompanyName.Text & """}"
+                jsonString = "{""reqtype"":""updatefriendname"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & fndrName & """,""friendname"":" & Newtonsoft.Json.JsonConvert.ToString(lblCompanyName.Text) & "}"
 
                 Dim reps As String
                 Dim SendDtring As String
@@ -468,7 +474,7 @@ Partial Public Class FrmBusy
                 pnlLedgerPeriod.Visible = False
             End If
         Catch ex As Exception
-
+            MsgBox("Unable to show the ledger. Please check the dates or check internet.")
         End Try
     End Sub
 
