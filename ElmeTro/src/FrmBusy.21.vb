@@ -11,6 +11,7 @@ Partial Public Class FrmBusy
 
 
     Private Sub Button21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSalesExcel.Click
+        Dim Conn As OleDbConnection = Nothing
         Try
 
             Dim iCnt As Integer = 0
@@ -20,7 +21,6 @@ Partial Public Class FrmBusy
             Dim Query As String = ""
             Dim dtimptsales As New DataTable
             Dim fdlg As New OpenFileDialog
-            Dim Conn As OleDbConnection
 
             OpenFileDialog1.Filter = "Excel files (*.xls or .xlsx)|*.xls;*.xlsx"
             OpenFileDialog1.Title = "Choose Excel File"
@@ -97,7 +97,7 @@ Partial Public Class FrmBusy
                             strTotalAmt = strTotalAmt & "," & dr("Amt").ToString()
                             ' Running total of Amt plus TAX over all rows, e.g. (100 + 18) + (50 +
                             ' 9) = 177.
-                            TaxNetAmt = Val(TaxNetAmt.ToString) + Val(dr("Amt") + dr("TAX"))
+                            TaxNetAmt = Val(TaxNetAmt.ToString) + Val(dr("Amt").ToString) + Val(dr("TAX").ToString)
                             strVchType = strVchType & "," & dr("VchType").ToString()
                             strGodownName = strGodownName & "," & dr("GodownName").ToString()
 
@@ -197,7 +197,7 @@ Partial Public Class FrmBusy
                             dblTaxAmt = Val(dr("TAX").ToString())
                             Dim taxAmt As Double = Val(dr("TAX").ToString())
                             strTotalAmt = dr("Amt").ToString()
-                            TaxNetAmt = Val(dr("Amt")) + Val(dr("TAX"))
+                            TaxNetAmt = Val(dr("Amt").ToString) + Val(dr("TAX").ToString)
 
 
                             strBatch = (dr("B1").ToString + "").Split(",")
@@ -248,19 +248,20 @@ Partial Public Class FrmBusy
             MsgBox(iCnt & " " & "Vouchers Imported Successfully.")
         Catch ex As Exception
             ' Any exception ends the run here. Vouchers posted before it stay marked 'Y'.
+            If Conn IsNot Nothing Then Conn.Close()
             MsgBox("Not Imported.Please Check Busy or Excel file.")
         End Try
     End Sub
 
     Private Sub openFileDialog1_FileOk(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
         Dim filepath As String = OpenFileDialog1.FileName
-        Dim extension As String = System.IO.Path.GetExtension(filepath)
+        Dim extension As String = System.IO.Path.GetExtension(filepath).ToLowerInvariant()
         Dim isHeader As String = "YES"
         Dim conStr As String = String.Empty
 
         Dim tabNam As String
 
-        ' Any other extension, including uppercase, leaves conStr empty, so opening the connection
+        ' Any other extension leaves conStr empty, so opening the connection
         ' throws.
         Select Case extension
             Case ".xls"
