@@ -21,9 +21,12 @@ Partial Public Class FrmBusy
             End If
             If statusCode = 200 Then
                 Dim o As JObject = JObject.Parse(JSON)
-                AuthKey = CStr(o.SelectToken("authKey").ToString().Replace("""", ""))
-                ZedUserID = CStr(Val(o.SelectToken("userId").ToString().Replace("""", "")))
-                ZedAccountID = CInt(Val(o.SelectToken("accountId").ToString().Replace("""", "")))
+                Dim NewAuthKey As String = CStr(o.SelectToken("authKey").ToString().Replace("""", ""))
+                Dim NewUserID As String = CStr(Val(o.SelectToken("userId").ToString().Replace("""", "")))
+                Dim NewAccountID As Integer = CInt(Val(o.SelectToken("accountId").ToString().Replace("""", "")))
+                AuthKey = NewAuthKey
+                ZedUserID = NewUserID
+                ZedAccountID = NewAccountID
                 ZedLoginID = UserID
                 ZedSaleFromCode = SaleFromCode
                 AuthPWD = Pwd
@@ -41,7 +44,7 @@ Partial Public Class FrmBusy
                 PnlZedSalesLogin.Visible = True
             End If
         Catch ex As Exception
-
+            UpdateLabelText("Some error occured in Zed Sales Login. Please Try Again. " & ex.Message)
         End Try
     End Sub
     Private Sub Button24_Click_2(sender As Object, e As EventArgs) Handles BtZedZenbenor.Click
@@ -89,6 +92,7 @@ Partial Public Class FrmBusy
             Call LoadInvoice("", Format(CDate(txtVoucherDate.Text), "yyyyMMdd"), "")
         Catch ex As Exception
             btFetchVoucher.Enabled = True
+            MsgBox("Unable to fetch vouchers. " & ex.Message)
         End Try
         IsManualFetch = False
     End Sub
@@ -208,7 +212,7 @@ Partial Public Class FrmBusy
                 Label2.Text = "Please Check Busy."
             End If
         Catch ex As Exception
-
+            Label2.Text = "Please Check Busy. " & ex.Message
         End Try
     End Sub
     Private Sub btUpdateVtype_Click(sender As Object, e As EventArgs) Handles btUpdateVtype.Click
