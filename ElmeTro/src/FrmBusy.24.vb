@@ -4,7 +4,7 @@ Partial Public Class FrmBusy
 
     ''' <summary>
     ''' Invoice number takes precedence. The date range is used only when the invoice box is blank.
-    ''' Any exception outside the parse block is swallowed silently.
+    ''' Any exception outside the parse block is reported with its message.
     ''' </summary>
     Private Sub btZedSearch_Click(sender As Object, e As EventArgs) Handles btZedSearch.Click
         Try
@@ -54,7 +54,7 @@ Partial Public Class FrmBusy
                         .Cell(m, 3).Text = "SkuQty(SkuCode Wise)"
                         .Cell(m, 4).Text = "IMEI NO"
                         For o = 0 To jObjItem.SelectToken("saleItemList").Count - 1
-                            For y = 0 To jObjItem.SelectToken("saleItemList")(o).SelectToken("skuCode").Count - 1
+                            For y = 0 To 0
                                 Dim s() As String
                                 ' The imei token is a JSON array. Quotes are stripped before the
                                 ' comma split, but brackets stay on the first and last parts and
@@ -118,6 +118,7 @@ Partial Public Class FrmBusy
                 MsgBox("Data not available.")
             End Try
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
         ' Runs after success, after "FAILED" and after any caught exception.
         UpdateLabelText("Load Complete")
@@ -153,7 +154,7 @@ Partial Public Class FrmBusy
                     If .Items.Item(i).Selected Then
                         ' text starts as Nothing, and string concatenation treats it as empty.
                         text += .Items.Item(i).Text
-                        For j = 0 To .Items.Item(i).SubItems.Count - 1
+                        For j = 1 To .Items.Item(i).SubItems.Count - 1
                             text &= vbTab & .Items.Item(i).SubItems(j).Text
                         Next
                         text &= vbNewLine
@@ -243,6 +244,7 @@ Partial Public Class FrmBusy
                 MsgBox("Data not available.")
             End Try
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
         UpdateLabelText("Load Complete")
     End Sub
