@@ -10,8 +10,8 @@ Partial Public Class FrmBusy
 
     ''' <summary>
     ''' Checks the IMEIs on every fetched sales voucher against the Zed service and lists each one
-    ''' with its voucher, party and stock status. Any exception ends quietly, and the label still
-    ''' shows "Load Complete".
+    ''' with its voucher, party and stock status. Any exception is shown to the user, and the label
+    ''' then reports that loading failed.
     ''' </summary>
     Private Sub Button31_Click(sender As System.Object, e As System.EventArgs) Handles Button31.Click
         Try
@@ -183,23 +183,28 @@ Partial Public Class FrmBusy
                 End Try
 
             Catch ex As Exception
-
+                MsgBox(ex.Message)
+                UpdateLabelText("Load Failed")
+                Exit Sub
             End Try
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
+            UpdateLabelText("Load Failed")
+            Exit Sub
         End Try
         UpdateLabelText("Load Complete")
     End Sub
     Private Sub CheckBox1_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkBatchIMEI.CheckedChanged
         ' The value name starts with the user ID, so each login keeps its own batch-IMEI setting
         ' under the same key.
-        regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
+        regKey = Registry.CurrentUser.CreateSubKey(_RegPath)
         If ChkBatchIMEI.Checked = True Then
             regKey.SetValue(txtUserID.Text & "BatchIMEI", "True")
         Else
             regKey.SetValue(txtUserID.Text & "BatchIMEI", "False")
         End If
+        regKey.Close()
     End Sub
 #End Region
 
@@ -240,9 +245,9 @@ Partial Public Class FrmBusy
                     MsgBox("Sent Successfully")
                     Dim fln As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "notification.txt"
                     If File.Exists(fln) Then
-                        Dim rdr As New StreamReader(fln)
-                        Dim ReadText As String
                         Dim SaveLines As String = ""
+                        Using rdr As New StreamReader(fln)
+                        Dim ReadText As String
                         Dim ptr As Integer
                         Dim Words() As String
                         ' Every saved line is encrypted with ShKey. A line is kept unless its
@@ -252,7 +257,7 @@ Partial Public Class FrmBusy
                             ReadText = rdr.ReadLine()
                             If Not ReadText.Trim = "" Then
                                 Words = DecryptWithKey(ReadText, ShKey).Split("ø")
-                                If Not Words(0).ToString.ToLower.Replace("""", "") = LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "") Then
+                                If LvNotification.SelectedItems.Count = 0 OrElse Not Words(0).ToString.ToLower.Replace("""", "") = LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "") Then
                                     ' Each kept line is prefixed with a line break, so the file
                                     ' begins with a blank line. Reading skips blank lines, which
                                     ' absorbs it.
@@ -260,7 +265,7 @@ Partial Public Class FrmBusy
                                 End If
                             End If
                         End While
-                        rdr.Close()
+                        End Using
 
                         ' StreamWriter without append overwrites the file with only the kept
                         ' lines.
@@ -269,7 +274,7 @@ Partial Public Class FrmBusy
                         Sw.Close()
 
                     End If
-                    LvNotification.Items.Remove(LvNotification.Items(LvNotification.SelectedItems(0).Index))
+                    If LvNotification.SelectedItems.Count > 0 Then LvNotification.Items.Remove(LvNotification.Items(LvNotification.SelectedItems(0).Index))
                     LvNotification.Enabled = True
                     pnlLedgerPeriod.Visible = False
                 Else
@@ -279,6 +284,7 @@ Partial Public Class FrmBusy
                 MsgBox("Please check Busy. Try again.")
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 #End Region
@@ -288,7 +294,7 @@ Partial Public Class FrmBusy
     End Sub
     ''' <summary>
     ''' This handler and the one for ChkBatchToItemDesc keep the two boxes mutually exclusive.
-    ''' Checking one saves "Y" and unchecks the other, and unchecking exits early without saving, so
+    ''' Checking one saves "Y" and unchecks the other, and unchecking saves "N" and exits early, so
     ''' the handlers do not bounce back and forth.
     ''' </summary>
     Private Sub ChkItemDescConvertBatch_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkItemDescConvertBatch.CheckedChanged
@@ -297,6 +303,7 @@ Partial Public Class FrmBusy
                 ' Inside this branch the box is checked, so IIf always yields "Y".
                 SetConfigValues("ConvertItemIntoBatch", IIf(ChkItemDescConvertBatch.Checked = True, "Y", "N"), txtUserID.Text, lblPartyNameSalesInbox.Tag)
             Else
+                SetConfigValues("ConvertItemIntoBatch", "N", txtUserID.Text, lblPartyNameSalesInbox.Tag)
                 Exit Sub
             End If
         Catch ex As Exception
@@ -310,6 +317,7 @@ Partial Public Class FrmBusy
             If ChkBatchToItemDesc.Checked = True Then
                 SetConfigValues("ConvertBatchIntoItemDesc", IIf(ChkBatchToItemDesc.Checked = True, "Y", "N"), txtUserID.Text, lblPartyNameSalesInbox.Tag)
             Else
+                SetConfigValues("ConvertBatchIntoItemDesc", "N", txtUserID.Text, lblPartyNameSalesInbox.Tag)
                 Exit Sub
             End If
         Catch ex As Exception
