@@ -57,10 +57,10 @@ Partial Public Class FrmBusy
         CloseDb_Sub(FIObj)
     End Sub
     Private Sub FrmQuery_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' Holding Ctrl keeps the form open, but CloseCurrentForm still runs, so xmpp is closed in
-        ' both cases.
+        ' Holding Ctrl keeps the form open, and then CloseCurrentForm is skipped, so xmpp is only
+        ' closed when the form really closes.
         If My.Computer.Keyboard.CtrlKeyDown Then e.Cancel = True
-        CloseCurrentForm()
+        If Not e.Cancel Then CloseCurrentForm()
     End Sub
     Public Sub CloseCurrentForm()
         xmpp.Close()
@@ -195,6 +195,7 @@ Partial Public Class FrmBusy
 
             Me.BringToFront()
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
     Private Sub ApiAccess()
