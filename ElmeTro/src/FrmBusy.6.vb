@@ -67,7 +67,7 @@ Partial Public Class FrmBusy
                     Dim res As Boolean = False
                     res = ObjConMod.CheckData(txtAccID.Text, "Inbox", " FromAccID='" & Replace(Msg.From.User, "'", "''") & "' and ToAccID='" & txtAccID.Text & "' and Msg='" & Replace(tkns(0), "'", "''") & "' and TotalPart='" & Replace(Partshead(1), "'", "''") & "' and PartNo='" & Replace(Partshead(0), "'", "''") & "'", vcntr)
                     If vcntr = 0 And res = True Then
-                        ObjConMod.ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & Replace(Msg.To.User, "'", "''") & "','" & txtAccID.Text & "','" & Replace(tkns(0), "'", "''") & "','" & Replace(Partshead(1), "'", "''") & "','" & Replace(Partshead(0), "'", "''") & "','" & Replace(Partshead(2), "'", "''") & "')")
+                        ObjConMod.ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & Replace(Msg.From.User, "'", "''") & "','" & txtAccID.Text & "','" & Replace(tkns(0), "'", "''") & "','" & Replace(Partshead(1), "'", "''") & "','" & Replace(Partshead(0), "'", "''") & "','" & Replace(Partshead(2), "'", "''") & "')")
                     End If
 
                     res = ObjConMod.CheckData(txtAccID.Text, "Inbox", " MsgID='" & Replace(Partshead(2), "'", "''") & "'", vcntr)
@@ -253,7 +253,7 @@ Partial Public Class FrmBusy
                                 If sLine.Trim <> "" Then
                                     Dim tkns As String() = ObjConMod.DecryptWithKey(sLine, ShKey).Split("ø")
                                     If tkns.Length > 1 Then
-                                        If tkns(1) = "statementreq" And tkns(2) = Msg.From.User Then
+                                        If tkns(0) = msgid And tkns(1) = "statement" And tkns(2) = Msg.From.User Then
                                             blnMsg = True
                                             Exit Do
                                         Else
