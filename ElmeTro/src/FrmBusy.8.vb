@@ -31,6 +31,7 @@ Partial Public Class FrmBusy
             LoadInvoiceInPorgress = True
             result = False
             If pnlSales.Visible = True Then
+                LoadInvoiceInPorgress = False
                 Exit Sub
             End If
             pnlLoading.Visible = True
