@@ -52,10 +52,10 @@ Partial Public Class FrmBusy
                 If .Items.Count > 0 Then
                     ListViewItems = TransactionID
                     ListViewItems = Replace(Replace(ListViewItems, """", ""), ",", "$")
-                    ' FindItemWithText runs a prefix search on the first column only, so an
-                    ' existing row whose ID merely begins with this TransactionID also counts as a
-                    ' match and ends the call.
-                    lvitm = LvVoucherInbox.FindItemWithText(ListViewItems, False, 0, True)
+                    ' FindItemWithText runs a whole-text search on the first column only, so only
+                    ' an existing row with this same TransactionID counts as a match and ends the
+                    ' call.
+                    lvitm = LvVoucherInbox.FindItemWithText(ListViewItems, False, 0, False)
 
                     If Not lvitm Is Nothing Then Exit Sub
                     lvitm = Nothing
@@ -178,12 +178,16 @@ Partial Public Class FrmBusy
                     Else
                         ' The typed code is stored so later invoices for this party find a
                         ' mapping.
-                        ObjConMod.SetMappedItems(lblPartyNameInbox.Text, txtZedSaleToCode.Text, txtUserID.Text, "ZedSaleCode")
+                        ObjConMod.SetMappedItems(lblPartyNameSales.Text, txtZedSaleToCode.Text, txtUserID.Text, "ZedSaleCode")
                     End If
                 End If
-                ' After this line the box holds only the mapped code, and it is empty when no
+                ' After this line the box holds the mapped code, or the typed code when no
                 ' mapping was found.
-                txtZedSaleToCode.Text = partyZedCode
+                If partyZedCode <> "" Then
+                    txtZedSaleToCode.Text = partyZedCode
+                Else
+                    partyZedCode = txtZedSaleToCode.Text
+                End If
 
                 Try
                     ' Any failure in the party lookup or in reading RDSList(0).rdsname is caught
@@ -255,7 +259,7 @@ Partial Public Class FrmBusy
             GUIDSalesInbox.Visible = False
             GUIDSalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(4).Text       'GUID of the voucher
             lblmasteridsalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(5).Text       'Voucher Number
-            lblmasteridsales.Visible = False
+            lblmasteridsalesInbox.Visible = False
             BtPostVoucherSalesInbox.Enabled = True
             ' BeginInvoke queues the inbox detail fill without waiting for it.
             If LvVoucherDetailInbox.InvokeRequired Then
