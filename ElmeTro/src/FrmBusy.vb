@@ -48,7 +48,7 @@ Partial Public Class FrmBusy
     ''' of the Z order. It is bound by name when first called, so a wrong name or signature only
     ''' fails at that call.
     ''' </summary>
-    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As Integer
     ''' <summary>
     ''' This is one command object shared at form level. CommandText and the Parameters collection
     ''' keep their values between executions, so each use must reset both. It must not be used from
