@@ -35,6 +35,7 @@ Public Class FrmMain
             Exit Sub
         End If
         jidSender = New Jid(txtUserID.Text & UseSrvr)
+        stThraed = "N"
         OpenConn()
     End Sub
 
@@ -140,7 +141,7 @@ Public Class FrmMain
         txtOutMessage.Text = ""
         txtOutMessage.Clear()
         txtOutMessage.Focus()
-        ' Send stays disabled until a later KeyDown finds non-blank text.
+        ' Send stays disabled until the text changes to non-blank text.
         Button1.Enabled = False
         xmpp.Send(New agsXMPP.protocol.client.Message(New Jid(JidRecv), MessageType.chat, outMessage))
     End Sub
@@ -164,6 +165,10 @@ Public Class FrmMain
 
             End With
 
+            ' Handlers are attached before Open, so roster items that arrive while waiting for
+            ' authentication are not missed.
+            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
+            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
             Me.Label1.Text = "Please Wait..."
             xmpp.Open(txtUserID.Text, txtPwd.Text)
             ' Polls up to 21 times at 500 ms, about 10.5 seconds, on the calling thread before
@@ -185,10 +190,6 @@ Public Class FrmMain
 
             Me.Label1.Text = "Connected"
 
-            ' Handlers are attached only after authentication succeeds. A failed attempt returns
-            ' before this point and leaves the new connection without handlers.
-            AddHandler xmpp.OnPresence, AddressOf xmpp_Onpresence
-            AddHandler xmpp.OnRosterItem, AddressOf xmpp_roaster
             Me.Panel1.Visible = True
             Me.Panel2.Enabled = False
             Me.Panel1.Enabled = True
@@ -200,6 +201,9 @@ Public Class FrmMain
             conn = True
         Catch ex As Exception
             conn = False
+            Me.Panel2.Enabled = True
+            Me.Label1.Text = "Please Retry."
+            MsgBox(ex.Message)
         End Try
         Return conn
     End Function
@@ -230,6 +234,7 @@ Public Class FrmMain
         While Quiting = False
             xmpp.Send(p)
             System.Threading.Thread.Sleep(500)
+            If stThraed = "Y" Then Exit Sub
             Try
                 ' When the login is lost, a TCP connect to an outside host tests whether the
                 ' network is up. If it fails, the Catch shows "Disconnect" and the loop keeps
@@ -290,8 +295,13 @@ Public Class FrmMain
 
     Private Sub Form_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         stThraed = "Y"
-        ' Threads made with New Thread are foreground threads. Ending the process here also stops
-        ' the keep-alive loop, which would otherwise keep running after the window closes.
+        ' Threads made with New Thread are foreground threads. A secondary window ends its own
+        ' keep-alive loop through the stop flag. Ending the process from the main window also
+        ' stops the keep-alive loop, which would otherwise keep running after the window closes.
+        If Me.Name = "Frm1" Then
+            If xmpp.Authenticated Then xmpp.Close()
+            Exit Sub
+        End If
         Environment.Exit(-1)
 
     End Sub
@@ -318,13 +328,6 @@ Public Class FrmMain
     Private Sub txtOutMessage_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtOutMessage.KeyDown
         p.Show = ShowType.chat
         p.Status = "typing..."
-        ' KeyDown fires before the key's character is inserted, so this tests the text as it was
-        ' before this keystroke.
-        If Len(Trim(Replace(txtOutMessage.Text, vbCrLf, ""))) = 0 Then
-            Button1.Enabled = False
-        Else
-            Button1.Enabled = True
-        End If
 
     End Sub
 
@@ -349,5 +352,11 @@ Public Class FrmMain
     End Sub
 
     Private Sub txtOutMessage_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOutMessage.TextChanged
+        ' TextChanged fires after the keystroke is applied, so this tests the current text.
+        If Len(Trim(Replace(txtOutMessage.Text, vbCrLf, ""))) = 0 Then
+            Button1.Enabled = False
+        Else
+            Button1.Enabled = True
+        End If
     End Sub
 End Class
