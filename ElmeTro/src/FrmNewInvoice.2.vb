@@ -28,8 +28,11 @@ Partial Public Class FrmNewInvoice
             ' F4 opens the focused voucher-number combo box's drop-down.
             SendKeys.Send("{F4}")
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+            PnlSave.Enabled = True
+            Exit Sub
         End Try
-        ' Runs after success or a swallowed error, so the save panel is always re-enabled and
+        ' Runs after success, so the save panel is re-enabled and
         ' hidden.
         PnlSave.Enabled = True
         PnlSave.Visible = False
