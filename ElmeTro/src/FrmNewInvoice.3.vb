@@ -40,13 +40,13 @@ Partial Public Class FrmNewInvoice
                     GvItemDetail.Focus()
                     GvItemDetail.ActiveCell.SetFocus()
                     Exit Sub
-                ElseIf MsgBox("Are you sure want to exit?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                    Me.Close()
-                    Exit Sub
                 ElseIf Me.ActiveControl.Name = gvBatchDetail.Name Then
                     PnlBatchDetail.Visible = False
                     GvItemDetail.Focus()
                     GvItemDetail.ActiveCell.SetFocus()
+                ElseIf MsgBox("Are you sure want to exit?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                    Me.Close()
+                    Exit Sub
                 End If
                 Exit Try
             ElseIf e.KeyCode = Keys.Y Then
@@ -170,14 +170,15 @@ Partial Public Class FrmNewInvoice
 
             End Try
 
-            ' The numbering method is read from the first returned voucher type row, not from the
-            ' type restored from the registry above. An empty list throws here, and the exception
+            ' The numbering method is read from the selected voucher type row, falling back to the
+            ' first row. An empty list throws here, and the exception
             ' is swallowed.
-            If VchType.Rows(0).Item("$NumberingMethod").ToString.ToUpper = "AUTOMATIC" Then
+            Dim SelRow As DataRow = VchType.Rows(Math.Max(cmbVoucherType.SelectedIndex, 0))
+            If SelRow.Item("$NumberingMethod").ToString.ToUpper = "AUTOMATIC" Then
                 If lblInvoiceTypeAddEdit.Text = "Edit" Then
                     txtVoucherNo.Enabled = True
                 Else
-                    Call LoadVoucherNumber(VchType.Rows(0).Item("$Name").ToString)
+                    Call LoadVoucherNumber(SelRow.Item("$Name").ToString)
                 End If
             Else
                 txtVoucherNo.Enabled = True
@@ -398,6 +399,7 @@ Partial Public Class FrmNewInvoice
                 MsgBox("Please Check Tally Server")
                 PnlItemMain.Enabled = False
                 PnlSalesFooter.Enabled = False
+                pnlLoading.Visible = False
                 Exit Sub
             End If
             txtVoucherNo.DataSource = VchNo
