@@ -61,7 +61,7 @@ Partial Public Class FrmNewInvoice
                 If .Rows = 1 Then .Rows = 2
                 .DefaultRowHeight = 25
                 .Width = Me.Width * 80 / 100
-                .Left = Me.Left + 10
+                .Left = 10
                 GridSize = .Width
 
                 .Column(0).Width = 0
@@ -317,13 +317,13 @@ Partial Public Class FrmNewInvoice
                             ' existing amount is left unchanged.
                             GvItemDetail.Cell(GvItemDetail.ActiveCell.Row, 7).Text = Format(Val(GvItemDetail.Cell(GvItemDetail.ActiveCell.Row, 4).Text) * Val(GvItemDetail.Cell(GvItemDetail.ActiveCell.Row, 5).Text), "0.00")
                         End If
-                        ' A row is added first so that the row + 1 focused below exists.
-                        If GvItemDetail.ActiveCell.Row = GvItemDetail.Rows - 1 Then
-                            GvItemDetail.Rows += 1
-                        End If
                         ' The amount is worked out from the raw text before the cell is
                         ' reformatted.
                         GvItemDetail.ActiveCell.Text = Format(Val(GvItemDetail.ActiveCell.Text), "0.00")
+                    End If
+                    ' A row is added first so that the row + 1 focused below exists.
+                    If GvItemDetail.ActiveCell.Row = GvItemDetail.Rows - 1 Then
+                        GvItemDetail.Rows += 1
                     End If
                     GvItemDetail.Cell(GvItemDetail.ActiveCell.Row + 1, 0).SetFocus()
                     SendKeys.Send("{F4}")
