@@ -67,12 +67,9 @@ Partial Public Class FrmNewInvoice
     End Sub
     Public Sub PhraseBuilder_Thread_IMEI(ByVal RowNo As Integer)
         Try
-            ' This path runs CheckImeiValue off the UI thread. That is why it checks
-            ' InvokeRequired before updating the grid.
-            Dim buildPhrase As New Thread(AddressOf CheckImeiValue)
-            buildPhrase.Priority = ThreadPriority.Lowest
-            buildPhrase.Start(RowNo)
-            buildPhrase.Name = RowNo.ToString()
+            ' This path queues CheckImeiValue on the UI thread, since it reads the grids,
+            ' deletes rows and shows dialogs.
+            Me.BeginInvoke(New Action(Of Integer)(AddressOf CheckImeiValue), RowNo)
         Catch ex As Exception
 
         End Try
@@ -361,6 +358,7 @@ Partial Public Class FrmNewInvoice
                             ' The value name is the account ID followed by "salesvouchertype", so
                             ' each account keeps its own last voucher type.
                             regKey.SetValue(lblAccID.Text + "salesvouchertype", VoucherTypeName)
+                            regKey.Close()
                         Catch ex As Exception
 
                         End Try
@@ -381,6 +379,7 @@ Partial Public Class FrmNewInvoice
                             cmd1.Parameters.AddWithValue("@VoucherNumber", VoucherNo.Trim)
                             cmd1.Parameters.AddWithValue("@VoucherType", VoucherTypeName)
                             cmd1.ExecuteNonQuery()
+                            cmd1.Dispose()
                         Catch ex As Exception
 
                         End Try
@@ -388,7 +387,7 @@ Partial Public Class FrmNewInvoice
                         MsgBox("Voucher No " & VoucherNo & " Successfully Altered but Update to server is Failed. Please check Internet.")
                     End If
                 Catch ex As Exception
-
+                    MsgBox("Voucher No " & VoucherNo & " Successfully Altered but Update to server is Failed. Please check Internet.")
                 End Try
             Else
                 MsgBox("Sorry! Unable to save voucher No " & VoucherNo & " . Please check Tally.")
