@@ -40,11 +40,13 @@ Partial Public Class FrmNewInvoice
                         End If
                         gvBatchDetail.ActiveCell.Text = Format(Val(gvBatchDetail.ActiveCell.Text), "0.00")
                     End If
-                    gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 4).Text = gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row, 4).Text
-                    gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 5).Text = gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row, 5).Text
-                    gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 3).Text = gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row, 3).Text
-                    gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 1).SetFocus()
-                    SendKeys.Send("{F4}")
+                    If gvBatchDetail.ActiveCell.Row < gvBatchDetail.Rows - 1 Then
+                        gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 4).Text = gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row, 4).Text
+                        gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 5).Text = gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row, 5).Text
+                        gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 3).Text = gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row, 3).Text
+                        gvBatchDetail.Cell(gvBatchDetail.ActiveCell.Row + 1, 1).SetFocus()
+                        SendKeys.Send("{F4}")
+                    End If
                     Exit Sub
                 ElseIf gvBatchDetail.ActiveCell.Col = 3 Then
                     If IsNumeric(gvBatchDetail.ActiveCell.Text) = True And Not Val(gvBatchDetail.ActiveCell.Text) = 0 Then
@@ -54,7 +56,7 @@ Partial Public Class FrmNewInvoice
             End If
 
             If gvBatchDetail.ActiveCell.Col = 1 And Not gvBatchDetail.ActiveCell.Text.Trim = "" Then
-                Dim dr() As DataRow = DtGodown.Select("$Name  Like '" & gvBatchDetail.ActiveCell.Text & "%'")
+                Dim dr() As DataRow = DtGodown.Select("$Name  Like '" & EscapeLikeValue(gvBatchDetail.ActiveCell.Text) & "%'")
                 If dr.Length > 0 Then
                     Dim xxx As Integer
                     xxx = gvBatchDetail.ComboBox(1).FindItem(dr(0).Item("$Name").ToString, 0, False)
@@ -95,8 +97,8 @@ Partial Public Class FrmNewInvoice
                 SendKeys.Send("{F4}")
             End If
         End If
-        gvTaxDetail.ActiveCell.BackColor = System.Drawing.Color.LightGreen
-        gvTaxDetail.ActiveCell.FontBold = True
+        gvBatchDetail.ActiveCell.BackColor = System.Drawing.Color.LightGreen
+        gvBatchDetail.ActiveCell.FontBold = True
     End Sub
 
     Private Sub txtVoucherNo_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtVoucherNo.GotFocus
@@ -116,6 +118,7 @@ Partial Public Class FrmNewInvoice
 
 
         pnlLoading.Visible = True
+        Dim dtReader As SQLiteDataReader = Nothing
 
         Try
 
@@ -124,7 +127,7 @@ Partial Public Class FrmNewInvoice
                 cmd.Parameters.AddWithValue("@UserID", Me.Name.Replace("TallySync", ""))
                 cmd.Parameters.AddWithValue("@VoucherNumber", VoucherNumer)
                 cmd.Parameters.AddWithValue("@VoucherType", VoucherType)
-                Dim dtReader As SQLiteDataReader = cmd.ExecuteReader
+                dtReader = cmd.ExecuteReader
                 Dim WordWheel As New DataTable
 
                 If Not dtReader.Read Then
@@ -136,6 +139,7 @@ Partial Public Class FrmNewInvoice
                         MsgBox("Please Check Tally Server")
                         PnlItemMain.Enabled = False
                         PnlSalesFooter.Enabled = False
+                        pnlLoading.Visible = False
                         Exit Sub
                     End If
                     If WordWheel.Rows.Count > 0 Then
@@ -175,7 +179,8 @@ Partial Public Class FrmNewInvoice
                 End If
             End If
         Catch ex As Exception
-
+            If dtReader IsNot Nothing AndAlso Not dtReader.IsClosed Then dtReader.Close()
+            MsgBox(ex.Message)
         End Try
         pnlLoading.Visible = False
     End Sub
@@ -267,6 +272,7 @@ Partial Public Class FrmNewInvoice
 
             lblNetAmount.Text = "Net Amount : " & Format(Val(lblTotalAmount.Text.Split(":")(1).Trim()) + Val(lblTaxes.Text.Split(":")(1).Trim()), "0.00")
         Catch ex As Exception
+            MsgBox("Voucher could not be loaded completely: " & ex.Message)
         End Try
     End Sub
 
