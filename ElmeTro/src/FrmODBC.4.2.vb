@@ -46,13 +46,13 @@ Partial Public Class FrmODBC
 
             Dim NEWMESSAGEID As String = Me.txtUserID.Text & json.SelectToken("to").ToString.Replace("""", "") & json.SelectToken("id").ToString.Replace("""", "")
 
-            Dim NEWMESSAGE As String = json.ToString()
-
             json.SelectToken("from").Replace(Me.CmbCompany.Text)
 
-            NEWMESSAGE = NEWMESSAGE.Replace(json.SelectToken("to").ToString.Replace("""", ""), NAMEOFACCOUNT)
+            json.SelectToken("to").Replace(NAMEOFACCOUNT)
+            json.SelectToken("id").Replace(NEWMESSAGEID)
+
+            Dim NEWMESSAGE As String = json.ToString()
             NEWMESSAGE = NEWMESSAGE.Replace("""id""", """msgid""")
-            NEWMESSAGE = NEWMESSAGE.Replace(json.SelectToken("id").ToString.Replace("""", ""), NEWMESSAGEID)
 
             If json.SelectToken("vtype").ToString.Replace("""", "").ToUpper = "SALES" Then
                 NEWMESSAGE = NEWMESSAGE.Replace(json.SelectToken("vtype").ToString.Replace("""", ""), "Purchase")
@@ -102,7 +102,7 @@ Partial Public Class FrmODBC
                     Exit Function
                 End If
             Else
-                Dim sendString As String = "<message from='" & Me.txtUserID.Text & Me.UseSrvr & "' to='" & Msg.From.ToString & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & Msg.Id & "'></received></message>"
+                Dim sendString As String = "<message from='" & Me.txtUserID.Text & Me.UseSrvr & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id) & "'></received></message>"
                 xmpp.Send(sendString)
 
                 If ObjConMod.ExecuteScalar("Select msgid from [" & Me.txtUserID.Text & "] where msgid='" & Replace(Msg.Id, "'", "''") & "'") = False Then
@@ -169,6 +169,12 @@ Partial Public Class FrmODBC
                             Me.txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & NAMEOFACCOUNT & " ->  " & jMessage.SelectToken("message").ToString.Replace("""", "")
                             Exit Function
                         End If
+                    Else
+                        Dim objWriter As New StreamWriter(sFolderOutbox, True)
+                        objWriter.Write(newerr)
+                        objWriter.Close()
+                        Me.txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & NAMEOFACCOUNT & " ->  " & jMessage.SelectToken("message").ToString.Replace("""", "")
+                        Exit Function
                     End If
                 End If
 
@@ -336,10 +342,11 @@ Partial Public Class FrmODBC
             Dim strarray() As String
             If File.Exists(FolderPath) Then
 
-                Dim objReader As New StreamReader(FolderPath)
+                Using objReader As New StreamReader(FolderPath)
                 Do While objReader.Peek() <> -1
                     Count = Count + 1
                     Dim Readline As String = objReader.ReadLine
+                    Try
                     strarray = Readline.Split(",")
                     If strarray(0).ToString <> "" Then
                         strarray(0) = ObjConMod.DecryptWithKey(strarray(0), ShKey)
@@ -355,20 +362,28 @@ Partial Public Class FrmODBC
                         If vtype = "Payment Voucher" Then
                             vtype = "Payment"
                         End If
-                        If vtype = "odbc" Then
+                        If vtype.ToUpper = "ODBC" Then
                             If Me.LvVoucherInbox.InvokeRequired = True Then
                                 Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                                Me.LvVoucherInbox.BeginInvoke(d, New Object() {NEWMESSAGEID, jMessage.SelectToken("from"), jMessage.SelectToken("subject"), jMessage.SelectToken("query")})
+                                Me.LvVoucherInbox.BeginInvoke(d, New Object() {NEWMESSAGEID, jMessage.SelectToken("from"), jMessage.SelectToken("subject"), jMessage.SelectToken("message")})
                             Else
-                                ListViewVoucherInboxAddItem(NEWMESSAGEID, jMessage.SelectToken("from"), jMessage.SelectToken("subject"), jMessage.SelectToken("query"))
+                                ListViewVoucherInboxAddItem(NEWMESSAGEID, jMessage.SelectToken("from"), jMessage.SelectToken("subject"), jMessage.SelectToken("message"))
                             End If
                         End If
                     End If
+                    Catch exLine As Exception
+                        Dim objLineWriter As New StreamWriter(ObjConMod.LocalFolder & "\" & Me.txtUserID.Text & "errorlog.txt", True)
+                        objLineWriter.Write("LoadVoucher" + exLine.Message + vbCrLf)
+                        objLineWriter.Close()
+                    End Try
                 Loop
                 objReader.Close()
+                End Using
             End If
         Catch ex As Exception
-
+            Dim objWriter As New StreamWriter(ObjConMod.LocalFolder & "\" & Me.txtUserID.Text & "errorlog.txt", True)
+            objWriter.Write("LoadVoucher" + ex.Message + vbCrLf)
+            objWriter.Close()
         End Try
     End Sub
 
@@ -387,7 +402,7 @@ Partial Public Class FrmODBC
         If Me.LvNotification.SelectedItems.Count > 0 Then
             If Me.LvNotification.SelectedItems.Item(0).SubItems(3).Text = "Add ElmeTro Partner Request" Then
                 Me.pnlAlert.Visible = True
-                Dim dr() As DataRow = ObjConMod.dtRoaster.Select("CompanyID='" & Me.txtUserID.Text & "' and LedgerName='" & Me.LvNotification.SelectedItems.Item(0).SubItems(1).Text & "'")
+                Dim dr() As DataRow = ObjConMod.dtRoaster.Select("CompanyID='" & Me.txtUserID.Text & "' and LedgerName='" & Replace(Me.LvNotification.SelectedItems.Item(0).SubItems(1).Text, "'", "''") & "'")
                 If dr.Length > 0 Then
                     MsgBox(dr(0).Item(2).ToString & " is already added in your connection list. Please try another ElmeTro ID.")
                     dr = Nothing
