@@ -18,6 +18,7 @@ Partial Public Class FrmODBC
             Bool = False
             OutStr = ""
 
+            Dim SentText As String = MsgStr
             ' Appends routing fields in query style: "a=1" with parties X and Y becomes
             ' "a=1&elmetrofromparty=X&elmetrotoparty=Y".
             MsgStr = MsgStr & "&elmetrofromparty=" & FromParty & "&elmetrotoparty=" & ToParty
@@ -50,13 +51,12 @@ Partial Public Class FrmODBC
                 ' The log is appended per sender and receiver pair at
                 ' LocalFolder\<user><ToParty>httpMessage.txt.
                 LogFileFullPath = ObjConMod.LocalFolder & "\" & txtUserID.Text & ToParty & "httpMessage.txt"
-                Dim OutStr1 As String = "You ->  " & txtOutboxMessage.Text & vbCrLf & vbCrLf
+                Dim OutStr1 As String = "You ->  " & SentText & vbCrLf & vbCrLf
                 Dim personWriter As New StreamWriter(LogFileFullPath, True)
                 personWriter.Write(OutStr1)
                 personWriter.Close()
                 txtInboxMessage.SelectionStart = txtInboxMessage.Text.Length
                 txtInboxMessage.ScrollToCaret()
-                txtOutboxMessage.Text = ""
                 txtOutboxMessage.Focus()
             Else
                 Label2.Text = "Internet not working. Please check internet."
@@ -64,7 +64,8 @@ Partial Public Class FrmODBC
             ' Not reached on an early exit or an exception, which the empty Catch swallows.
             btSendMessage.Enabled = True
         Catch ex As Exception
-
+            btSendMessage.Enabled = True
+            Label2.Text = "Message not sent. Please retry."
         End Try
     End Sub
 #End Region
@@ -302,6 +303,7 @@ Partial Public Class FrmODBC
                                 Dim ChkChk As Boolean = False
                                 Dim readLine As String
                                 Dim parts As String()
+                                Try
                                 While MsgFileReader.Peek <> -1
                                     readLine = MsgFileReader.ReadLine
                                     If (readLine.Trim <> "") Then
@@ -316,8 +318,9 @@ Partial Public Class FrmODBC
                                         End If
                                     End If
                                 End While
-
+                                Finally
                                 MsgFileReader.Close()
+                                End Try
                                 If ChkChk = False Then
                                     Dim MsgFileWr As New StreamWriter(UserNotify, True)
                                     ' The leading CrLf puts each encrypted record on its own line;
@@ -425,7 +428,7 @@ Partial Public Class FrmODBC
                 End If
             End If
         Catch ex As Exception
-
+            Label2.Text = "Partner request could not be processed. Please retry."
         End Try
     End Sub
 

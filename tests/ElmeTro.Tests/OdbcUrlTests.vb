@@ -164,9 +164,13 @@ Public Class OdbcUrlTests
 
     <Fact>
     Public Sub LocalApiUrlMessageIsPostedAndTheAnswerShown()
+        fx.Odbc.txtOutboxMessage.Text = "draft"
         Assert.Equal("<RESPONSE>Success</RESPONSE>", Request("URL", fx.Odbc.Name, fx.Url.Name, "item=nuts&qty=5"))
         WaitFor(Function() fx.Posted.Contains("POST item=nuts&qty=5&elmetrofromparty=" & fx.Odbc.Name & "&elmetrotoparty=" & fx.Url.Name))
         WaitFor(Function() fx.Url.LvVoucherInbox.Items.Cast(Of ListViewItem).Any(Function(i) i.SubItems(2).Text.StartsWith("ACCEPTED --> r URL")))
+        ' The sender's history keeps the text it sent, and its chat draft stays.
+        Assert.Contains("You ->  item=nuts&qty=5" & vbCrLf, File.ReadAllText(ObjConMod.LocalFolder & "\" & fx.Odbc.Name & fx.Url.Name & "httpMessage.txt"))
+        Assert.Equal("draft", fx.Odbc.txtOutboxMessage.Text)
     End Sub
 
     <Fact>
