@@ -64,6 +64,7 @@ Partial Public Class FrmODBC
         Try
             Dim tester As New System.Threading.Thread(AddressOf PhraseBuilder3)
             tester.Priority = ThreadPriority.Lowest
+            tester.IsBackground = True
             tester.Start()
         Catch ex As Exception
         End Try
@@ -171,7 +172,7 @@ Partial Public Class FrmODBC
         ShowVoucher = False
         Try
             If DirectPost Then
-                FireQuery(lvShowVoucher.SelectedItems(0).SubItems(1).Text, lblDsnName.Text, lblUid.Text, lblPwd.Text)
+                If Not FireQuery(lvShowVoucher.SelectedItems(0).SubItems(1).Text, lblDsnName.Text, lblUid.Text, lblPwd.Text) Then Return False
                 System.Threading.Thread.Sleep(1000)
             Else
             End If
@@ -196,7 +197,9 @@ Partial Public Class FrmODBC
                 i = OdbcCommand.ExecuteNonQuery()
                 FireQuery = True
             Catch ex As Exception
-                MsgBox("Please check DSN.")
+                MsgBox("Please check DSN." & vbNewLine & ex.Message)
+            Finally
+                If OdbcCon IsNot Nothing Then OdbcCon.Dispose()
             End Try
         Catch ex As Exception
 
@@ -280,8 +283,8 @@ Partial Public Class FrmODBC
             Dim item(1) As ListViewItem
             If .Items.Count > 0 Then
                 str = TransactionID
-                str = Replace(Replace(str, Chr(34), ""), ",", "$")
-                ItmFound = LvVoucherInbox.FindItemWithText(str, False, 0, True)
+                str = Replace(str, Chr(34), "")
+                ItmFound = LvVoucherInbox.FindItemWithText(str, False, 0, False)
                 If ItmFound IsNot Nothing Then
                     Exit Sub
                 Else
@@ -376,6 +379,7 @@ NextTimer:
                     xmpp.PresenceGrabber.Add(New Jid(accid & UseSrvr), New Collections.BareJidComparer, AddressOf PresenceCallback, Nothing)
                     xmpp.MesagageGrabber.Add(New Jid(accid & UseSrvr), New Collections.BareJidComparer, AddressOf MessageCallBack, Nothing)
                     MsgBox("Added Successfully.")
+                    AddContact = True
                 Else
                     MsgBox("Add Failed.")
                 End If
@@ -398,7 +402,7 @@ NextTimer:
             If accid.Trim = "" Or txtUserID.Text.Trim = accid.Trim Then
                 Exit Sub
             End If
-            Dim dr() As DataRow = ObjConMod.dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerID='" & accid & "'")
+            Dim dr() As DataRow = ObjConMod.dtRoaster.Select("CompanyID='" & Replace(txtUserID.Text, "'", "''") & "' and LedgerID='" & Replace(accid, "'", "''") & "'")
             If dr.Length > 0 Then
                 MsgBox(dr(0).Item(2).ToString & " is already added in your connection list. Please try another ElmeTro ID.")
                 Exit Sub
