@@ -85,7 +85,7 @@ Partial Public Class FrmODBC
             JidRecv = lblSendToParty.Tag & "@" & Srvr
             ' The payload is JSON built by joining strings, with the fields msgid, from, to,
             ' vtype, message and fromuser.
-            outMessage = "{""msgid"":""" & MsgID & """," & """from"":""" & CmbCompany.Text & """," & """to"":""" & lblSendToParty.Tag & """," & """vtype"":""message""," & """message"":""" & txtOutboxMessage.Text & """," & """fromuser"":""" & txtUserID.Text & """}"
+            outMessage = "{""msgid"":""" & MsgID & """," & """from"":""" & CmbCompany.Text & """," & """to"":""" & lblSendToParty.Tag & """," & """vtype"":""message""," & """message"":" & JsonConvert.ToString(txtOutboxMessage.Text) & "," & """fromuser"":""" & txtUserID.Text & """}"
             ' Recipients whose tag is numeric get the JSON as it is. Every other recipient gets it
             ' encrypted with ShKey.
             If Not IsNumeric(lblSendToParty.Tag) Then outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
@@ -111,6 +111,8 @@ Partial Public Class FrmODBC
                 txtOutboxMessage.Focus()
             End If
         Catch ex As Exception
+            btSendMessage.Enabled = True
+            MsgBox("Message could not be sent: " & ex.Message)
         End Try
     End Sub
 
@@ -147,6 +149,8 @@ Partial Public Class FrmODBC
     End Sub
 
     Private Sub txtOutboxMessage_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtOutboxMessage.TextChanged
+        ' Runs after the text has changed, so the button follows the current text.
+        If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
     Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
