@@ -46,7 +46,7 @@ Partial Public Class FrmODBC
     Dim dtSalesVoucherDetailInbox As DataTable = New DataTable("dtSalesVoucherDetailInbox")
     Dim ShKey As String = CStr("YOUR_SHARED_KEY")
 
-    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As <MarshalAs(UnmanagedType.Bool)> Boolean
     Private pnlfriendListWidth As Int32 = 0
 
     Private ListViewWidth As Int32 = 0
