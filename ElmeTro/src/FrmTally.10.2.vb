@@ -38,6 +38,7 @@ Partial Public Class FrmTally
             ' If validation failed show error
             If Not e.IsValidInput Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtVdate.Focus()
                 txtVdate.SelectAll()
             Else
@@ -73,6 +74,7 @@ Partial Public Class FrmTally
             ' If validation failed show error
             If Not e.IsValidInput Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtVdateInbox.Focus()
                 txtVdateInbox.SelectAll()
             Else
@@ -110,6 +112,10 @@ Partial Public Class FrmTally
         End Try
     End Sub
 
+    Private Function JsonEscape(ByVal s As String) As String
+        Return s.Replace("\", "\\").Replace("""", "\""")
+    End Function
+
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         pnlVoucher.Visible = False
     End Sub
@@ -124,7 +130,7 @@ Partial Public Class FrmTally
         ' The recipient comes from subitem 10 of the selected row. The detail row supplies amount
         ' (1), parent (3), transby (4), chno (5) and chdate (6). An empty narration is sent as
         ' "-".
-        outMessage = "{""msgid"":""" & ms & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ListView2.SelectedItems(0).SubItems(10).Text & """,""vtype"":""" & lblVoucherType.Text & """,""vdate"":""" & lblVDate.Text & """,""eledger"":""" & LvVoucherDetail.Items(0).Text.ToString & """,""parent"":""" & LvVoucherDetail.Items(0).SubItems(3).Text.ToString & """,""transby"":""" & LvVoucherDetail.Items(0).SubItems(4).Text.ToString & """,""chdate"":""" & LvVoucherDetail.Items(0).SubItems(6).Text.ToString & """,""chno"":""" & LvVoucherDetail.Items(0).SubItems(5).Text.ToString & """,""amount"":""" & LvVoucherDetail.Items(0).SubItems(1).Text.ToString & """,""currency"":""" & dtCurrency.Rows(0).Item(0).ToString & """,""narration"":""" & IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text) & """}"
+        outMessage = "{""msgid"":""" & ms & """,""from"":""" & JsonEscape(CmbCompany.Text) & """,""to"":""" & JsonEscape(ListView2.SelectedItems(0).SubItems(10).Text) & """,""vtype"":""" & JsonEscape(lblVoucherType.Text) & """,""vdate"":""" & JsonEscape(lblVDate.Text) & """,""eledger"":""" & JsonEscape(LvVoucherDetail.Items(0).Text.ToString) & """,""parent"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(3).Text.ToString) & """,""transby"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(4).Text.ToString) & """,""chdate"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(6).Text.ToString) & """,""chno"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(5).Text.ToString) & """,""amount"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(1).Text.ToString) & """,""currency"":""" & JsonEscape(dtCurrency.Rows(0).Item(0).ToString) & """,""narration"":""" & JsonEscape(IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text).ToString) & """}"
         ' The receiver must hold the same ShKey to read the message.
         outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
         ' Disabled whether or not the send below happens.
