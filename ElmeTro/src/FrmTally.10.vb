@@ -70,6 +70,7 @@ Partial Public Class FrmTally
             Dim HasLoadInvoice As Boolean = False
             ' While the sales panel is open, no load runs.
             If pnlSales.Visible = True Then
+                LoadInvoiceInPorgress = False
                 Exit Sub
             End If
             pnlLoading.Visible = True
@@ -120,6 +121,7 @@ Partial Public Class FrmTally
                     Label2.Text = CFormData
                 Else
                     Dim VRnumber As String = ""
+                    Dim SkipCount As Integer = 0
                     With LvSalesOutBox
                         For i = 0 To dtSales.Rows.Count - 1
                             Try
@@ -144,6 +146,7 @@ Partial Public Class FrmTally
                                         ListViewAddSalesItem(dtSales.Rows(i)(0).ToString(), dtSales.Rows(i)(1).ToString(), dtSales.Rows(i)(2).ToString(), dtSales.Rows(i)(3).ToString(), dtSales.Rows(i)(4).ToString(), dtSales.Rows(i)(5).ToString(), dtSales.Rows(i)(6).ToString(), dtSales.Rows(i)(7).ToString(), dtSales.Rows(i)(8).ToString(), dtSales.Rows(i)(9).ToString(), dtSales.Rows(i)(10).ToString(), dtSales.Rows(i)(11).ToString(), dtSales.Rows(i)(12).ToString(), dtSales.Rows(i)(13).ToString(), dtSales.Rows(i)(14).ToString(), dtSales.Rows(i)(15).ToString(), dtSales.Rows(i)(16).ToString(), dtSales.Rows(i)(17).ToString(), dtSales.Rows(i)(18).ToString(), dtSales.Rows(i)(19).ToString(), dtSales.Rows(i)(20).ToString(), "")
                                     End If
                                 Else
+                                    SkipCount += 1
                                     Continue For
                                 End If
                                 ' Get Ledger
@@ -187,12 +190,12 @@ Partial Public Class FrmTally
                                 dtLedger.Clear()
                                 ' Deselects row i so the next row's auto-selection does not leave
                                 ' two rows selected.
-                                LvSalesOutBox.Items(i).Selected = False
+                                LvSalesOutBox.Items(i - SkipCount).Selected = False
                             Catch ex As Exception
                                 ' Any failure while handling a row removes the list item at index
                                 ' i; an error from that removal is ignored.
                                 Try
-                                    .Items(i).Remove()
+                                    .Items(i - SkipCount).Remove()
                                 Catch ex1 As Exception
 
                                 End Try
