@@ -59,13 +59,18 @@ Partial Public Class FrmTally
                 Dim strTransactionID As String = ""
                 If .Items.Count > 0 Then
                     strTransactionID = TransactionID
-                    ' The search text has quotes removed and commas turned into "$" before the
-                    ' lookup; no check runs for the very first row.
-                    strTransactionID = Replace(Replace(strTransactionID, """", ""), ",", "$")
-                    ' FindItemWithText does a prefix search on the main text only, starting at row
-                    ' 0, so any row whose transaction ID begins with the searched text counts as a
-                    ' duplicate and the new row is skipped.
-                    Dim _ItemFind As ListViewItem = LvVoucherInbox.FindItemWithText(strTransactionID, False, 0, True)
+                    ' The search text has quotes removed, as the stored row text does; no check
+                    ' runs for the very first row.
+                    strTransactionID = (strTransactionID & "").Replace("""", "")
+                    ' Only a row whose whole transaction ID matches the searched text counts as a
+                    ' duplicate, and then the new row is skipped.
+                    Dim _ItemFind As ListViewItem = Nothing
+                    For Each _Itm As ListViewItem In LvVoucherInbox.Items
+                        If String.Equals(_Itm.Text, strTransactionID, StringComparison.OrdinalIgnoreCase) Then
+                            _ItemFind = _Itm
+                            Exit For
+                        End If
+                    Next
 
                     If Not _ItemFind Is Nothing Then
                         Exit Sub
@@ -183,7 +188,8 @@ Partial Public Class FrmTally
                         ' the end of this method.
                         IsZedPost = False
                     Else
-                        ObjConMod.SetMappedItems(lblPartyNameInbox.Text, txtZedSaleToCode.Text, txtUserID.Text, "ZedSaleCode")
+                        ObjConMod.SetMappedItems(lblPartyNameSales.Text, txtZedSaleToCode.Text, txtUserID.Text, "ZedSaleCode")
+                        Zedcode = txtZedSaleToCode.Text
                     End If
 
                 End If
@@ -265,7 +271,7 @@ Partial Public Class FrmTally
             GUIDSalesInbox.Visible = False
             GUIDSalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(4).Text
             lblmasteridsalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(5).Text
-            lblmasteridsales.Visible = False
+            lblmasteridsalesInbox.Visible = False
 
 
             BtPostVoucherSalesInbox.Enabled = True
