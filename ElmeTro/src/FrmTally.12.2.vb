@@ -12,6 +12,7 @@ Imports agsXMPP.Xml.Dom
 Imports agsXMPP.protocol.iq.roster
 Imports System.Security.Cryptography
 Imports System.Web
+Imports System.Text.RegularExpressions
 Imports System.Configuration.Install
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
@@ -43,17 +44,17 @@ Partial Public Class FrmTally
             Dim Guid = txtUserID.Text & json.SelectToken("to").ToString.Replace("""", "") & json.SelectToken("id").ToString.Replace("""", "")
             ' outMsg is the text of json at this point, so every later change is a plain text
             ' replace over the whole serialized message.
-            Dim outMsg = json.ToString
             json.SelectToken("from").Replace(CmbCompany.Text)
+            Dim outMsg = json.ToString
             ' This replaces every occurrence of the "to" value with the party name, in any field,
             ' not only in "to".
             outMsg = outMsg.Replace(json.SelectToken("to").ToString.Replace("""", ""), Party)
             ' The key is renamed before the id value is swapped. A guard on `"id"` with its quotes
             ' leaves keys such as "msgid" untouched.
             outMsg = outMsg.Replace("""id""", """msgid""")
-            ' Any text equal to the id is replaced with Guid. With user U1, to ABC and id 17, Guid
+            ' The msgid value is replaced with Guid. With user U1, to ABC and id 17, Guid
             ' is "U1ABC17".
-            outMsg = outMsg.Replace(json.SelectToken("id").ToString.Replace("""", ""), Guid)
+            outMsg = Regex.Replace(outMsg, "(""msgid""\s*:\s*""?)" & Regex.Escape(json.SelectToken("id").ToString.Replace("""", "")) & "(?=[""\s,}]|$)", "${1}" & Guid.Replace("$", "$$"))
             ' The voucher type is mirrored for the receiver: Sales becomes Purchase, Payment
             ' becomes Receipt, and the reverse. The match ignores case, but the replace uses the
             ' type text exactly as it appears.
@@ -134,7 +135,7 @@ Partial Public Class FrmTally
                         End If
 
                     Else
-                        outMessage = "{""msgid"":""" & GUID & """,""from"":""" & CmbCompany.Text & """,""to"":""" & userId & """,""vtype"":""message"",""message"":""" & HttpUtility.UrlEncode(ObjConMod.GetSalesMessage(CmbCompany.Text, txtIpAdd.Text, txtPort.Text, lblPartyNameSales.Text.Replace("&&", "&"), "", lblVDateSales.Text, "", "", "", "", "", "", "", "", "", "", "", lblItemOutbox.Text, lblRateOutbox.Text, lblBatchNameSalesOutbox.Text, lblQtyOutbox.Text, lblUnitOutbox.Text, lblItemAmountSalesOutbox.Text, lblTaxNameOutBox.Text, lblTaxRateOutbox.Text, lblTaxAmountOutbox.Text, lblNetAmount.Text)) & """,""balance"":""" & GetBalance(lblPartyName.Text.Replace("&&", "&")) & """,""fromuser"":""" & txtUserID.Text & """}"
+                        outMessage = "{""msgid"":""" & GUID & """,""from"":""" & CmbCompany.Text & """,""to"":""" & userId & """,""vtype"":""message"",""message"":""" & HttpUtility.UrlEncode(ObjConMod.GetSalesMessage(CmbCompany.Text, txtIpAdd.Text, txtPort.Text, lblPartyNameSales.Text.Replace("&&", "&"), "", lblVDateSales.Text, "", "", "", "", "", "", "", "", "", "", "", lblItemOutbox.Text, lblRateOutbox.Text, lblBatchNameSalesOutbox.Text, lblQtyOutbox.Text, lblUnitOutbox.Text, lblItemAmountSalesOutbox.Text, lblTaxNameOutBox.Text, lblTaxRateOutbox.Text, lblTaxAmountOutbox.Text, lblNetAmount.Text)) & """,""balance"":""" & GetBalance(lblPartyNameSales.Text.Replace("&&", "&")) & """,""fromuser"":""" & txtUserID.Text & """}"
 
                     End If
                     Dim Post As Integer = 1
@@ -223,6 +224,7 @@ Partial Public Class FrmTally
                     If File.Exists(VoucherFileInbox) Then
                         Dim FileReaderInbox As New StreamReader(VoucherFileInbox)
                         Dim DataInbox As String = ""
+                        Try
                         While FileReaderInbox.Peek <> -1
                             Dim messageInbox As String = FileReaderInbox.ReadLine()
                             Dim CDealIdxDetailInbox() As String = messageInbox.Split(",")
@@ -239,7 +241,9 @@ Partial Public Class FrmTally
                                 End If
                             End If
                         End While
-                        FileReaderInbox.Close()
+                        Finally
+                            FileReaderInbox.Close()
+                        End Try
                         Dim FileWriterInbox As New StreamWriter(VoucherFileInbox)
                         FileWriterInbox.Write(DataInbox)
                         FileWriterInbox.Close()
@@ -301,6 +305,7 @@ Partial Public Class FrmTally
                     If File.Exists(VoucherFileInbox) Then
                         Dim FileReaderInbox As New StreamReader(VoucherFileInbox)
                         Dim DataInbox As String = ""
+                        Try
                         While FileReaderInbox.Peek <> -1
                             Dim messageInbox As String = FileReaderInbox.ReadLine()
                             Dim CDealIdxDetailInbox() As String = messageInbox.Split(",")
@@ -313,7 +318,9 @@ Partial Public Class FrmTally
                                 End If
                             End If
                         End While
-                        FileReaderInbox.Close()
+                        Finally
+                            FileReaderInbox.Close()
+                        End Try
                         Dim FileWriterInbox As New StreamWriter(VoucherFileInbox)
                         FileWriterInbox.Write(DataInbox)
                         FileWriterInbox.Close()
