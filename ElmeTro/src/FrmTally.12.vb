@@ -12,13 +12,14 @@ Partial Public Class FrmTally
 
 #Region "Other Function"
     Private Sub ListViewSalesOutBoxZedSales(ByVal Item As String, ByVal Qty As String, ByVal SaleFromCode As String, ByVal SalesToCode As String, ByVal ItemDesc As String, ByVal BatchDetail As String, ByVal VoucherNumber As String)
+        ' The label is overwritten when batch mode is on and restored at 179 after the sort,
+        ' or in the Catch if the listing fails.
+        Dim tmpItemDesc As String = lblItemDescSalesOutbox.Text
         Try
             Dim idx As Integer
             Dim jsonResponse As JObject
             ' Every serial row shows a quantity of 1, whatever Qty was passed in.
             Qty = 1
-            ' The label is overwritten when batch mode is on and restored at 179 after the sort.
-            Dim tmpItemDesc As String = lblItemDescSalesOutbox.Text
             Dim TransactionType As String
             If ChkBatchIMEI.Checked = True Then
                 lblItemDescSalesOutbox.Text = ""
@@ -72,7 +73,7 @@ Partial Public Class FrmTally
                 For i = 0 To WordArr.Length - 1
                     IsDuplicate = False
                     If Trim(WordArr(i)).ToString = "" Then
-                        GoTo IMEIrecordedExit
+                        Continue For
                     End If
                     lviDetail(i) = .Items.Add(SaleFromCode)
                     lviDetail(i).SubItems.Add(SalesToCode)
@@ -82,9 +83,12 @@ Partial Public Class FrmTally
                     lviDetail(i).SubItems.Add(Format(CDate(txtVDateSales.Text), "yyyyMMdd"))
 
                     ' The search runs before this row's serial is added at 103, so it can only
-                    ' match rows already listed. It is a prefix search over subitems, so a serial
-                    ' that begins another row's text also counts as a duplicate.
-                    Dim item1 As ListViewItem = LvZedSalesOutbox.FindItemWithText(WordArr(i), True, 0, True)
+                    ' match rows already listed. Only the IMEI column of each row is compared, and
+                    ' the whole serial must match.
+                    Dim item1 As ListViewItem = Nothing
+                    For Each prevItem As ListViewItem In LvZedSalesOutbox.Items
+                        If prevItem.SubItems.Count > 4 AndAlso prevItem.SubItems(4).Text = WordArr(i) Then item1 = prevItem
+                    Next
                     If item1 Is Nothing = False Then
                         IsDuplicate = True
                     End If
@@ -94,10 +98,9 @@ Partial Public Class FrmTally
                         Dim IsIMEIValid As Boolean = False
                         Dim v As Integer = 0
                         ' Exit For leaves v on the matching entry, and 118, 132 and 159 read that
-                        ' same entry. The match is a Contains test, so a serial found anywhere
-                        ' inside validIMEI counts as valid.
+                        ' same entry. The serial must equal one entry of the validIMEI list to count as valid.
                         For v = 0 To jsonResponse.SelectToken("validIMEIList").Count - 1
-                            If jsonResponse.SelectToken("validIMEIList")(v).SelectToken("validIMEI").ToString.Contains(WordArr(i)) Then
+                            If Array.Exists(jsonResponse.SelectToken("validIMEIList")(v).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "").Split(","c), Function(s) s.Trim = WordArr(i).Trim) Then
                                 UpdateLabelText("Validating IMEI " + WordArr(i))
                                 LvZedSalesOutbox.Items(lviDetail(i).Index).Text = jsonResponse.SelectToken("validIMEIList")(v).SelectToken("skuCode").ToString.Replace("""", "").Trim
                                 lviDetail(i).SubItems.Add(jsonResponse.SelectToken("validIMEIList")(v).SelectToken("skuCode").ToString.Replace("""", "").Trim)
@@ -179,6 +182,8 @@ IMEIrecordedExit:
             End With
             Exit Sub
         Catch ex As Exception
+            lblItemDescSalesOutbox.Text = tmpItemDesc
+            UpdateLabelText(ex.Message)
         End Try
     End Sub
 
