@@ -88,10 +88,10 @@ Partial Public Class FrmTally
                         End Try
                         R(1) = items(i).ToString()
                     Else
-                        ' A mapped name is expected to exist in the stock items, which have no
-                        ' local fallback here. Column 2 of dtItems is $BaseUnits.
+                        ' A mapped name missing from the stock items gives no base unit.
+                        ' Column 2 of dtItems is $BaseUnits.
                         Dim drr() As Data.DataRow = dtItems.Select("$Name='" + Replace(s, "'", "''") + "'")
-                        s2 = drr(0)(2).ToString()
+                        If drr.Length > 0 Then s2 = drr(0)(2).ToString()
                         R(1) = s
                     End If
                     Try
@@ -402,7 +402,7 @@ Partial Public Class FrmTally
                                 dt = dt1.Rows(i)(1).ToString()
                                 ' This shows the full month name, unlike the sales list, which
                                 ' cuts it to three letters.
-                                dt = dt.Substring(6, 2) & "-" & MonthName(Val(dt.Substring(4, 2))) & "-" & dt.Substring(0, 4)
+                                If dt.Length >= 8 Then dt = dt.Substring(6, 2) & "-" & MonthName(Val(dt.Substring(4, 2))) & "-" & dt.Substring(0, 4)
                                 LSTITEMS(i).SubItems.Add(dt)
                             ElseIf j = 16 Then
                                 LSTITEMS(i).SubItems.Add(dt1.Rows(i)(14).ToString())
@@ -421,7 +421,7 @@ Partial Public Class FrmTally
                             ' only when it has more than 10. A first field of exactly "always"
                             ' posts the row at once and "never" drops it. Any other value,
                             ' including a different case, leaves it listed.
-                            Dim vtype() As String = dtTemp.Rows(0)(1).ToString().Split(",")
+                            Dim vtype() As String = If(dtTemp.Rows.Count > 0, dtTemp.Rows(0)(1).ToString(), "").Split(",")
                             If vtype.Length > 10 Then
                                 If vtype(0) = "always" Then
                                     ' Rows are appended, so the last item is the one just added.
