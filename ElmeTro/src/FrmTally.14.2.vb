@@ -105,7 +105,7 @@ Partial Public Class FrmTally
                 Dim FileLoc As String = ""
                 FileLoc = ObjConMod.LocalFolder & "\" & txtUserID.Text & "VoucherInbox.txt"
                 If File.Exists(FileLoc) Then
-                    Dim objReader As New StreamReader(FileLoc)
+                    Using objReader As New StreamReader(FileLoc)
                     Dim sLine As String
                     Dim strdata As String = ""
                     Do While objReader.Peek() <> -1
@@ -133,6 +133,7 @@ Partial Public Class FrmTally
                     Dim objWriter As New System.IO.StreamWriter(FileLoc)
                     objWriter.Write(strdata)
                     objWriter.Close()
+                    End Using
                 End If
                 ' The selection is read again after the file rewrite, so the list item must not be
                 ' removed before this point. Removal comes last, using the index saved earlier.
@@ -145,7 +146,7 @@ Partial Public Class FrmTally
                 End If
                 LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(selvoucherindex))
                 If chkAsk.Checked Then
-                    ObjConMod.UpdatePartyStatus(CmbCompany.Text, lblPartyName.Text, "never", ipadd, 2, txtPort.Text)
+                    ObjConMod.UpdatePartyStatus(CmbCompany.Text, lblPartyNameInbox.Text, "never", ipadd, 2, txtPort.Text)
                 End If
                 pnlVoucherInbox.Visible = False
 
@@ -283,7 +284,7 @@ Partial Public Class FrmTally
                 Dim FileLoc As String = ""
                 FileLoc = ObjConMod.LocalFolder & "\" & txtUserID.Text & "VoucherInbox.txt"
                 If File.Exists(FileLoc) Then
-                    Dim objReader As New StreamReader(FileLoc)
+                    Using objReader As New StreamReader(FileLoc)
                     Dim sLine As String
                     Dim strdata As String = ""
                     Do While objReader.Peek() <> -1
@@ -301,6 +302,7 @@ Partial Public Class FrmTally
                     Dim objWriter As New System.IO.StreamWriter(FileLoc)
                     objWriter.Write(strdata)
                     objWriter.Close()
+                    End Using
                 End If
 
                 JidRecv = LvVoucherInbox.SelectedItems(0).SubItems(16).Text.Replace(Chr(34), "") & "@" & Srvr
@@ -425,6 +427,8 @@ Partial Public Class FrmTally
             btSendMessage.Enabled = True
         Catch ex As Exception
 
+        Finally
+            btSendMessage.Enabled = True
         End Try
 
     End Sub
@@ -457,7 +461,7 @@ Partial Public Class FrmTally
                 ' Socket sends are logged to a separate "httpMessage.txt" file per party, not to
                 ' the chat log that SendMessage appends to.
                 Dim strPath = ObjConMod.LocalFolder & "\" & txtUserID.Text & ToParty & "httpMessage.txt"
-                Dim strlogtext As String = "You ->  " & txtOutboxMessage.Text & vbCrLf & vbCrLf
+                Dim strlogtext As String = "You ->  " & MsgStr & vbCrLf & vbCrLf
                 Dim objWriter As New System.IO.StreamWriter(strPath, True)
                 objWriter.Write(strlogtext)
                 objWriter.Close()
