@@ -33,6 +33,7 @@ Partial Public Class FrmTally
             End If
             If Not e.IsValidInput Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtVdate.Focus()
                 txtVdate.SelectAll()
             Else
@@ -60,6 +61,7 @@ Partial Public Class FrmTally
             End If
             If Not e.IsValidInput Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtVdateInbox.Focus()
                 txtVdateInbox.SelectAll()
             Else
@@ -84,12 +86,13 @@ Partial Public Class FrmTally
     Private Sub LvVoucherInbox_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles LvVoucherInbox.ColumnClick
         Try
             ' Columns(e.Column).ListView is the owning list, so every column flips the same
-            ' Sorting setting. Without a custom sorter the list sorts by the first column's text.
+            ' Sorting setting. The column sorter then orders the list by the clicked column's text.
             If LvVoucherInbox.Columns(e.Column).ListView.Sorting = SortOrder.Ascending Then
                 LvVoucherInbox.Columns(e.Column).ListView.Sorting = SortOrder.Descending
             Else
                 LvVoucherInbox.Columns(0).ListView.Sorting = SortOrder.Ascending
             End If
+            LvVoucherInbox.ListViewItemSorter = New InboxColumnSorter(e.Column, LvVoucherInbox.Sorting)
         Catch en As Exception
         End Try
 
@@ -101,15 +104,15 @@ Partial Public Class FrmTally
 
 
     Private Function PostMessage() As Boolean
-        ' "hh" is the 12-hour clock, so 14:05:09.123 gives a time part of 020509123.
-        Dim mgid As String = DateTime.Now.ToString("yyyyMMddhhmmssfff")
+        ' "HH" is the 24-hour clock, so 14:05:09.123 gives a time part of 140509123.
+        Dim mgid As String = DateTime.Now.ToString("yyyyMMddHHmmssfff")
         ' This needs a selected row in ListView2 with at least 11 subitems, a row in
         ' LvVoucherDetail with subitems up to index 6, and a row in dtCurrency. Otherwise indexing
         ' throws. Only the first detail row is sent, and an empty narration goes out as "-".
-        outMessage = "{""msgid"":""" & mgid & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ListView2.SelectedItems(0).SubItems(10).Text & """,""vtype"":""" & lblVoucherType.Text & """,""vdate"":""" & lblVDate.Text & """,""eledger"":""" & LvVoucherDetail.Items(0).Text.ToString() & """,""parent"":""" & LvVoucherDetail.Items(0).SubItems(3).Text.ToString() & """,""transby"":""" & LvVoucherDetail.Items(0).SubItems(4).Text.ToString() & """,""chdate"":""" & LvVoucherDetail.Items(0).SubItems(6).Text.ToString() & """,""chno"":""" & LvVoucherDetail.Items(0).SubItems(5).Text.ToString() & """,""amount"":""" & LvVoucherDetail.Items(0).SubItems(1).Text.ToString() & """,""currency"":""" & dtCurrency.Rows(0).Item(0).ToString() & """,""narration"":""" & IIf(txtNarration.Text.ToString() = "", "-", txtNarration.Text) & """}"
+        outMessage = "{""msgid"":""" & mgid & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & JsonText(ListView2.SelectedItems(0).SubItems(10).Text) & """,""vtype"":""" & JsonText(lblVoucherType.Text) & """,""vdate"":""" & JsonText(lblVDate.Text) & """,""eledger"":""" & JsonText(LvVoucherDetail.Items(0).Text.ToString()) & """,""parent"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(3).Text.ToString()) & """,""transby"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(4).Text.ToString()) & """,""chdate"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(6).Text.ToString()) & """,""chno"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(5).Text.ToString()) & """,""amount"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(1).Text.ToString()) & """,""currency"":""" & JsonText(dtCurrency.Rows(0).Item(0).ToString()) & """,""narration"":""" & JsonText(CStr(IIf(txtNarration.Text.ToString() = "", "-", txtNarration.Text))) & """}"
         ' The receiver needs the same ShKey to read the message.
         outMessage = EncryptWithKey(outMessage, ShKey)
-        ' Nothing in this method enables the button again.
+        ' The button is enabled again only when the message cannot be sent.
         Button1.Enabled = False
         Dim OnlineStatus As Boolean
         Dim xcnt As Integer = 1
@@ -118,8 +121,36 @@ Partial Public Class FrmTally
             xmpp.Send(New Message(New Jid(JidRecv),
                            MessageType.chat,
                            outMessage))
+            OnlineStatus = True
+        Else
+            MessageBox.Show("Not connected. The voucher was not sent.", "Voucher Not Sent", MessageBoxButtons.OK)
+            Button1.Enabled = True
         End If
         Return OnlineStatus
     End Function
+
+    Private Function JsonText(ByVal s As String) As String
+        Dim q As String = Newtonsoft.Json.JsonConvert.ToString(s)
+        Return q.Substring(1, q.Length - 2)
+    End Function
+
+    Private Class InboxColumnSorter
+        Implements System.Collections.IComparer
+        Private ReadOnly col As Integer
+        Private ReadOnly order As SortOrder
+        Public Sub New(ByVal column As Integer, ByVal direction As SortOrder)
+            col = column
+            order = direction
+        End Sub
+        Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
+            Dim a As ListViewItem = CType(x, ListViewItem)
+            Dim b As ListViewItem = CType(y, ListViewItem)
+            Dim ta As String = If(col < a.SubItems.Count, a.SubItems(col).Text, "")
+            Dim tb As String = If(col < b.SubItems.Count, b.SubItems(col).Text, "")
+            Dim result As Integer = String.Compare(ta, tb)
+            If order = SortOrder.Descending Then result = -result
+            Return result
+        End Function
+    End Class
 
 End Class
