@@ -39,7 +39,7 @@ Partial Public Class FrmTally
         End If
         ' Runs after every key. Send stays disabled while the text, with line breaks removed and
         ' trimmed, is empty.
-        If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
+        If Len(Trim(Replace(Replace(txtOutboxMessage.Text, vbCrLf, ""), vbLf, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
     Private Sub txtOutboxMessage_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtOutboxMessage.KeyUp
@@ -230,9 +230,9 @@ Partial Public Class FrmTally
                 ' break.
                 Dim fileReader As String = LocalFolder & "\" & txtUserID.Text & "" & "notification.txt"
                 If File.Exists(fileReader) Then
-                    Dim objReader As New StreamReader(fileReader)
-                    Dim sLine As String = ""
                     Dim strReader As String = ""
+                    Using objReader As New StreamReader(fileReader)
+                    Dim sLine As String = ""
                     Do While objReader.Peek <> -1
                         sLine = objReader.ReadLine()
                         If sLine.Trim <> "" Then
@@ -242,7 +242,7 @@ Partial Public Class FrmTally
                     Loop
                     ' The reader must be closed before the writer opens the same path. The writer
                     ' then overwrites the file instead of appending.
-                    objReader.Close()
+                    End Using
 
                     Dim writer As New StreamWriter(fileReader)
                     writer.Write(strReader)
@@ -300,6 +300,7 @@ Partial Public Class FrmTally
                 MsgBox("Please check Internet.")
             End If
         Catch ex As Exception
+            MsgBox("Sorry! Failed to reject request. Please try again.")
         End Try
     End Sub
 
@@ -366,7 +367,7 @@ Partial Public Class FrmTally
         Dim ErrMsg As String = ""
         ' The label shows "&" doubled as "&&", so it is collapsed back before the name goes into
         ' the filter. A false return and zero rows both count as failure.
-        If PullData("", "Company", txtNewIp.Text, "$Name,$CountryName,$StateName,$Address,$MobileNumbers,$PhoneNumbers,$Email,$BooksFrom", "$Name=""" & ConverToEncode(lblCmpName.Text.Replace("&&", "&")) & """", dtCompany, ErrMsg, "", "", CInt(txtNewPort.Text)) = False Then
+        If PullData("", "Company", txtNewIp.Text, "$Name,$CountryName,$StateName,$Address,$MobileNumbers,$PhoneNumbers,$Email,$BooksFrom", "$Name=""" & ConverToEncode(lblCmpName.Text.Replace("&&", "&")) & """", dtCompany, ErrMsg, "", "", CInt(Val(txtNewPort.Text))) = False Then
             MsgBox("Please check tally. Tally and Company should be open.")
             Button12.Text = "Retry"
             Exit Sub
@@ -437,6 +438,7 @@ Partial Public Class FrmTally
         Else
             regKey.SetValue(txtUserID.Text & "fpv", "False")
         End If
+        regKey.Close()
     End Sub
 
     Private Sub chkStopSalesVoucher_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkStopSalesVoucher.CheckedChanged
@@ -446,6 +448,7 @@ Partial Public Class FrmTally
         Else
             regKey.SetValue(txtUserID.Text & "fsv", "False")
         End If
+        regKey.Close()
     End Sub
 
     Private Sub LvSetting_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
