@@ -58,14 +58,14 @@ Partial Public Class FrmTally
                         ' narration inside a hand-built JSON string.
                         outMessage = "{""msgid"":""" & GUIDSent & """,""from"":""" & CmbCompany.Text & """,""to"":""" & tousr & """,""vtype"":""message"",""message"":""" & HttpUtility.UrlEncode("Dear <B>" & lblPartyName.Text & "</b>, your account has been debited with <b><i>" & dtCurrency.Rows(0)(0).ToString & " " & LvVoucherDetail.Items(0).SubItems(1).Text.ToString & " </b></i> by <b>" & CmbCompany.Text & "</b> on " & Format(CDate(txtVdate.Text.ToString), "dd-MMM-yyyy") & ", Payment By : " & LvVoucherDetail.Items(0).Text.ToString & " Ref/Chq No. " & LvVoucherDetail.Items(0).SubItems(5).Text.ToString & "<br><br>Narration : " & IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text)) & """,""balance"":""" & GetBalance(lblPartyName.Text.Replace("&&", "&")) & """,""fromuser"":""" & txtUserID.Text & """}"
 
-                        SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length - 1)) & "... Posted " & lblVoucherType.Text & " Voucher.", txtUserID.Text, tousr, txtPwd.Text)
+                        SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length)) & "... Posted " & lblVoucherType.Text & " Voucher.", txtUserID.Text, tousr, txtPwd.Text)
 
                     Else
 
                         ' LvVoucherDetail row 0 supplies every field: column 0 ledger, 1 amount, 3
                         ' parent, 4 transby, 5 cheque number, 6 cheque date. The recipient comes
                         ' from column 10 of the selected ListView2 row, so a row must be selected.
-                        outMessage = "{""msgid"":""" & GUIDSent & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ListView2.SelectedItems(0).SubItems.Item(10).Text & """,""vtype"":""" & lblVoucherType.Text & """,""vdate"":""" & lblVDate.Text & """,""eledger"":""" & LvVoucherDetail.Items(0).Text.ToString & """,""parent"":""" & LvVoucherDetail.Items(0).SubItems(3).Text.ToString & """,""transby"":""" & (LvVoucherDetail.Items(0).SubItems(4).Text.ToString) & """,""chdate"":""" & (LvVoucherDetail.Items(0).SubItems(6).Text.ToString) & """,""chno"":""" & (LvVoucherDetail.Items(0).SubItems(5).Text.ToString) & """,""amount"":""" & (LvVoucherDetail.Items(0).SubItems(1).Text.ToString) & """,""currency"":""" & dtCurrency.Rows(0)(0).ToString & """,""narration"":""" & IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text) & """,""fromuser"":""" & txtUserID.Text & """}"
+                        outMessage = "{""msgid"":""" & GUIDSent & """,""from"":""" & HttpUtility.JavaScriptStringEncode(CmbCompany.Text) & """,""to"":""" & ListView2.SelectedItems(0).SubItems.Item(10).Text & """,""vtype"":""" & lblVoucherType.Text & """,""vdate"":""" & lblVDate.Text & """,""eledger"":""" & LvVoucherDetail.Items(0).Text.ToString & """,""parent"":""" & LvVoucherDetail.Items(0).SubItems(3).Text.ToString & """,""transby"":""" & (LvVoucherDetail.Items(0).SubItems(4).Text.ToString) & """,""chdate"":""" & (LvVoucherDetail.Items(0).SubItems(6).Text.ToString) & """,""chno"":""" & (LvVoucherDetail.Items(0).SubItems(5).Text.ToString) & """,""amount"":""" & (LvVoucherDetail.Items(0).SubItems(1).Text.ToString) & """,""currency"":""" & dtCurrency.Rows(0)(0).ToString & """,""narration"":""" & HttpUtility.JavaScriptStringEncode(CStr(IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text))) & """,""fromuser"":""" & txtUserID.Text & """}"
                         outMessage = EncryptWithKey(outMessage, ShKey)
 
                     End If
@@ -173,8 +173,8 @@ Partial Public Class FrmTally
 
                         ' The inbox file holds one line per voucher, as "encrypted id,rest". The
                         ' voucher is already booked at this point, so an exception during cleanup
-                        ' leaves it booked but still listed. Such an exception is swallowed by the
-                        ' inner catch without logging.
+                        ' leaves it booked but still listed. Such an exception is shown in Label2
+                        ' and passed on to the outer catch, which logs it.
                         Dim Path = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
 
                         If System.IO.File.Exists(Path) Then
@@ -182,6 +182,7 @@ Partial Public Class FrmTally
                             Dim line As String = ""
                             Dim concatstring As String = ""
 
+                            Try
                             Do While sr.Peek() <> -1
                                 line = sr.ReadLine()
                                 ' A line without a comma has no parts(1), so that line raises the
@@ -201,9 +202,11 @@ Partial Public Class FrmTally
 
                                 End If
                             Loop
+                            Finally
                             ' The reader must be closed first, because the writer opens the same
                             ' file and overwrites it. If no lines remain, the file is left empty.
                             sr.Close()
+                            End Try
                             Dim sw As New System.IO.StreamWriter(Path)
                             sw.Write(concatstring)
                             sw.Close()
@@ -225,6 +228,8 @@ Partial Public Class FrmTally
                     End If
                 Catch ex As Exception
                     BtPostVoucherInbox.Enabled = True
+                    Label2.Text = ex.Message
+                    Throw
                 End Try
 
             ElseIf TypeOfVoucher = "Payment" Then
@@ -270,6 +275,7 @@ Partial Public Class FrmTally
                             Dim line As String = ""
                             Dim concatstring As String = ""
 
+                            Try
                             Do While sr.Peek() <> -1
                                 line = sr.ReadLine()
                                 Dim parts() As String = line.Split(",")
@@ -282,7 +288,9 @@ Partial Public Class FrmTally
 
                                 End If
                             Loop
+                            Finally
                             sr.Close()
+                            End Try
                             Dim sw As New System.IO.StreamWriter(Path)
                             sw.Write(concatstring)
                             sw.Close()
@@ -303,6 +311,8 @@ Partial Public Class FrmTally
                     End If
                 Catch ex As Exception
                     BtPostVoucherInbox.Enabled = True
+                    Label2.Text = ex.Message
+                    Throw
                 End Try
 
             ElseIf TypeOfVoucher = "Journal" Then
@@ -352,6 +362,7 @@ Partial Public Class FrmTally
                             Dim line As String = ""
                             Dim concatstring As String = ""
 
+                            Try
                             Do While sr.Peek() <> -1
                                 line = sr.ReadLine()
                                 Dim parts() As String = line.Split(",")
@@ -365,7 +376,9 @@ Partial Public Class FrmTally
 
                                 End If
                             Loop
+                            Finally
                             sr.Close()
+                            End Try
                             Dim sw As New System.IO.StreamWriter(Path)
                             sw.Write(concatstring)
                             sw.Close()
@@ -399,12 +412,14 @@ Partial Public Class FrmTally
                     End If
                 Catch ex As Exception
                     BtPostVoucherInbox.Enabled = True
+                    Label2.Text = ex.Message
+                    Throw
                 End Try
             End If
 
         Catch ex As Exception
             ' Only exceptions reaching this outer catch are logged, by appending to the per-user
-            ' errorlog file. The inner catches swallow their exceptions silently.
+            ' errorlog file. The inner catches pass their exceptions on to it.
             BtPostVoucherInbox.Enabled = True
             Dim sw As New System.IO.StreamWriter(LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "errorlog.txt", True)
             sw.Write("PostVoucher" & ex.Message & vbNewLine)
