@@ -48,12 +48,12 @@ Partial Public Class FrmTally
 
                 If LvVoucherDetail.InvokeRequired Then
                     Dim d As New ListViewPostItem_Delegate(AddressOf ListViewPostItem)
-                    ' BeginInvoke returns before ListViewPostItem runs, so when this path is taken
-                    ' the narration, bank visibility and any PostVoucher or SkipVoucher call below
-                    ' can run before the detail rows are added. The check is on LvVoucherDetail
+                    ' Invoke waits for ListViewPostItem to finish, so when this path is taken the
+                    ' detail rows are added before the narration, bank visibility and any
+                    ' PostVoucher or SkipVoucher call below. The check is on LvVoucherDetail
                     ' but the call goes through LvVoucherDetailInbox; both live on this form, so
                     ' either marshals to the same UI thread.
-                    LvVoucherDetailInbox.BeginInvoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
+                    LvVoucherDetailInbox.Invoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
                                                             Math.Abs(Val(LvVoucherInbox.SelectedItems(ItemNo).SubItems(4).Text)), _
                                                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(8).Text, _
                                                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(9).Text, _
@@ -100,7 +100,7 @@ Partial Public Class FrmTally
 
                 If LvVoucherDetail.InvokeRequired Then
                     Dim d As New ListViewPostItem_Delegate(AddressOf ListViewPostItem)
-                    LvVoucherDetailInbox.BeginInvoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
+                    LvVoucherDetailInbox.Invoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
                                                             Math.Abs(Val(LvVoucherInbox.SelectedItems(ItemNo).SubItems(4).Text)), _
                                                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(8).Text, _
                                                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(9).Text, _
@@ -148,7 +148,7 @@ Partial Public Class FrmTally
                     ' EXP rows pass column 13 as text without Val or Math.Abs, so the amount keeps
                     ' its sign. They also pass column 20 as the last argument, where Receipt and
                     ' Payment pass an empty string.
-                    LvVoucherDetailInbox.BeginInvoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
+                    LvVoucherDetailInbox.Invoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
                                                             strExpAmount, _
                                                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(8).Text, _
                                                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(9).Text, _
@@ -347,9 +347,9 @@ Partial Public Class FrmTally
     End Sub
     ''' <summary>
     ''' Fills dtCompany and dtBank from the server at txtIpAdd and txtPort and binds the bank
-    ''' combos. The form is shown only after both load and the company exists. Exceptions are
-    ''' swallowed, so a failure leaves the form unshown, and the return value is always an empty
-    ''' string.
+    ''' combos. The form is shown only after both load and the company exists. An exception is
+    ''' written to the error log, leaves the form unshown, and its message is returned;
+    ''' otherwise the return value is an empty string.
     ''' </summary>
     Private Function LoadCompany() As String
         Try
@@ -391,7 +391,10 @@ Retry:
                 GoTo Retry
             End If
         Catch ex As Exception
-
+            Dim objWrite As New System.IO.StreamWriter(ObjConMod.LocalFolder + "\" + ObjConMod.FileNameEncode(txtUserID.Text) + "errorlog.txt", True)
+            objWrite.Write("LoadCompany" + ex.Message + vbNewLine)
+            objWrite.Close()
+            Return ex.Message
         End Try
         Return ""
     End Function
