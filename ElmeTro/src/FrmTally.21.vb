@@ -31,6 +31,7 @@ Partial Public Class FrmTally
 
 
                     objReader = New StreamReader(FileName)
+                    Try
 
                     UPDTString = ""
                     Do While objReader.Peek() <> -1
@@ -49,9 +50,11 @@ Partial Public Class FrmTally
                             End If
                         End If
                     Loop
+                    Finally
                     ' The reader must be closed first, because the StreamWriter below reopens the
                     ' same file for overwrite and would fail while it is still open.
                     objReader.Close()
+                    End Try
                     objWriter = New StreamWriter(FileName)
                     objWriter.Write(UPDTString)
                     objWriter.Close()
@@ -124,9 +127,11 @@ Partial Public Class FrmTally
                 txtOutboxMessage.Enabled = True
                 ' The conversation panels take over the friend list's width less
                 ' pnlfriendListWidth, and the list collapses to zero. LinkLabel1 reverses this.
-                pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlFriendList.Width = 0
+                If pnlFriendList.Width > 0 Then
+                    pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlFriendList.Width = 0
+                End If
             End If
             txtOutboxMessage.Select(0, 0)
             txtOutboxMessage.Focus()
@@ -178,6 +183,8 @@ Partial Public Class FrmTally
             End If
             btSendMessage.Enabled = True
         Catch e As Exception
+            btSendMessage.Enabled = True
+            Label12.Text = "Message could not be sent."
         End Try
     End Sub
 
@@ -209,7 +216,7 @@ Partial Public Class FrmTally
                 ' file.
                 Dim FileName As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text & ToParty) & "httpMessage.txt"
                 '''rewrite msg file
-                Dim LogStr As String = "You ->  " & txtOutboxMessage.Text & vbCrLf & vbCrLf
+                Dim LogStr As String = "You ->  " & MsgStr & vbCrLf & vbCrLf
                 Dim objWriter As New System.IO.StreamWriter(FileName, True)
                 objWriter.Write(LogStr)
                 objWriter.Close()
@@ -227,7 +234,7 @@ Partial Public Class FrmTally
     Private Sub txtOutboxMessage_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtOutboxMessage.KeyDown
         If e.KeyCode = Keys.B AndAlso e.Modifiers = Keys.Control Then
 
-            If txtOutboxMessage.SelectionFont.Style = System.Drawing.FontStyle.Regular Then
+            If txtOutboxMessage.SelectionFont Is Nothing OrElse txtOutboxMessage.SelectionFont.Style = System.Drawing.FontStyle.Regular Then
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, System.Drawing.FontStyle.Bold)
             Else
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, System.Drawing.FontStyle.Regular)
