@@ -27,7 +27,7 @@ Partial Public Class FrmTally
                 ' Only the first row with this UserID is updated. When none match, success is
                 ' still shown, but the local table and the IP and port boxes keep their old
                 ' values.
-                Dim dt As DataRow() = ObjConMod.DtOnlineCompany.Select("UserID='" & txtUserID.Text & "'")
+                Dim dt As DataRow() = ObjConMod.DtOnlineCompany.Select("UserID='" & txtUserID.Text.Replace("'", "''") & "'")
                 If dt.Length > 0 Then
                     ObjConMod.DtOnlineCompany.Rows(ObjConMod.DtOnlineCompany.Rows.IndexOf(dt(0)))("IpAdd") = txtNewIp.Text
                     ' Stores the same rounded port text that was sent to the service.
@@ -54,6 +54,7 @@ Partial Public Class FrmTally
         Else
             regKey.SetValue(txtUserID.Text & "fpv", "False")
         End If
+        regKey.Close()
     End Sub
 
     Private Sub chkStopSalesVoucher_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkStopSalesVoucher.CheckedChanged
@@ -64,6 +65,7 @@ Partial Public Class FrmTally
         Else
             regKey.SetValue(txtUserID.Text & "fsv", "False")
         End If
+        regKey.Close()
     End Sub
     Private Sub LvSetting_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
 
@@ -124,6 +126,7 @@ Partial Public Class FrmTally
 
             If e.IsValidInput = False Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtFrmLedgerDate.Focus()
                 txtFrmLedgerDate.SelectAll()
             Else
