@@ -14,12 +14,12 @@ Partial Public Class FrmTally
     ''' </summary>
     Public Sub SalesImportSub()
 
+        Dim cn As OleDbConnection = Nothing
         Try
             Dim cnt As Integer = 0
             Dim FileName As String = ""
             Dim sql As String = ""
             Dim dt As New DataTable
-            Dim cn As OleDbConnection
             Dim constring As String
             Dim ofd As New OpenFileDialog
             Dim VchNo As String
@@ -258,7 +258,7 @@ Partial Public Class FrmTally
                                 ' OUTPUT in any casing.
                                 Dim posted As Boolean = ObjConMod.PostSalesVchImportUtility(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(LedgName), ObjConMod.ConverToEncode(Item), Qty, Unit, Rate,
                                                                                              ObjConMod.ConverToEncode(Replace(Replace((TaxType).ToUpper(), "OUTPUT", "INPUT"), "OUT PUT", "IN PUT")), TaxRate, TotalTax.ToString, TotalTotalAmt,
-                                                                                             txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(nar) & "ÿ" & VchRefNo, Date1, Format(Now, "yyyyMMddHHmmssfff" & VchNo),
+                                                                                             txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(nar) & "ÿ" & VchRefNo, Date1, Format(Now, "yyyyMMddHHmmssfff") & VchNo,
                                                                                              ObjConMod.ConverToEncode(TAXPARENT), NetAmt, Bill, Godown, ObjConMod.ConverToEncode(Mailing_addressLine), "", Mailing_addressline2, Mailing_Country, LedgGST, B, VchType,
                                                                                              GSTNNo, Mailing_addressline2, Mailing_State, HSNCODE, ITEMMASTERIGST, SalesLedger, RoundOff, SALESTYPE, MultiSalesLedger, OpeningStock, OpeningRate,
                                                                                              OpeningValue, GSTRegistrationType, BillRefernceType, BillRefernceNo, BillRefernceAmount, PartyName, BuyerAddress, BuyerAddress1, BuyerCountry, BuyerStateName,
@@ -295,6 +295,7 @@ Partial Public Class FrmTally
 
                             LedgName = Trim(row("Name").ToString())
                             Date1 = Trim(row("Date").ToString())
+                            nar = ""
 
 
 
@@ -320,6 +321,7 @@ Partial Public Class FrmTally
                             BuyerGstRegistrationType = Trim(row("Buyer_GstRegistrationType").ToString)
                             BuyerGSTINNo = Trim(row("Buyer_GSTINNO").ToString)
                             MultiSalesLedger = ""
+                            SalesLedger = ""
 
                             If row(42).ToString().ToUpper = "Y" Then
                                 SalesLedger = row(41).ToString
@@ -419,7 +421,7 @@ Partial Public Class FrmTally
                         ' Only the first row's VchType is sent for this last voucher.
                         Dim posted As Boolean = ObjConMod.PostSalesVchImportUtility(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(LedgName), ObjConMod.ConverToEncode(Item), Qty, Unit, Rate,
                                                                                    ObjConMod.ConverToEncode(Replace(Replace((TaxType).ToUpper(), "OUTPUT", "INPUT"), "OUT PUT", "IN PUT")), TaxRate, TotalTax.ToString, TotalTotalAmt,
-                                                                                   txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(nar & "ÿ" & VchRefNo), Date1, Format(Now, "yyyyMMddHHmmssfff" & VchNo),
+                                                                                   txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(nar & "ÿ" & VchRefNo), Date1, Format(Now, "yyyyMMddHHmmssfff") & VchNo,
                                                                                    ObjConMod.ConverToEncode(TAXPARENT), NetAmt, Bill, Godown, ObjConMod.ConverToEncode(Mailing_addressLine), "", Mailing_addressline2, Mailing_Country, LedgGST, B, VchType.Split(",")(0),
                                                                                    GSTNNo, Mailing_addressline2, Mailing_State, HSNCODE, ITEMMASTERIGST, SalesLedger, RoundOff, SALESTYPE, MultiSalesLedger, OpeningStock, OpeningRate,
                                                                                    OpeningValue, GSTRegistrationType, BillRefernceType, BillRefernceNo, BillRefernceAmount, PartyName, BuyerAddress, BuyerAddress1, BuyerCountry, BuyerStateName,
@@ -456,6 +458,7 @@ Partial Public Class FrmTally
         Catch ex As Exception
             ' Any failure lands here. Vouchers already posted stay marked Y, but their count is
             ' not shown.
+            If cn IsNot Nothing Then cn.Close()
             MsgBox("Not Imported.Please Check Tally or Excel file.")
         End Try
 
