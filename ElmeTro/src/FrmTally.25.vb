@@ -14,7 +14,7 @@ Partial Public Class FrmTally
         Dim conStr As String = String.Empty
         ' Any extension other than .xls or .xlsx leaves conStr empty, so opening the connection
         ' below fails.
-        Select Case Extension
+        Select Case Extension.ToLowerInvariant()
             Case ".xls"
                 ' The file path fills placeholder {0} and HDR fills {1}; HDR=YES makes the first
                 ' row the column names.
