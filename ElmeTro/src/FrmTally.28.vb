@@ -122,6 +122,7 @@ Partial Public Class FrmTally
                 .View = View.Details
             End With
         Catch ex As Exception
+            MsgBox("Unable to load voucher type mappings." & vbCrLf & ex.Message)
         End Try
     End Sub
     Private Sub LoadVoucherTypeString()
@@ -237,7 +238,7 @@ Partial Public Class FrmTally
                 If Not ObjConMod.PullData(ObjConMod.ConverToEncode(CmbCompany.Text), " Groups ", txtIpAdd.Text, " $Name ", "", dtExpGroupNew, errmsg, "", "", txtPort.Text, "") Then
                     Label2.Text = "Please Check Tally."
                 Else
-                    If dtExpGroup.Rows.Count = 0 Then
+                    If dtExpGroupNew.Rows.Count = 0 Then
                         Label2.Text = "Please Check Tally."
                     End If
                     ' Clearing DataSource first makes the combo rebind to the freshly pulled table
@@ -273,6 +274,7 @@ Partial Public Class FrmTally
                 Exit Sub
             End If
             For i = 0 To lvVoucherType.SelectedItems.Count - 1
+              Try
                 ' The list box is bound to dtVoucherType, so each selected item is a DataRowView.
                 ' Index 0 is $Name because it is first in the pulled field list, so reordering
                 ' that list changes what gets mapped.
@@ -284,6 +286,9 @@ Partial Public Class FrmTally
                 Else
                     MsgBox("Sorry ! Unable to updated " & VoucherTypeName & ". Try Again.")
                 End If
+              Catch ex As Exception
+                MsgBox("Sorry ! Unable to update voucher type. Try Again." & vbCrLf & ex.Message)
+              End Try
             Next
         Catch ex As Exception
 
