@@ -54,7 +54,7 @@ Partial Public Class FrmTally
                         .Cell(Count, 3).Text = "SkuQty(SkuCode Wise)"
                         .Cell(Count, 4).Text = "IMEI NO"
                         For s As Integer = 0 To JsonObject.SelectToken("saleItemList").Count - 1
-                            For t As Integer = 0 To JsonObject.SelectToken("saleItemList")(s).SelectToken("skuCode").Count - 1
+                            For t As Integer = 0 To 0
                                 ' ToString keeps JSON quotes, so they are stripped before
                                 ' splitting on commas. Each IMEI gets its own row with a quantity
                                 ' of 1.
@@ -126,9 +126,12 @@ Partial Public Class FrmTally
                 MsgBox("Data not available.")
             End Try
         Catch ex As Exception
+            MsgBox(ex.Message)
+            UpdateLabelText(ex.Message)
+            Exit Sub
         End Try
-        ' The outer Try swallows every error, so this runs whenever the earlier steps finish or
-        ' fail.
+        ' Errors caught by the outer Try are reported and end the load, so this runs when the
+        ' earlier steps finish or the service returns "FAILED".
         UpdateLabelText("Load Complete")
     End Sub
 
@@ -169,7 +172,7 @@ Partial Public Class FrmTally
                     If .Items(i).Selected Then
                         ' Each selected row becomes one CRLF-ended line of tab-separated fields.
                         s += .Items(i).Text
-                        For j As Integer = 0 To .Items(i).SubItems.Count - 1
+                        For j As Integer = 1 To .Items(i).SubItems.Count - 1
                             s += vbTab + .Items(i).SubItems(j).Text
                         Next
                         s += vbCrLf
@@ -266,6 +269,9 @@ Partial Public Class FrmTally
                 MsgBox("Data not available.")
             End Try
         Catch ex As Exception
+            MsgBox(ex.Message)
+            UpdateLabelText(ex.Message)
+            Exit Sub
         End Try
         UpdateLabelText("Load Complete")
     End Sub
