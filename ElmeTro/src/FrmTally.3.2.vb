@@ -9,10 +9,10 @@ Partial Public Class FrmTally
     Inherits System.Windows.Forms.Form
 
 #Region "MDI Related"
-    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
     Private Sub FrmTally_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        BringWindowToTop(CLng(Me.Handle))
+        BringWindowToTop(Me.Handle)
     End Sub
 
 
@@ -129,7 +129,7 @@ Partial Public Class FrmTally
             Me.BringToFront()
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 
