@@ -14,7 +14,7 @@ Partial Public Class FrmTally
     ''' Declare statements are implicitly Shared, so this call needs no instance of the form. It
     ''' binds to the Win32 user32 library and can only run on Windows.
     ''' </summary>
-    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As Long
 #Region "Declarations"
 
 #End Region
