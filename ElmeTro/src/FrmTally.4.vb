@@ -20,14 +20,15 @@ Partial Public Class FrmTally
 
 
     ''' <summary>
-    ''' Holding Ctrl cancels the close, but CloseCurrentForm still runs, so the chat connection is
-    ''' closed whether or not the window stays open.
+    ''' Holding Ctrl cancels the close, and CloseCurrentForm then does not run, so the chat
+    ''' connection stays open while the window stays open.
     ''' </summary>
     Private Sub FrmQuery_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If My.Computer.Keyboard.CtrlKeyDown Then
             e.Cancel = True
+        Else
+            CloseCurrentForm()
         End If
-        CloseCurrentForm()
     End Sub
 
     Public Sub CloseCurrentForm()
@@ -86,7 +87,7 @@ Partial Public Class FrmTally
 
     Private Sub FrmQuery_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Any exception ends the load at that point, and the steps after it, such as loading
-        ' vouchers and BringToFront, are skipped without notice.
+        ' vouchers and BringToFront, are skipped; the error message is shown to the user.
         Try
             Label15.Text = "ElmeTro Version " & AccVersion & " - For Tally Users"
             CheckForIllegalCrossThreadCalls = False
@@ -158,7 +159,7 @@ Partial Public Class FrmTally
             BringToFront()
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub
