@@ -17,7 +17,7 @@ Partial Public Class FrmTally
             Else
                 If pres.From.User <> pres.To.User Then
                     If pres.Type = PresenceType.subscribe Then
-                        Dim dr() As DataRow = dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerID='" & pres.From.User & "'")
+                        Dim dr() As DataRow = dtRoaster.Select("CompanyID='" & txtUserID.Text.Replace("'", "''") & "' and LedgerID='" & pres.From.User.Replace("'", "''") & "'")
                         If dr.Length > 0 Then
                             p.To = New Jid(pres.From.Bare)
                             p.Type = PresenceType.subscribed
@@ -52,11 +52,12 @@ Partial Public Class FrmTally
                                 Dim rs As System.IO.StreamReader = New StreamReader(strnotfile)
                                 Dim chk As Boolean = False
                                 Dim mg As String = ""
+                                Try
                                 Do Until rs.Peek() = -1
                                     mg = rs.ReadLine()
                                     If mg.Trim <> "" Then
                                         Dim msg() As String = DecryptWithKey(mg, ShKey).Split(New Char() {"ø"c})
-                                        If msg.Length > 1 Then
+                                        If msg.Length > 2 Then
                                             If msg(1) = "frndrequest" And msg(2) = pres.From.User Then
                                                 chk = True
                                                 Exit Do
@@ -66,7 +67,9 @@ Partial Public Class FrmTally
                                         End If
                                     End If
                                 Loop
-                                rs.Close()
+                                Finally
+                                    rs.Close()
+                                End Try
                                 If chk = False Then
                                     Dim sw As System.IO.StreamWriter = New System.IO.StreamWriter(strnotfile, True)
                                     sw.Write(vbCrLf & EncryptWithKey(strnnotdatadec, ShKey))
@@ -160,6 +163,7 @@ Partial Public Class FrmTally
     Private Sub Thread_Process_Alert(ByVal Message As String)
         Try
             Dim thd As New Thread(AddressOf ProcessAlert)
+            thd.SetApartmentState(ApartmentState.STA)
             thd.Priority = ThreadPriority.Lowest        'set lowest priority for GUI responsiveness
             thd.IsBackground = True     'must set to True to close form
             thd.Name = Message
@@ -173,7 +177,7 @@ Partial Public Class FrmTally
         fm.Tag = System.Threading.Thread.CurrentThread.Name
         fm.DesktopLocation = New Point(My.Computer.Screen.Bounds.Size.Width - fm.Width, My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height - My.Computer.Screen.WorkingArea.Height) - fm.Height)
         Try
-            fm.Show()
+            Application.Run(fm)
 
         Catch ex As Exception
         End Try
