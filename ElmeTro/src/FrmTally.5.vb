@@ -50,9 +50,9 @@ Partial Public Class FrmTally
                         xreader.Close()
                     Else
                         Try
-                            ' If any column is DBNull, the assignment throws and the empty Catch
-                            ' skips the login. The tag stays "Register", and fields assigned
-                            ' before the failure stay set.
+                            ' If any column is DBNull, the assignment throws, the login is skipped
+                            ' and the error is shown. The tag stays "Register", and the cached
+                            ' fields are cleared.
                             ZedLoginID = xreader.Item("LoginID")
                             AuthPWD = xreader.Item("Pwd")
                             ZedApiUrl = xreader.Item("APIUrl")
@@ -63,6 +63,8 @@ Partial Public Class FrmTally
                             PicLogoZenbenor.Image = My.Resources.registeredjalrorias
                             PicLogoZenbenor.Tag = "Registered"
                         Catch ex As Exception
+                            ZedLoginID = "" : AuthPWD = "" : JalroRiaFromCode = ""
+                            MsgBox(ex.Message)
                         End Try
                         xreader.Close()
                     End If
@@ -114,7 +116,7 @@ Partial Public Class FrmTally
                 End If
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 
