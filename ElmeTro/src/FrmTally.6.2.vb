@@ -33,7 +33,7 @@ Partial Public Class FrmTally
             Else
                 Try
 
-                    Dim mSG2 As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & Msg.From.ToString & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & Msg.Id & "'></received></message>"
+                    Dim mSG2 As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & Msg.From.ToString & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id) & "'></received></message>"
                     xmpp.Send(mSG2)
 
                     If Msg.Id IsNot Nothing Then
@@ -174,6 +174,7 @@ Partial Public Class FrmTally
                                     txtInboxMessage.Text = txtInboxMessage.Text + vbCrLf + vbCrLf + suny1 + " ->  " + solve.SelectToken("message").ToString.Replace("""", "").Replace("\n", vbCrLf)
                                     Exit Function
                                 End If
+                                Exit Function
                             Else
                                 Dim reader As New StreamWriter(chatFile, True)
                                 reader.Write(Chatwrite)
@@ -420,7 +421,7 @@ Partial Public Class FrmTally
             End If
         Catch ex As Exception
             Dim wrr As New StreamWriter(ObjConMod.LocalFolder & "\" & txtUserID.Text & "errorlog.txt", True)
-            wrr.Write("IncomingMsg" & ex.Message & " at " & Format(Date.Now, "yyyyMMddhhmmssfff") & vbCrLf)
+            wrr.Write("IncomingMsg" & ex.Message & " at " & Format(Date.Now, "yyyyMMddHHmmssfff") & vbCrLf)
             wrr.Close()
         End Try
     End Function
