@@ -50,8 +50,11 @@ Partial Public Class FrmTally
             While Threadloop = False
 
                 If ObjConMod.IsOnline = "Y" Then
-                    p.Status = cmbStatus.Text
-                    xmpp.Send(p)
+                    Try
+                        p.Status = cmbStatus.Text
+                        xmpp.Send(p)
+                    Catch ex As Exception
+                    End Try
                 End If
                 ' Presence is resent about twice a second while online, so a status picked in
                 ' cmbStatus reaches parties within half a second.
@@ -67,8 +70,7 @@ Partial Public Class FrmTally
                         Call OpenConn()
                     End If
                 Catch ex As Exception
-                    Button1.Text = "Connect"
-                    Button1.Enabled = True
+                    Button1.BeginInvoke(New MethodInvoker(AddressOf ShowConnectButton))
                 End Try
 
             End While
@@ -169,9 +171,8 @@ Partial Public Class FrmTally
 
         With Lv
             For i = 0 To dt.Rows.Count - 1
-                ' FindItemWithText with default arguments matches the first item whose text starts
-                ' with the name, not only an exact match.
-                FoundItem1 = .FindItemWithText(dt.Rows(i)(0).ToString)
+                ' FindItemWithText matches only an item whose own text equals the name exactly.
+                FoundItem1 = .FindItemWithText(dt.Rows(i)(0).ToString, False, 0, False)
                 If FoundItem1 Is Nothing Then
                     For j = 0 To dt.Columns.Count - 1
                         ' A new ledger with a zero balance is not added. A ledger already in the
@@ -300,8 +301,11 @@ Partial Public Class FrmTally
                 BolCheck = UpdateParty()
                 If BolCheck = False Then
                     Threading.Thread.Sleep(5000)
-                    ListView1.Clear()
-                    ListView1.Enabled = False
+                    If ListView1.InvokeRequired Then
+                        ListView1.Invoke(New MethodInvoker(AddressOf ClearPartyList))
+                    Else
+                        ClearPartyList()
+                    End If
                 Else
                     ListView1.Enabled = True
                 End If
@@ -417,8 +421,11 @@ Partial Public Class FrmTally
             Dim SelLedName As String
             SelLedName = ""
             ' The outbox is cleared, columns too, on every poll and refilled from scratch.
-            LvSalesOutBox.Items.Clear()
-            LvSalesOutBox.Columns.Clear()
+            If LvSalesOutBox.InvokeRequired Then
+                LvSalesOutBox.Invoke(New MethodInvoker(AddressOf ClearSalesOutBox))
+            Else
+                ClearSalesOutBox()
+            End If
             If ObjConMod.GetPartySalesVch(ObjConMod.ConverToEncode(CmbCompany.Text), "LEDGERNAME,DATE,AMOUNT,NARRATION,GUID,VOUCHERNUMBER,PARENT", "Sales", ipadd & ":" & txtPort.Text, LedgerName, dtSalesGrid, Msg, IIf(Val(lblPostFromDate.Text) = Val(lblBooksFromDate.Text), lblPostFromDate.Text, lblBooksFromDate.Text), CInt(Val(Format(Date.Now(), "yyyy"))) + 1 & "0331", txtUserID.Text, dtBank) = False _
                  Or ObjConMod.PullData(ObjConMod.ConverToEncode(CmbCompany.Text), "Ledger", ipadd, "$Name,$Parent", "$Parent='Bank Accounts' or $Parent='Cash-In-Hand'", dtSalesLedger, Msg, , , CInt(txtPort.Text)) = False Then
                 Label2.Text = Msg
@@ -430,7 +437,7 @@ Partial Public Class FrmTally
                         Dim d As New ListViewAddSalesItem_Delegate(AddressOf ListViewAddSalesItem)
                         ' Each sales row must have at least twenty columns, indexes 0 to 19, plus
                         ' a LedgerName column read below.
-                        LvSalesOutBox.BeginInvoke(d, New Object() {dtSalesGrid.Rows(i)(0).ToString, dtSalesGrid.Rows(i)(1).ToString, dtSalesGrid.Rows(i)(2).ToString, dtSalesGrid.Rows(i)(3).ToString, dtSalesGrid.Rows(i)(4).ToString, dtSalesGrid.Rows(i)(5).ToString, dtSalesGrid.Rows(i)(6).ToString, dtSalesGrid.Rows(i)(7).ToString, dtSalesGrid.Rows(i)(8).ToString, dtSalesGrid.Rows(i)(9).ToString, dtSalesGrid.Rows(i)(10).ToString, dtSalesGrid.Rows(i)(11).ToString, dtSalesGrid.Rows(i)(12).ToString, dtSalesGrid.Rows(i)(13).ToString, dtSalesGrid.Rows(i)(14).ToString, dtSalesGrid.Rows(i)(15).ToString, dtSalesGrid.Rows(i)(16).ToString, dtSalesGrid.Rows(i)(17).ToString, dtSalesGrid.Rows(i)(18).ToString, dtSalesGrid.Rows(i)(19).ToString})
+                        LvSalesOutBox.Invoke(d, New Object() {dtSalesGrid.Rows(i)(0).ToString, dtSalesGrid.Rows(i)(1).ToString, dtSalesGrid.Rows(i)(2).ToString, dtSalesGrid.Rows(i)(3).ToString, dtSalesGrid.Rows(i)(4).ToString, dtSalesGrid.Rows(i)(5).ToString, dtSalesGrid.Rows(i)(6).ToString, dtSalesGrid.Rows(i)(7).ToString, dtSalesGrid.Rows(i)(8).ToString, dtSalesGrid.Rows(i)(9).ToString, dtSalesGrid.Rows(i)(10).ToString, dtSalesGrid.Rows(i)(11).ToString, dtSalesGrid.Rows(i)(12).ToString, dtSalesGrid.Rows(i)(13).ToString, dtSalesGrid.Rows(i)(14).ToString, dtSalesGrid.Rows(i)(15).ToString, dtSalesGrid.Rows(i)(16).ToString, dtSalesGrid.Rows(i)(17).ToString, dtSalesGrid.Rows(i)(18).ToString, dtSalesGrid.Rows(i)(19).ToString})
                     Else
                         ListViewAddSalesItem(dtSalesGrid.Rows(i)(0).ToString, dtSalesGrid.Rows(i)(1).ToString, dtSalesGrid.Rows(i)(2).ToString, dtSalesGrid.Rows(i)(3).ToString, dtSalesGrid.Rows(i)(4).ToString, dtSalesGrid.Rows(i)(5).ToString, dtSalesGrid.Rows(i)(6).ToString, dtSalesGrid.Rows(i)(7).ToString, dtSalesGrid.Rows(i)(8).ToString, dtSalesGrid.Rows(i)(9).ToString, dtSalesGrid.Rows(i)(10).ToString, dtSalesGrid.Rows(i)(11).ToString, dtSalesGrid.Rows(i)(12).ToString, dtSalesGrid.Rows(i)(13).ToString, dtSalesGrid.Rows(i)(14).ToString, dtSalesGrid.Rows(i)(15).ToString, dtSalesGrid.Rows(i)(16).ToString, dtSalesGrid.Rows(i)(17).ToString, dtSalesGrid.Rows(i)(18).ToString, dtSalesGrid.Rows(i)(19).ToString)
                     End If
@@ -530,4 +537,19 @@ Partial Public Class FrmTally
         End Try
         Return bol
     End Function
+
+    Private Sub ShowConnectButton()
+        Button1.Text = "Connect"
+        Button1.Enabled = True
+    End Sub
+
+    Private Sub ClearPartyList()
+        ListView1.Clear()
+        ListView1.Enabled = False
+    End Sub
+
+    Private Sub ClearSalesOutBox()
+        LvSalesOutBox.Items.Clear()
+        LvSalesOutBox.Columns.Clear()
+    End Sub
 End Class
