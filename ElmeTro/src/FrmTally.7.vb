@@ -27,7 +27,7 @@ Partial Public Class FrmTally
             Dim LocalFile As String = LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "notification.txt"
             Dim SndCount As Integer = 0
             If System.IO.File.Exists(LocalFile) Then
-                Dim file As New System.IO.StreamReader(LocalFile)
+                Using file As New System.IO.StreamReader(LocalFile)
                 Dim stemp As String
                 While file.Peek() <> -1
                     SndCount = SndCount + 1
@@ -57,7 +57,7 @@ Partial Public Class FrmTally
                         Dim procCharValue As String = SepStr(1)
                         procCharValue = Replace(procCharValue, """", "")
                         Dim Msgtmp As String = ""
-                        Msgtmp = SepStr(1)
+                        Msgtmp = SepStr(0)
                         If procCharValue = "frndrequest" Then
                             Dim FrDt As String = Msgtmp
                             FrDt = (FrDt.Substring(6, 2) & "-" & MonthName(Val(FrDt.Substring(4, 2))) & "-" & FrDt.Substring(0, 4))
@@ -107,7 +107,7 @@ Partial Public Class FrmTally
                     End If
 
                 End While
-                file.Close()
+                End Using
             End If
 
         Catch ex As Exception
@@ -283,8 +283,8 @@ Partial Public Class FrmTally
                             ' the same user exists yet. Repeated subscribe presences therefore add
                             ' one notification at most.
                             If File.Exists(LocalFile) Then
-                                Dim reader As StreamReader = New StreamReader(LocalFile)
                                 Dim NtExst As Boolean = False
+                                Using reader As StreamReader = New StreamReader(LocalFile)
                                 Dim MsgTmp As String = ""
                                 Dim DtLine As String
                                 While reader.Peek() <> -1
@@ -304,7 +304,7 @@ Partial Public Class FrmTally
                                         End If
                                     End If
                                 End While
-                                reader.Close()
+                                End Using
 
                                 If NtExst = False Then
                                     Dim wr As StreamWriter
@@ -448,7 +448,7 @@ Partial Public Class FrmTally
         ' a 1040-pixel working area and a 150-pixel form, y = 1080 − 40 − 150 = 890.
         processalert.DesktopLocation = New Point(My.Computer.Screen.Bounds.Size.Width - processalert.Width, My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height - My.Computer.Screen.WorkingArea.Height) - processalert.Height)
         Try
-            processalert.Show()
+            processalert.ShowDialog()
         Catch ex As Exception
             ' Thread Ended or failed
         End Try

@@ -58,6 +58,13 @@ Public Class TallyTests
         Receive("{""msgid"":""s2"",""vtype"":""statementreq"",""fromdate"":""20240401"",""todate"":""20240430"",""fromuser"":""" & Partner & """}", "tlnobody")
         Application.DoEvents()
         Assert.Equal(count, frm.LvNotification.Items.Count)
+        ' A stored partner request does not stop the rest from loading again.
+        File.WriteAllText(Path.Combine(ElmeTro.ObjConMod.LocalFolder, ElmeTro.ObjConMod.FileNameEncode(Me1) & "notification.txt"),
+                          ElmeTro.ObjConMod.EncryptWithKey("20240510101010123øfrndrequestø" & Partner & "øAdd ElmeTro Partner RequestøPartner Co", "YOUR_ENCRYPTION_KEY") & vbCrLf &
+                          ElmeTro.ObjConMod.EncryptWithKey("20240511101010123østatementreqø" & Partner & "øStatement Requestø20240401ø20240430øTest Partner", "YOUR_ENCRYPTION_KEY"))
+        frm.LvNotification.Items.Clear()
+        Run(frm, "LoadNotifications")
+        Assert.Equal(2, frm.LvNotification.Items.Count)
     End Sub
 
     <Fact>
