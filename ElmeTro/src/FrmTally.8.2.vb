@@ -228,9 +228,9 @@ Partial Public Class FrmTally
                 If .Items.Count > 0 Then
                     strTransID = TransactionID
                     strTransID = Replace(Replace(strTransID, Chr(34), ""), Chr(44), "$")
-                    ' Prefix search on the first column. An existing row whose ID starts with the
-                    ' search text also counts as a match, and the new row is dropped.
-                    lfind = LvVoucherInbox.FindItemWithText(strTransID, False, 0, True)
+                    ' Exact search on the first column. An existing row with the same ID counts as
+                    ' a match, and the new row is dropped.
+                    lfind = LvVoucherInbox.FindItemWithText(strTransID, False, 0, False)
                     If Not lfind Is Nothing Then Exit Sub
                     lfind = Nothing
                 End If
@@ -330,7 +330,7 @@ Partial Public Class FrmTally
         Try
             BtPostVoucherSalesInbox.Focus()
             lblPostTypeSalesInbox.Text = "Remote"
-            lblPartyNameSalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(0).Text.Replace("&&", "&")
+            lblPartyNameSalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(0).Text.Replace("&", "&&")
             lblVoucherTypeSalesInbox.Text = "Purchase"
             lblVDateSalesInbox.Text = "Date :"
             txtVDateSalesInbox.ValidatingType = GetType(System.DateTime)
@@ -341,7 +341,7 @@ Partial Public Class FrmTally
             GUIDSalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(4).Text
             lblmasteridsalesInbox.Text = lvShowVoucher.SelectedItems(0).SubItems(5).Text
 
-            lblmasteridsales.Visible = False
+            lblmasteridsalesInbox.Visible = False
             BtPostVoucherSalesInbox.Enabled = True
             If LvVoucherDetailInbox.InvokeRequired Then
                 Dim d As New ListViewSalesDetailInboxAddItem_Delegate(AddressOf ListViewSalesDetailInboxAddItem)
