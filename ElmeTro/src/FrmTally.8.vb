@@ -34,7 +34,7 @@ Partial Public Class FrmTally
                 End If
             Else
                 Try
-                    Dim sndrcpt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & CStr(Msg.From.ToString & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & Msg.Id)
+                    Dim sndrcpt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & CStr(System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id))
                     xmpp.Send(sndrcpt & "'></received></message>")
                     If Not Msg.Id Is Nothing Then
                         If ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Msg.Id.Replace("'", "''") & "'") = False Then
@@ -90,6 +90,8 @@ Partial Public Class FrmTally
                         Msg.Body = inMessage
 
                         ObjConMod.ExecuteNonQuery("Delete from Inbox where MsgID='" & HeadderStr(2).Replace("'", "''") & "'")
+                    Else
+                        Exit Function
                     End If
                 End If
                 If Msg.Body.Substring(0, 3) = "***" Then
@@ -245,6 +247,7 @@ Partial Public Class FrmTally
                             sw.Close()
                             ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
                         End If
+                        Exit Function
 
                     ElseIf MsgType = "statement" Then
                         Dim CmpLdgNm As String = sndrNm
@@ -272,7 +275,7 @@ Partial Public Class FrmTally
                                 If Not str.Trim = "" Then
                                     Dim arrNotification() As String = DecryptWithKey(str, ShKey).Split("ø")
                                     If arrNotification.Length > 1 Then
-                                        If arrNotification(1) = "statementreq" And arrNotification(2) = Msg.From.User Then
+                                        If arrNotification(0) = MsgId And arrNotification(1) = "statement" And arrNotification(2) = Msg.From.User Then
                                             IsFound = True
                                             Exit Do
                                         Else
@@ -555,6 +558,9 @@ Partial Public Class FrmTally
                         End Try
                         If vhdValid4 Then
                             If vApiKey6.Length <= 3 Then
+                                If Not ObjConMod.GetHDSno() = vApiKey6(2) Then
+                                    Exit Function
+                                End If
                             Else
                                 partyNm = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("partyname").ToString
                             End If
