@@ -69,10 +69,12 @@ Partial Public Class FrmTally
                     End If
                 Catch ex As Exception
 
-                    Button1.Text = "Connect"
-                    Button1.Enabled = True
-                    Button1.Text = "Connecting..."
-                    lblConnectionState.Text = "Connection Status : " & "Connecting..."
+                    Me.BeginInvoke(New MethodInvoker(Sub()
+                                                         Button1.Text = "Connect"
+                                                         Button1.Enabled = True
+                                                         Button1.Text = "Connecting..."
+                                                         lblConnectionState.Text = "Connection Status : " & "Connecting..."
+                                                     End Sub))
                     Threading.Thread.Sleep(5000)
                     OpenConn()
                 End Try
@@ -131,15 +133,21 @@ Partial Public Class FrmTally
                 End If
                 Dim parentName, LastAlterID As String
                 parentName = ""
-                If Me.Enabled = True Then
+                Dim formEnabled, stopSales, stopPayment As Boolean
+                Me.Invoke(New MethodInvoker(Sub()
+                                                formEnabled = Me.Enabled
+                                                stopSales = chkStopSalesVoucher.Checked
+                                                stopPayment = ChkStopPaymentVoucher.Checked
+                                            End Sub))
+                If formEnabled = True Then
                     ' Each checkbox stops only its own voucher pull; nothing is pulled while the
                     ' form is disabled.
-                    If chkStopSalesVoucher.Checked = False Then
-                        If Not LoadInvoice("", "", "") Then Label2.Text = "Please Check Tally is Open or Not."
+                    If stopSales = False Then
+                        If Not LoadInvoice("", "", "") Then ShowStatus("Please Check Tally is Open or Not.")
                     End If
-                    If ChkStopPaymentVoucher.Checked = False Then
+                    If stopPayment = False Then
 
-                        If Not LoadLedger("", "") Then Label2.Text = "Please Check Tally is Open or Not."
+                        If Not LoadLedger("", "") Then ShowStatus("Please Check Tally is Open or Not.")
                     End If
                 End If
 
@@ -149,6 +157,14 @@ Partial Public Class FrmTally
             End Try
             Delay(50)
         Loop
+    End Sub
+
+    Private Sub ShowStatus(ByVal text As String)
+        If Label2.InvokeRequired Then
+            Label2.BeginInvoke(New Action(Of String)(AddressOf ShowStatus), text)
+        Else
+            Label2.Text = text
+        End If
     End Sub
 
     ''' <summary>
@@ -329,12 +345,14 @@ Partial Public Class FrmTally
                     Delay(5)
                     ' Clear removes the columns as well as the items, so the next fill re-adds the
                     ' columns.
-                    ListView1.Clear()
-                    ListView1.Enabled = False
+                    ListView1.Invoke(New MethodInvoker(Sub()
+                                                           ListView1.Clear()
+                                                           ListView1.Enabled = False
+                                                       End Sub))
 
                 Else
 
-                    ListView1.Enabled = True
+                    ListView1.Invoke(New MethodInvoker(Sub() ListView1.Enabled = True))
                 End If
                 StopThread = True
             Loop
@@ -352,7 +370,7 @@ Partial Public Class FrmTally
             ' height) - form height, e.g. 1080 - 40 - 100 = 940; this assumes the taskbar is at
             ' the bottom.
             frm.DesktopLocation = New Point(My.Computer.Screen.Bounds.Size.Width - frm.Width, My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height - My.Computer.Screen.WorkingArea.Height) - frm.Height)
-            frm.Show()
+            Application.Run(frm)
             frm.Visible = False
         Catch ex As Exception
 
@@ -363,6 +381,7 @@ Partial Public Class FrmTally
         Try
             Dim thread As New System.Threading.Thread(AddressOf PhraseBuilder2)
             thread.Priority = Threading.ThreadPriority.Lowest
+            thread.SetApartmentState(Threading.ApartmentState.STA)
             ' A background thread, so it does not keep the process alive after the main form
             ' closes.
             thread.IsBackground = True
