@@ -18,6 +18,7 @@ Public Class FrmTallyVoucher
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim conn As Boolean
+        Dim caption As String = Button2.Text
         Button2.Text = "Connecting..."
         Button2.Enabled = False
         System.Threading.Thread.Sleep(1000)
@@ -38,11 +39,12 @@ p0:
                 xmpp.PresenceGrabber.Add(New Jid(txtToUser.Text + UseSrvr), New BareJidComparer(), AddressOf PresenceCallback, Nothing)
                 xmpp.MesagageGrabber.Add(New Jid(txtToUser.Text + UseSrvr), New BareJidComparer(), AddressOf MessageCallBack, Nothing)
             Else
-                MsgBox("Retry", vbYesNo)
 p1:
                 If (MsgBox("Retry", vbYesNo) = vbYes) Then
                     GoTo p0
                 End If
+                Button2.Text = caption
+                Button2.Enabled = True
 
             End If
         End If
@@ -117,7 +119,9 @@ p1:
         Dim stopthread As Boolean = False
         Dim cli As System.Net.Sockets.TcpClient
         While stopthread = False
-            xmpp.Send(p)
+            If xmpp.Authenticated Then
+                xmpp.Send(p)
+            End If
             System.Threading.Thread.Sleep(500)
             Try
                 If xmpp.Authenticated = False Then
@@ -125,11 +129,13 @@ p1:
                     cli.Close()
                     Button1.Enabled = False
                     Button2.Text = "Connecting..."
-                    OpenConn(txtFromUser.Text, "<XMPP_PASSWORD>")
-                    Exit Sub
+                    If OpenConn(txtFromUser.Text, "<XMPP_PASSWORD>") Then
+                        Button1.Enabled = True
+                        Button2.Text = "Conntected"
+                    End If
                 End If
             Catch ex As Exception
-                Button1.Text = "Disconnect"
+                Button2.Text = "Disconnect"
             End Try
         End While
 
@@ -364,16 +370,19 @@ p1:
 
     End Sub
 
-    Private Sub FrmTallyVoucher_MinimumSizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.MinimumSizeChanged
-        ShowInTaskbar = False
-        Me.Hide()
-        NotifyIcon1.Visible = True
-        WindowState = FormWindowState.Minimized
-        Me.Opacity = 0
+    Private Sub FrmTallyVoucher_MinimumSizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+        If WindowState = FormWindowState.Minimized Then
+            ShowInTaskbar = False
+            Me.Hide()
+            NotifyIcon1.Visible = True
+            WindowState = FormWindowState.Minimized
+            Me.Opacity = 0
+        End If
     End Sub
 
     Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
         ShowInTaskbar = True
+        Me.Opacity = 1
         Me.Show()
         WindowState = FormWindowState.Normal
         NotifyIcon1.Visible = False
