@@ -50,7 +50,7 @@ Partial Public Class FrmURL
         Try
             Dim KillPhrase As Boolean = False
 Loop1:
-            p.Status = cmbStatus.Text
+            p.Status = CStr(cmbStatus.Invoke(New Func(Of String)(Function() cmbStatus.Text)))
             xmpp.Send(p)
             Thread.Sleep(500)
             Try
@@ -60,8 +60,10 @@ Loop1:
                     OpenConn()
                 End If
             Catch ex As Exception
-                Button1.Text = "Connect"
-                Button1.Enabled = True
+                Me.Invoke(New MethodInvoker(Sub()
+                                                Button1.Text = "Connect"
+                                                Button1.Enabled = True
+                                            End Sub))
             End Try
 
             ' KillPhrase is never set within this method, so only an exception caught by the outer
@@ -86,8 +88,8 @@ Loop1:
     Public Sub PhraseBuilder_Thread_xmpp()
         Try
             Dim BaseThread As New System.Threading.Thread(AddressOf PhraseBuilder3)
-            ' IsBackground is not set, so this is a foreground thread and the process does not
-            ' exit while it runs.
+            ' Background thread, so it does not keep the process alive.
+            BaseThread.IsBackground = True
             BaseThread.Priority = ThreadPriority.Lowest
             BaseThread.Start()
         Catch ex As Exception
@@ -130,6 +132,7 @@ Loop1:
         Try
             Dim BaseThread As New System.Threading.Thread(AddressOf PhraseBuilder)
             BaseThread.Priority = ThreadPriority.Lowest
+            BaseThread.IsBackground = True
             BaseThread.Start()
         Catch ex As Exception
 
@@ -327,11 +330,11 @@ Loop1:
             q = ""
             If LvVoucherInbox.Items.Count > 0 Then
                 q = TransactionID
-                ' For the lookup, double quotes are stripped and commas become "$".
-                q = Replace(Replace(q, """", ""), ",", "$")
-                ' Prefix search, so an existing row whose ID begins with this one also counts as a
-                ' duplicate, and the new row is skipped.
-                Dim Lvf = LvVoucherInbox.FindItemWithText(q, False, 0, True)
+                ' For the lookup, double quotes are stripped, as in the stored text.
+                q = Replace(q, """", "")
+                ' Exact search, so only an existing row with this same ID counts as a duplicate,
+                ' and the new row is skipped.
+                Dim Lvf = LvVoucherInbox.FindItemWithText(q, False, 0, False)
                 If Not Lvf Is Nothing Then
                     Exit Sub
                 End If
@@ -434,8 +437,8 @@ Loop1:
                     xmpp.Send(p)
 
                     xmpp.SendMyPresence()
-                    ' True is returned only on the subscribe path. The API path returns False even
-                    ' after "Added Successfully."
+                    ' True is returned on the subscribe path, and on the API path after "Added
+                    ' Successfully."
                     AddContact = True
                 Else
                 End If
@@ -456,6 +459,7 @@ Loop1:
                     xmpp.PresenceGrabber.Add(New Jid(accid & UseSrvr), New Collections.BareJidComparer, AddressOf PresenceCallback, Nothing)
                     xmpp.MesagageGrabber.Add(New Jid(accid & UseSrvr), New Collections.BareJidComparer, AddressOf MessageCallBack, Nothing)
                     MsgBox("Added Successfully.")
+                    AddContact = True
                 Else
 
                     MsgBox("Add Failed.")
@@ -535,7 +539,7 @@ Loop1:
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
 
