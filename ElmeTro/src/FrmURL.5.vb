@@ -13,18 +13,18 @@ Partial Public Class FrmURL
             Dim fpath As String = ObjConMod.LocalFolder & "\" & txtUserID.Text & "VoucherInbox.txt"
             Dim LineCount As Integer = 0
             If File.Exists(fpath) Then
-                Dim fs As New StreamReader(fpath)
+                Using fs As New StreamReader(fpath)
                 Do While fs.Peek() <> -1
                     LineCount = LineCount + 1
                     Dim Str As String = fs.ReadLine()
+                    Try
                     Dim PTYPE() As String = Str.Split(",")
                     If PTYPE(0).ToString <> "" Then
                         PTYPE(0) = ObjConMod.DecryptWithKey(PTYPE(0), ShKey)
                         ' Each nonblank line holds two comma-separated fields, both decrypted with
                         ' ShKey, and the second must be JSON with vtype and msgid. Any failure on
-                        ' any line (no second field, bad decrypt, bad JSON, missing token) jumps
-                        ' to the outer catch and silently ends the whole load, so later lines are
-                        ' skipped.
+                        ' a line (no second field, bad decrypt, bad JSON, missing token) skips
+                        ' that line only, and the load goes on with the next line.
                         Dim QueryResponce As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(PTYPE(1), ShKey))
 
                         Dim ToLoadBanner As String = (QueryResponce).SelectToken("vtype").ToString()
@@ -52,8 +52,11 @@ Partial Public Class FrmURL
                             End If
                         End If
                     End If
+                    Catch exLine As Exception
+                    End Try
                 Loop
                 fs.Close()
+                End Using
             End If
         Catch ex As Exception
 
@@ -377,13 +380,13 @@ Partial Public Class FrmURL
                 .Columns.Add("VOUCHER DATE", CInt(ColumnWidth * 15 / 100), HorizontalAlignment.Left)
                 .Columns.Add("TAXRATE", CInt(ColumnWidth * 15 / 100), HorizontalAlignment.Left)
             End If
-            ' The duplicate check runs only once the list has items. Because it is a prefix
-            ' search, an existing ID "AB12" also makes "AB1" count as already present.
+            ' The duplicate check runs only once the list has items. The match is exact, so
+            ' an existing ID "AB12" does not make "AB1" count as already present.
             Dim TransActionKey As String = ""
             If .Items.Count > 0 Then
                 TransActionKey = TransactionID
                 TransActionKey = Replace(Replace(TransActionKey, Chr(34), ""), ",", "$")
-                Dim LiItem As ListViewItem = LvVoucherInbox.FindItemWithText(TransActionKey, False, 0, True)
+                Dim LiItem As ListViewItem = LvVoucherInbox.FindItemWithText(TransActionKey, False, 0, False)
                 If Not LiItem Is Nothing Then
                     Exit Sub
                 End If
@@ -474,8 +477,7 @@ Partial Public Class FrmURL
                     p.Type = agsXMPP.protocol.client.PresenceType.subscribe
                     xmpp.Send(p)
                     xmpp.SendMyPresence()
-                    ' Only the subscribe path returns True. The API path returns False even after
-                    ' "Added Successfully." is shown.
+                    ' Both the subscribe path and the API path return True once added.
                     Returnvalue = True
                 End If
             Else
@@ -483,18 +485,20 @@ Partial Public Class FrmURL
                 Dim RespApi As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(Wstr, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)
                 Dim getRespJson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(RespApi, "YOUR_ENCRYPTION_KEY"))
                 Dim AddFriend As String = (getRespJson).SelectToken("response").ToString()
-                If AddFriend.ToUpper = Chr(34) + "OK" + Chr(34) Then
+                If AddFriend.ToUpper = "OK" Then
                     ' The partner is recorded in the roster and hooked with the same callbacks as
                     ' the roster handler, so messages arrive without reconnecting.
                     ObjConMod.AdRoasterTreeView(accid, CmpName, txtUserID.Text)
                     xmpp.PresenceGrabber.Add(New Jid(accid + UseSrvr), New BareJidComparer(), New PresenceCB(AddressOf PresenceCallback), Nothing)
                     xmpp.MesagageGrabber.Add(New Jid(accid + UseSrvr), New BareJidComparer(), New MessageCB(AddressOf MessageCallBack), Nothing)
                     MsgBox("Added Successfully.")
+                    Returnvalue = True
                 Else
                     MsgBox("Add Failed.")
                 End If
             End If
         Catch ex As Exception
+            MsgBox("Add Failed.")
         End Try
 
         Return Returnvalue
