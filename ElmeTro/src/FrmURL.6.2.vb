@@ -108,6 +108,8 @@ Partial Public Class FrmURL
                 txtOutboxMessage.Focus()
             End If
         Catch ex As Exception
+            Me.btSendMessage.Enabled = True
+            MsgBox("Message could not be sent: " & ex.Message)
         End Try
 
     End Sub
@@ -117,7 +119,7 @@ Partial Public Class FrmURL
         ' Ctrl+B makes the selection bold only when it is exactly Regular. Any other style,
         ' including italic, is reset to Regular.
         If e.KeyCode = Keys.B AndAlso e.Modifiers = Keys.Control Then
-            If txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
+            If txtOutboxMessage.SelectionFont IsNot Nothing AndAlso txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
                 txtOutboxMessage.SelectionFont = New System.Drawing.Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, System.Drawing.FontStyle.Bold)
             Else
                 txtOutboxMessage.SelectionFont = New System.Drawing.Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Regular)
@@ -153,7 +155,11 @@ Partial Public Class FrmURL
 
 
     Private Sub txtOutboxMessage_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOutboxMessage.TextChanged
-
+        If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then
+            btSendMessage.Enabled = False
+        Else
+            btSendMessage.Enabled = True
+        End If
     End Sub
 #End Region
 
@@ -207,14 +213,14 @@ Partial Public Class FrmURL
 
             jSonDataString = GetWebData(EncryptWithKey(jsonString, "API_ENCRYPTION_KEY"), ApiUrl)
 
-            ' The token's ToString keeps the JSON quotes, which is why it is compared against "OK"
-            ' with the quotes included.
+            ' The token's ToString returns the plain string value, which is why it is compared
+            ' against "OK" without quotes.
             o = JObject.Parse(DecryptWithKey(jSonDataString, "API_ENCRYPTION_KEY"))
             Dim reg As String = o.SelectToken("response").ToString
 
             ' And, unlike AndAlso, evaluates all three operands, so IsInternetOn runs even when
             ' the response is not OK.
-            If reg.ToUpper = """OK""" And IsInternetOn() And xmpp.Authenticated Then
+            If reg.ToUpper = "OK" And IsInternetOn() And xmpp.Authenticated Then
 
                 ' "subscribed" approves the partner's request, and the "subscribe" that follows
                 ' asks for their presence in return. p is shared, so To and Type are overwritten
@@ -301,10 +307,10 @@ Partial Public Class FrmURL
         Try
             If xmpp.Authenticated And IsInternetOn() Then
 
-                ' A rejection sends only "unsubscribe". The web service and the roster table are
+                ' A rejection sends only "unsubscribed". The web service and the roster table are
                 ' not touched.
                 p.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)
-                p.Type = PresenceType.unsubscribe
+                p.Type = PresenceType.unsubscribed
                 xmpp.Send(p)
                 xmpp.SendMyPresence()
 
