@@ -98,7 +98,7 @@ Partial Public Class FrmURL
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
 
         End Try
     End Sub
@@ -141,7 +141,7 @@ Partial Public Class FrmURL
     ''' <remarks></remarks>
     Private Sub LvFriendList_SingleClick()
         Try
-            If LvFriendListMessage.SelectedItems.Count > 0 Then
+            If LvFriendListMessage.SelectedItems.Count > 0 AndAlso pnlFriendList.Width > 0 Then
                 txtInboxMessage.Text = ""
 
                 ' Column 1 holds the display name and the item text holds the partner ID. The Tag
@@ -221,6 +221,8 @@ Partial Public Class FrmURL
             End If
 
         Catch ex As Exception
+            btSendMessage.Enabled = True
+            MsgBox(ex.Message)
         End Try
     End Sub
 
@@ -272,7 +274,11 @@ Partial Public Class FrmURL
     End Sub
 
     Private Sub txtOutboxMessage_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOutboxMessage.TextChanged
-
+        If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then
+            btSendMessage.Enabled = False
+        Else
+            btSendMessage.Enabled = True
+        End If
     End Sub
 
     Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
@@ -462,6 +468,7 @@ Partial Public Class FrmURL
                 MsgBox("Please check Internet.")
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 
