@@ -10,7 +10,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.IO
 Public Class LibMain
     Function emailaddresscheck(ByVal emailaddress As String) As Boolean
-        Dim pattern As String = "\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*"
+        Dim pattern As String = "^\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*$"
         Dim matchResult As Match = Regex.Match(emailaddress, pattern)
         If matchResult.Success Then
             Return True
@@ -253,7 +253,7 @@ Public Class LibMain
                     CL = Nothing
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
             End If
@@ -265,7 +265,12 @@ Public Class LibMain
             End Try
             CS = Nothing
         Catch ex As Exception
-
+            Try
+                CS.CloseDB()
+            Catch
+            End Try
+            CS = Nothing
+            Throw
         End Try
         Return dtCompany
     End Function
