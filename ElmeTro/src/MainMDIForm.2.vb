@@ -143,14 +143,14 @@ Public Class MainMDIForm
             Dim ComJsonDecString As String = ObjConMod.GetWebData(ComJsonEncString, ObjConMod.ApiUrl)
 
             ' The friend-list reply is XML read into a DataSet, unlike the JSON company list. If
-            ' it holds no table, Tables(0) throws and the Catch only closes the splash.
+            ' it holds no table, the empty roster built above is kept.
             Dim jsonString2 As String = BuildRequest("reqtype", "friendlistnew", "userid", ObjConMod.GlobleEMail, "passwd", ObjConMod.GloblePass)
             Dim FrjsonEncString As String = ObjConMod.EncryptWithKey(jsonString2, "CHANGEME")
             Dim FrjsonDecString As String = ObjConMod.GetWebData(FrjsonEncString, ObjConMod.ApiUrl)
             Dim stringR As New StringReader(ObjConMod.DecryptWithKey(FrjsonDecString, "CHANGEME"))
             Dim dS As DataSet = New DataSet()
             dS.ReadXml(stringR)
-            ObjConMod.dtRoaster = dS.Tables(0)
+            If dS.Tables.Count > 0 Then ObjConMod.dtRoaster = dS.Tables(0)
 
             Dim JsonDecrString As String = ObjConMod.DecryptWithKey(ComJsonDecString, "CHANGEME")
 
@@ -209,10 +209,10 @@ Public Class MainMDIForm
                         Next
                     End If
 
-                    ' The loop ends after index 25 or after the last index, so at most 26
-                    ' companies are loaded. With 40 companies, indices 0 to 25 are processed. The
+                    ' The loop ends after index 24 or after the last index, so at most 25
+                    ' companies are loaded. With 40 companies, indices 0 to 24 are processed. The
                     ' splash closes here.
-                    If x = 25 Or x = job.SelectToken("companies").Count - 1 Then
+                    If x = 24 Or x = job.SelectToken("companies").Count - 1 Then
                         IsLastRecord = True
                         If IsLastRecord = True Then
                             SplashChange("Loading Completed.")
@@ -230,18 +230,22 @@ Public Class MainMDIForm
                 If IsComExist = False Then
                     RegisterCompany()
                 End If
+            Else
+                Splash.Close()
+                MsgBox("Unable to load companies.")
             End If
         Catch ex As Exception
-            ' Any failure in the requests, decryption or parsing ends here. The splash closes with
-            ' no message and the tree keeps only the root node.
+            ' Any failure in the requests, decryption or parsing ends here. The splash closes, a
+            ' message is shown and the tree keeps only the root node.
             Splash.Close()
+            MsgBox("Unable to load companies.")
         End Try
     End Sub
 
     Private Delegate Sub SplashChange_Delegate(ByVal StrStatus As String)
     ''' <summary>
     ''' DoEvents lets the splash repaint while Load runs on the UI thread. Each direct call then
-    ''' blocks for 200 ms, so 26 companies plus the final message add about 5.4 s.
+    ''' blocks for 200 ms, so 25 companies plus the final message add about 5.2 s.
     ''' </summary>
     Private Sub SplashChange(ByVal StrStatus As String)
         Application.DoEvents()
@@ -474,9 +478,8 @@ Public Class MainMDIForm
                     TvCompany.SelectedNode.NodeFont = New System.Drawing.Font(TvCompany.Font, FontStyle.Regular)
                     trCom.NodeFont = New System.Drawing.Font(TvCompany.Font, FontStyle.Regular)
                 End If
-            Else
-                ' This message depends only on whether any FrmTally is open, not on whether an
-                ' earlier block found the window.
+            ElseIf Not col.OfType(Of FrmODBC)().Any AndAlso Not col.OfType(Of FrmURL)().Any Then
+                ' This message is shown only when no company window of any type is open.
                 MsgBox(TvCompany.SelectedNode.Text & " Not Found.")
             End If
 
@@ -870,26 +873,23 @@ Public Class MainMDIForm
 
                             End If
 
-                            ' These steps run whether or not the server accepted the removal. The
-                            ' company window's XMPP connection is closed, DisconnetUser is called
+                            ' These steps run whether or not the server accepted the removal.
+                            ' DisconnetUser is called over the company window's XMPP connection
                             ' with the ledger ID, and the node is removed.
                             Dim col As FormCollection = Application.OpenForms()
 
                             If col.OfType(Of FrmTally)().Any Then
                                 If col(clrNode.Parent.Name).Tag = "Tally" Then
-                                    DirectCast(col(clrNode.Parent.Name), FrmTally).xmpp.Close()
                                     ObjConMod.DisconnetUser(DirectCast(col(clrNode.Parent.Name), FrmTally).xmpp, TvCompany.SelectedNode.Name.Split("#")(1))
                                 End If
                             End If
                             If col.OfType(Of FrmODBC)().Any Then
                                 If col(clrNode.Parent.Name).Tag = "ODBC" Then
-                                    DirectCast(col(clrNode.Parent.Name), FrmODBC).xmpp.Close()
                                     ObjConMod.DisconnetUser(DirectCast(col(clrNode.Parent.Name), FrmODBC).xmpp, TvCompany.SelectedNode.Name.Split("#")(1))
                                 End If
                             End If
                             If col.OfType(Of FrmURL)().Any Then
                                 If col(clrNode.Parent.Name).Tag = "URL" Then
-                                    DirectCast(col(clrNode.Parent.Name), FrmURL).xmpp.Close()
                                     ObjConMod.DisconnetUser(DirectCast(col(clrNode.Parent.Name), FrmURL).xmpp, TvCompany.SelectedNode.Name.Split("#")(1))
                                 End If
 
