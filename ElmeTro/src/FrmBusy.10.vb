@@ -86,9 +86,9 @@ Partial Public Class FrmBusy
                         Dim intCount As Boolean = False
                         Dim intCount1 As Integer = 0
                         For intCount1 = 0 To CType(jsonSON.SelectToken("validIMEIList"), JToken).Count - 1
-                            ' Contains, not equality: any validIMEI that includes this text counts
-                            ' as the match. The first such entry wins.
-                            If jsonSON.SelectToken("validIMEIList")(intCount1).SelectToken("validIMEI").ToString().Contains(strBSOItems(I)) Then
+                            ' The serial must equal one entry of the validIMEI list. The first such
+                            ' entry wins.
+                            If Array.Exists(jsonSON.SelectToken("validIMEIList")(intCount1).SelectToken("validIMEI").ToString().Replace("[", "").Replace("]", "").Replace("""", "").Split(","c), Function(s) s.Trim = strBSOItems(I).Trim) Then
                                 Me.UpdateLabelText("Validating IMEI " & strBSOItems(I))
                                 ' The row's first column is replaced by the matched skuCode, so
                                 ' the sort at the end orders rows by SKU.
