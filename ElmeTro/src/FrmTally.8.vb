@@ -187,7 +187,7 @@ Partial Public Class FrmTally
                     If MsgType.ToUpper = "DELVACK" Then
 
                         If lstBox.Items.Count > 0 Then
-                            Dim Item As ListViewItem = lstBox.FindItemWithText(MsgId, False, 0, True)
+                            Dim Item As ListViewItem = lstBox.FindItemWithText(MsgId, False, 0, False)
                             If Not Item Is Nothing Then
                                 lstBox.Items(Item.Index).BackColor = Color.LightGreen
                                 Exit Function
@@ -367,7 +367,7 @@ Partial Public Class FrmTally
                     If lstBox.Items.Count > 0 Then
                         MsgId = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString()
                         MsgId = Replace(MsgId, """", "")
-                        Dim Item As ListViewItem = lstBox.FindItemWithText(MsgId, False, 0, True)
+                        Dim Item As ListViewItem = lstBox.FindItemWithText(MsgId, False, 0, False)
                         If Not Item Is Nothing Then
                             Exit Function
                         Else

@@ -47,6 +47,9 @@ Public Class TallyTests
         Dim lines = File.ReadAllLines(Path.Combine(ElmeTro.ObjConMod.LocalFolder, ElmeTro.ObjConMod.FileNameEncode(Me1) & "VoucherInbox.txt")).Where(Function(l) l <> "").ToArray()
         Assert.Single(lines)
         Assert.StartsWith(ElmeTro.ObjConMod.EncryptWithKey("m1", "YOUR_ENCRYPTION_KEY") & ",", lines(0))
+        ' A voucher whose id begins another's is a voucher of its own.
+        Receive(json.Replace("""m1""", """m"""))
+        Assert.Equal(2, frm.LvVoucherInbox.Items.Count)
     End Sub
 
     <Fact>
