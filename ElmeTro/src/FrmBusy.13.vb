@@ -51,10 +51,8 @@ Partial Public Class FrmBusy
                         ' Only the message field is URL-encoded, so its HTML and narration cannot
                         ' break the JSON quoting.
                         outMessage = "{""msgid"":""" & VoucherGuid & """,""from"":""" & CmbCompany.Text & """,""to"":""" & PersonAlias & """,""vtype"":""message"",""message"":""" & System.Web.HttpUtility.UrlEncode("Dear <B>" & lblPartyName.Text & "</b>, your account has been debited with <b><i>" & dtCurrency.Rows(0).Item(0).ToString & " " & LvVoucherDetail.Items(0).SubItems(1).Text.ToString & " </b></i> by <b>" & CmbCompany.Text & "</b> on " & Format(CDate(txtVdate.Text.ToString), "dd-MMM-yyyy") & ", Payment By : " & LvVoucherDetail.Items(0).Text.ToString & " Ref/Chq No. " & LvVoucherDetail.Items(0).SubItems(5).Text.ToString & "<br><br>Narration : " & IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text)) & """,""balance"":""" & GetBalance(lblPartyName.Text.Replace("&&", "&")) & """,""fromuser"":""" & txtUserID.Text & """}"
-                        ' Names over 10 characters are cut to 10; shorter ones lose their last
-                        ' character (8 gives 7). An empty name gives a length of -1 and throws,
-                        ' which the outer handler logs.
-                        ObjConMod.SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length - 1)) & "... Posted " & lblVoucherType.Text & " Voucher.", txtUserID.Text, PersonAlias, txtPwd.Text)
+                        ' Names over 10 characters are cut to 10; shorter ones are sent whole.
+                        ObjConMod.SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length)) & "... Posted " & lblVoucherType.Text & " Voucher.", txtUserID.Text, PersonAlias, txtPwd.Text)
                     Else
                         ' The recipient here comes from column 10 of the selected outbox row, not
                         ' from PersonAlias, so a row must be selected.

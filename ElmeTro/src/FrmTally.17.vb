@@ -219,7 +219,7 @@ Partial Public Class FrmTally
                             End Try
                             ' For a numeric ledger ID only a readable, URL-encoded summary with
                             ' the party balance is sent.
-                            outMessage = "{""msgid"":""" & PartyGUID & """,""from"":""" & CmbCompany.Text & """,""to"":""" & strPartyledger & """,""vtype"":""message"",""message"":""" & HttpUtility.UrlEncode(ObjConMod.GetSalesMessage(CmbCompany.Text, txtIpAdd.Text, txtPort.Text, lblPartyNameSales.Text.Replace("&&", "&"), VoucherNumber, lblVDateSales.Text, "", "", "", "", "", "", "", "", "", "", "", lblItemOutbox.Text, lblRateOutbox.Text, lblBatchNameSalesOutbox.Text, lblQtyOutbox.Text, lblUnitOutbox.Text, lblItemAmountSalesOutbox.Text, lblTaxNameOutBox.Text, lblTaxRateOutbox.Text, lblTaxAmountOutbox.Text, lblNetAmount.Text)) & """,""balance"":""" & GetBalance(lblPartyName.Text.Replace("&&", "&")) & """,""fromuser"":""" & txtUserID.Text & """}"
+                            outMessage = "{""msgid"":""" & PartyGUID & """,""from"":""" & CmbCompany.Text & """,""to"":""" & strPartyledger & """,""vtype"":""message"",""message"":""" & HttpUtility.UrlEncode(ObjConMod.GetSalesMessage(CmbCompany.Text, txtIpAdd.Text, txtPort.Text, lblPartyNameSales.Text.Replace("&&", "&"), VoucherNumber, lblVDateSales.Text, "", "", "", "", "", "", "", "", "", "", "", lblItemOutbox.Text, lblRateOutbox.Text, lblBatchNameSalesOutbox.Text, lblQtyOutbox.Text, lblUnitOutbox.Text, lblItemAmountSalesOutbox.Text, lblTaxNameOutBox.Text, lblTaxRateOutbox.Text, lblTaxAmountOutbox.Text, lblNetAmount.Text)) & """,""balance"":""" & GetBalance(lblPartyNameSales.Text.Replace("&&", "&")) & """,""fromuser"":""" & txtUserID.Text & """}"
 
                         End If
                         Dim OperationID As Integer = 1
@@ -233,7 +233,7 @@ Partial Public Class FrmTally
                             ' 8000 characters long.
                             If Not SendMessageSalesurce = "" And SendMessageSalesurce.Length <= 8000 Then
                                 ObjConMod.SendXmppMessage(SendMessageSalesurce, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidSend), "Notification")
-                                ObjConMod.SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length - 1)) & "... Posted " & lblVoucherTypeSales.Text & " Voucher.", txtUserID.Text, JidTo.User, txtPwd.Text)
+                                ObjConMod.SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length)) & "... Posted " & lblVoucherTypeSales.Text & " Voucher.", txtUserID.Text, JidTo.User, txtPwd.Text)
                             End If
                             If chkAskSales.Checked Then
                                 ObjConMod.UpdatePartyStatus(ConverToEncode(CmbCompany.Text.Replace("&&", "&")), ConverToEncode(lblPartyNameSales.Text.Replace("&&", "&")), "always", ipadd, 3, txtPort.Text)

@@ -316,7 +316,7 @@ Partial Public Class FrmTally
                 ' are read above because removing the item clears the selection.
                 LvVoucherInbox.Items.Remove(LvVoucherInbox.Items.Item(index))
                 If chkAsk.Checked Then
-                    UpdatePartyStatus(CmbCompany.Text, lblPartyName.Text, "never", ipadd, 2, txtPort.Text)
+                    UpdatePartyStatus(CmbCompany.Text, lblPartyNameInbox.Text, "never", ipadd, 2, txtPort.Text)
                 End If
                 PnlRejectStatus.Visible = False
                 txtRejectReason.Text = ""

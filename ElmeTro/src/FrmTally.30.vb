@@ -234,7 +234,7 @@ Partial Public Class FrmTally
                         If sStatm.Length <= 10000 Then
 
                             SendXmppMessage(sStatm, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidRecv), "Notification")
-                            SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length - 1)) & "... Posted " & lblVoucherTypeSales.Text & " Voucher.", txtUserID.Text, BtSendStatement.Tag, txtPwd.Text)
+                            SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length)) & "... Posted " & lblVoucherTypeSales.Text & " Voucher.", txtUserID.Text, BtSendStatement.Tag, txtPwd.Text)
                             MsgBox("Sent Successfully")
                         Else
                             MsgBox("Sorry ! Statement cant send on mobile. Data is too long. Please reduce date range.")
