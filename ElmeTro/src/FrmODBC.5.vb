@@ -64,11 +64,11 @@ Partial Public Class FrmODBC
                 partyname = json.SelectToken("partyname").ToString.Replace("""", "")
             End If
             Dim MsgID As String = txtUserID.Text & json.SelectToken("to").ToString.Replace("""", "") & json.SelectToken("id").ToString.Replace("""", "")
+            json.SelectToken("to").Replace(partyname)
+            json.SelectToken("id").Replace(MsgID)
             Dim outMessage As String = json.ToString()
             json.SelectToken("from").Replace(CmbCompany.Text)
-            outMessage = outMessage.Replace(json.SelectToken("to").ToString.Replace("""", ""), partyname)
             outMessage = outMessage.Replace("""id""", """msgid""")
-            outMessage = outMessage.Replace(json.SelectToken("id").ToString.Replace("""", ""), MsgID)
             If json.SelectToken("vtype").ToString.Replace("""", "").ToUpper = "SALES" Then
                 outMessage = outMessage.Replace(json.SelectToken("vtype").ToString.Replace("""", ""), "Purchase")
             ElseIf json.SelectToken("vtype").ToString.Replace("""", "").ToUpper = "PURCHASE" Then
@@ -114,7 +114,7 @@ Partial Public Class FrmODBC
                     Exit Function
                 End If
             Else
-                Dim strreceipt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & CType(Msg, System.Object).From.ToString() & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & CType(Msg, System.Object).Id & "'></received></message>"
+                Dim strreceipt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & CType(Msg, System.Object).From.ToString() & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(CType(Msg, System.Object).Id) & "'></received></message>"
                 xmpp.Send(strreceipt)
                 If CType(Msg, System.Object).Id Is Nothing Then ' an acknowledgement carries no Id: no repeat check
                 ElseIf Not ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Replace(CType(Msg, System.Object).Id, "'", "''") & "'") Then

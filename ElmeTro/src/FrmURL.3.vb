@@ -12,6 +12,7 @@ Partial Public Class FrmURL
             Bool = False
             Dim tempjson As String = ""
 
+            Dim SentText As String = MsgStr
             MsgStr = MsgStr & "&elmetrofromparty=" & FromParty & "&elmetrotoparty=" & ToParty
             msgID = "socket" & msgID & txtUserID.Text
             Dim dr() As DataRow
@@ -34,13 +35,13 @@ Partial Public Class FrmURL
                 End If
                 Dim path As String = ObjConMod.LocalFolder & "\" & txtUserID.Text & ToParty & "httpMessage.txt"
 
-                Dim strdetail As String = "You ->  " & txtOutboxMessage.Text & vbCrLf & vbCrLf
+                Dim strdetail As String = "You ->  " & SentText & vbCrLf & vbCrLf
                 Dim objWriter1 As New System.IO.StreamWriter(path, True)
                 objWriter1.Write(strdetail)
                 objWriter1.Close()
                 txtInboxMessage.SelectionStart = txtInboxMessage.Text.Length
                 txtInboxMessage.ScrollToCaret()
-                txtOutboxMessage.Text = ""
+                If txtOutboxMessage.Text = SentText Then txtOutboxMessage.Text = ""
                 txtOutboxMessage.Focus()
             Else
                 Label2.Text = "Internet not working. Please check internet."

@@ -75,14 +75,13 @@ Partial Public Class FrmURL
             ' gives "A1B27".
             Dim temp As String = txtUserID.Text & json.SelectToken("to").ToString.Replace("""", "") & json.SelectToken("id").ToString.Replace("""", "")
 
+            ' Only the "to" and "id" fields take the ledger name and the new id.
+            json.SelectToken("to").Replace(JsonLedgerName)
+            json.SelectToken("id").Replace(temp)
             Dim loa As String = json.ToString()
             json.SelectToken("from").Replace(CmbCompany.Text)
-            ' This is a plain text replace, so every occurrence of the partner ID in the JSON text
-            ' becomes the ledger name, not just the "to" field.
-            loa = loa.Replace(json.SelectToken("to").ToString.Replace("""", ""), JsonLedgerName)
             ' The key is renamed because the receiving side reads "msgid".
             loa = loa.Replace("""id""", """msgid""")
-            loa = loa.Replace(json.SelectToken("id").ToString.Replace("""", ""), temp)
             ' The type is matched case-insensitively, but the original spelling is replaced
             ' everywhere in the text. Sales and Purchase swap, and Payment and Receipt swap, so
             ' the partner books the opposite side.
