@@ -228,7 +228,8 @@ Partial Public Class FrmODBC
             End If
 
         Catch ex As Exception
-
+            btSendMessage.Enabled = True
+            MsgBox("Message could not be sent: " & ex.Message)
         End Try
 
 
@@ -288,6 +289,8 @@ Partial Public Class FrmODBC
     End Sub
 
     Private Sub txtOutboxMessage_TextChanged(sender As Object, e As EventArgs) Handles txtOutboxMessage.TextChanged
+        ' Runs after the text has changed, so the button follows the current text.
+        If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
     Private Sub FrmQuery_ResizeEnd(sender As System.Object, e As EventArgs) Handles Me.ResizeEnd
