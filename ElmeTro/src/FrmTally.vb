@@ -134,7 +134,7 @@ Partial Public Class FrmTally
     ''' Marshal.GetLastWin32Error read the failure code after a call.
     ''' </summary>
     <System.Runtime.InteropServices.DllImport("user32", CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True, ExactSpelling:=True)> _
-Private Shared Function BringWindowToTop(ByVal hwnd As Long) As Long
+Private Shared Function BringWindowToTop(ByVal hwnd As IntPtr) As Integer
 
     End Function
 #End Region

@@ -101,7 +101,7 @@ Partial Public Class FrmURL
     ''' Win32 import; the &amp; type characters make both the handle parameter and the return value
     ''' Long.
     ''' </summary>
-    Private Declare Function BringWindowToTop& Lib "user32" (ByVal hwnd&)
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As Integer
     Dim jidSender As New agsXMPP.Jid("")
 
     ''' <summary>

@@ -11,7 +11,7 @@ Partial Public Class FrmODBC
     ''' This runs on every activation, so the window is raised again each time it regains focus.
     ''' </summary>
     Private Sub FrmTally_Activated(sender As Object, e As System.EventArgs) Handles Me.Activated
-        BringWindowToTop(CLng(Me.Handle))
+        BringWindowToTop(Me.Handle)
     End Sub
 
     ''' <summary>

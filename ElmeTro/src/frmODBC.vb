@@ -125,7 +125,7 @@ Partial Public Class FrmODBC
 
     Dim ListViewWidth As Integer = 0
 
-    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
     ''' <summary>
     ''' By the time InitializeComponent runs, the field initializers above have already created the

@@ -2,7 +2,7 @@ Imports System.Threading
 
 Public Class frmProcess
     Private Delegate Sub UpdateMessage_Delegate(ByVal Message As String)
-    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As Integer
     Private Sub UpdateMessage(ByVal Message As String)
         lblMessage.Text = Message
         lblMessage.BackColor = Me.BackColor
