@@ -166,6 +166,7 @@ Partial Public Class FrmNewInvoice
                 ' selection.
                 regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath, True)
                 cmbVoucherType.Text = regKey.GetValue(lblAccID.Text & "salesvouchertype")
+                regKey.Close()
             Catch ex As Exception
 
             End Try
