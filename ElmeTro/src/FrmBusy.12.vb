@@ -98,9 +98,9 @@ Partial Public Class FrmBusy
                 e.Cancel = True
                 Exit Sub
             End If
-            ' This branch does not set e.Cancel; focus is moved back by hand instead.
             If e.IsValidInput = False Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtVdate.Focus()
                 txtVdate.SelectAll()
             Else
@@ -126,6 +126,7 @@ Partial Public Class FrmBusy
             End If
             If e.IsValidInput = False Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtVdateInbox.Focus()
                 txtVdateInbox.SelectAll()
             Else
@@ -166,8 +167,8 @@ Partial Public Class FrmBusy
 
 #Region "Outbox"
     Private Function PostMessage() As Boolean
-        ' The id is 17 digits of local time; hh is the 12-hour hour with no AM/PM marker.
-        Dim msgId As String = DateTime.Now.ToString("yyyyMMddhhmmssfff")
+        ' The id is 17 digits of local time, with the 24-hour hour.
+        Dim msgId As String = DateTime.Now.ToString("yyyyMMddHHmmssfff")
 
         ' Only the first detail row is sent; the recipient comes from column 10 of the selected
         ' partner, and an empty narration goes as "-".

@@ -297,7 +297,7 @@ Partial Public Class FrmBusy
             If reps.Trim(""""c).ToUpper = "OK" Then
                 ' The local row is updated only if one exists for this user ID. Success is
                 ' reported either way.
-                Dim drfindr = ObjConMod.DtOnlineCompany.Select("UserID='" & txtUserID.Text & "'")
+                Dim drfindr = ObjConMod.DtOnlineCompany.Select("UserID='" & txtUserID.Text.Replace("'", "''") & "'")
                 If drfindr.Length > 0 Then
                     ObjConMod.DtOnlineCompany.Rows(ObjConMod.DtOnlineCompany.Rows.IndexOf(drfindr(0))).Item("IpAdd") = txtNewIp.Text
 
@@ -409,12 +409,13 @@ Partial Public Class FrmBusy
             End If
             If Not e.IsValidInput Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtFrmLedgerDate.Focus()
                 txtFrmLedgerDate.SelectAll()
             Else
                 Dim enteredDate As Date = CType(e.ReturnValue, Date) 'get entered date
-                ' Accepted dates run from 1 Jan 2001 to 1 Jan 2099 inclusive. An invalid format
-                ' shows the message without setting Cancel, and the button chosen is ignored.
+                ' Accepted dates run from 1 Jan 2001 to 1 Jan 2099 inclusive. The button chosen
+                ' is ignored.
                 If enteredDate < CDate("01/01/2001") Or enteredDate > CDate("01/01/2099") Then
                     MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
                     e.Cancel = True
@@ -435,6 +436,7 @@ Partial Public Class FrmBusy
             End If
             If Not e.IsValidInput Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtToLedgerDate.Focus()
                 txtToLedgerDate.SelectAll()
             Else

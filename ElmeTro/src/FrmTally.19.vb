@@ -221,7 +221,7 @@ Partial Public Class FrmTally
                 ObjConMod.CreateTable("Create Table MapItem(ID numeric(18,0),ElmeTroID nvarchar(100),PartyName nvarchar(200),orgItemName nvarchar(200),MapItemName nvarchar(200))")
                 If LvVoucherDetailSales.InvokeRequired Then
                     Dim d As New ListViewSalesDetailInboxAddItem_Delegate(AddressOf ListViewSalesDetailInboxAddItem)
-                    LvVoucherDetailInbox.BeginInvoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(5).Text, _
+                    LvVoucherDetailInbox.Invoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(5).Text, _
                            LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
                            LvVoucherInbox.SelectedItems(ItemNo).SubItems(8).Text, _
                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(9).Text, _
@@ -290,7 +290,7 @@ Partial Public Class FrmTally
 
                 If LvVoucherDetailSales.InvokeRequired Then
                     Dim d As New ListViewSalesDetailInboxAddItem_Delegate(AddressOf ListViewSalesDetailInboxAddItem)
-                    LvVoucherDetailInbox.BeginInvoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(5).Text, _
+                    LvVoucherDetailInbox.Invoke(d, New Object() {LvVoucherInbox.SelectedItems(ItemNo).SubItems(5).Text, _
                            LvVoucherInbox.SelectedItems(ItemNo).SubItems(6).Text, _
                            LvVoucherInbox.SelectedItems(ItemNo).SubItems(8).Text, _
                             LvVoucherInbox.SelectedItems(ItemNo).SubItems(9).Text, _

@@ -154,6 +154,7 @@ Partial Public Class FrmTally
 
             If e.IsValidInput = False Then
                 MessageBox.Show("Please input a valid date in the format dd/mm/yyyy.", "Invalid Date Entered", MessageBoxButtons.RetryCancel)
+                e.Cancel = True
                 txtToLedgerDate.Focus()
                 txtToLedgerDate.SelectAll()
             Else
