@@ -126,7 +126,7 @@ Partial Public Class FrmBusy
                                 ' collected yet.
                                 If vbAmtByTax.Count > 0 Then
 
-                                    If ObjConMod.PostPurchaseVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(party), ObjConMod.ConverToEncode(BUSYEntryName), BusyEntryQty, BusyEntryunit, BusyEntryRate, ObjConMod.ConverToEncode(BusyEntrytaxname), BusyEntryTaxRate, BusyEntryTaxAmount.ToString(), BusyEntryNetAmount, txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Vchno), Date1, Format(Now, "yyyyMMddHHmmssfff" & str), ObjConMod.ConverToEncode(strquery), BusyEntryTotalAmount, StrEntry, BusyEntrygodown, Address, "", State, Codepin, TINNO, "", VchType, "", "", False, "", False) Then
+                                    If ObjConMod.PostPurchaseVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(party), ObjConMod.ConverToEncode(BUSYEntryName), BusyEntryQty, BusyEntryunit, BusyEntryRate, ObjConMod.ConverToEncode(BusyEntrytaxname), BusyEntryTaxRate, BusyEntryTaxAmount.ToString(), BusyEntryNetAmount, txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Vchno), Date1, Format(Now, "yyyyMMddHHmmssfff") & str, ObjConMod.ConverToEncode(strquery), BusyEntryTotalAmount, StrEntry, BusyEntrygodown, Address, "", State, Codepin, TINNO, "", VchType, "", "", False, "", False) Then
 
                                         ' Jet matches ? parameters by position, so the parameter
                                         ' name is ignored. Appending '' turns VchNo into text, so
@@ -199,7 +199,7 @@ Partial Public Class FrmBusy
                         ' Posts the last voucher, because no following VchNo ever triggers it
                         ' inside the loop.
                         If Trim(party) <> "" And str <> "" Then
-                            If ObjConMod.PostPurchaseVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(party), ObjConMod.ConverToEncode(BUSYEntryName), BusyEntryQty, BusyEntryunit, BusyEntryRate, ObjConMod.ConverToEncode(BusyEntrytaxname), BusyEntryTaxRate, BusyEntryTaxAmount.ToString(), BusyEntryNetAmount, txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Vchno), Date1, Format(Now, "yyyyMMddHHmmssfff" & str), ObjConMod.ConverToEncode(strquery), BusyEntryTotalAmount, StrEntry, BusyEntrygodown, Address, "", State, Codepin, TINNO, "", VchType.Split(","c)(0), "", "", False, "", False) Then
+                            If ObjConMod.PostPurchaseVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(party), ObjConMod.ConverToEncode(BUSYEntryName), BusyEntryQty, BusyEntryunit, BusyEntryRate, ObjConMod.ConverToEncode(BusyEntrytaxname), BusyEntryTaxRate, BusyEntryTaxAmount.ToString(), BusyEntryNetAmount, txtIpAdd.Text & ":" & txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Vchno), Date1, Format(Now, "yyyyMMddHHmmssfff") & str, ObjConMod.ConverToEncode(strquery), BusyEntryTotalAmount, StrEntry, BusyEntrygodown, Address, "", State, Codepin, TINNO, "", VchType.Split(","c)(0), "", "", False, "", False) Then
                                 Dim objaccesscmd As New OleDbCommand
                                 objaccesscmd.CommandText = "UPDATE [Purchase$]  SET Imported='Y' WHERE (VchNo & '')=?"
                                 objaccesscmd.Parameters.AddWithValue("@VchNo", str)
@@ -302,7 +302,7 @@ Partial Public Class FrmBusy
                             ' A failed post leaves the row at 'N' so it is retried on the next
                             ' run, and it is not counted.
                             If ObjConMod.PostCashPaymentVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(BankName), ObjConMod.ConverToEncode(Bank_Transaction_Code), vchtype, _
-                                                  txtIpAdd.Text & ":" & txtPort.Text, tdsflag, ChequeName, Party_Bank_Name, BankTransaction, ledger_Name, Format(Now, "yyyyMMddHHmmssfff" & Rv_No), _
+                                                  txtIpAdd.Text & ":" & txtPort.Text, tdsflag, ChequeName, Party_Bank_Name, BankTransaction, ledger_Name, Format(Now, "yyyyMMddHHmmssfff") & Rv_No, _
                                                   ObjConMod.ConverToEncode(NARRATION), Amount, Bank_date, ChequeNo, Address, "", State, Codepin, TINNO, "New Ref", "", "N", "0", "") Then
 
                                 Dim objaccesscmd As New OleDbCommand
@@ -402,7 +402,7 @@ Partial Public Class FrmBusy
 
                             ' A failed post leaves the row at 'N' so it is retried on the next
                             ' run, and it is not counted.
-                            If ObjConMod.PostCashReceiptVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(BankName), ObjConMod.ConverToEncode(Bank_Transaction_Code), vchtype, txtIpAdd.Text & ":" & txtPort.Text, tdsflag, ChequeName, Party_Bank_Name, BankTransaction, ledger_Name, Format(Now, "yyyyMMddHHmmssfff" & Rv_No), ObjConMod.ConverToEncode(NARRATION), Amount, Bank_date, ChequeNo, Address, "", State, Codepin, TINNO, "New Ref", "", "N", "0", "") Then
+                            If ObjConMod.PostCashReceiptVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(BankName), ObjConMod.ConverToEncode(Bank_Transaction_Code), vchtype, txtIpAdd.Text & ":" & txtPort.Text, tdsflag, ChequeName, Party_Bank_Name, BankTransaction, ledger_Name, Format(Now, "yyyyMMddHHmmssfff") & Rv_No, ObjConMod.ConverToEncode(NARRATION), Amount, Bank_date, ChequeNo, Address, "", State, Codepin, TINNO, "New Ref", "", "N", "0", "") Then
 
                                 Dim objaccesscmd As New OleDbCommand
                                 objaccesscmd.CommandText = "UPDATE [Receipt$]  SET Imported='Y' WHERE (VchNo & '')=?"

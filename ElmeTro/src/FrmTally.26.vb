@@ -300,7 +300,7 @@ Partial Public Class FrmTally
                                 ' A voucher is marked imported only when posting returns True.
                                 ' Rows of a voucher that fails keep IMPORTED='N' and are picked up
                                 ' again on the next run.
-                                If ObjConMod.PostPurchaseVchImportUtility(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(Party), ObjConMod.ConverToEncode(ItemName), Qty, Unit, Rate, ObjConMod.ConverToEncode(TaxTypeCombine), TaxRateCombine, TaxAmtCombine.ToString(), NetAmount, txtIpAdd.Text + ":" + txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Naration), VCHDATE, Format(Now, "yyyyMMddHHmmssfff" + VchNo), ObjConMod.ConverToEncode(ItemMasterID), TaxRegNO, ItemDetails, Godown, ObjConMod.ConverToEncode(PartyAddress), "", State, Pincode, GSTNO, BillNo, VchType.Split(",")(0), PurchaseType, "", False, MultipleLedger, False, ItemGSTNO, State, Country, HSNCODE, ItemMasterIGST, reverseCharge, RoundOFF, PurchaseType, OpeningStock, OpeningRate, OpeningValue, GSTReg, BillRefType, BillRefNo, BillRefAmount, ItemDiscountSlab) Then
+                                If ObjConMod.PostPurchaseVchImportUtility(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(Party), ObjConMod.ConverToEncode(ItemName), Qty, Unit, Rate, ObjConMod.ConverToEncode(TaxTypeCombine), TaxRateCombine, TaxAmtCombine.ToString(), NetAmount, txtIpAdd.Text + ":" + txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Naration), VCHDATE, Format(Now, "yyyyMMddHHmmssfff") + VchNo, ObjConMod.ConverToEncode(ItemMasterID), TaxRegNO, ItemDetails, Godown, ObjConMod.ConverToEncode(PartyAddress), "", State, Pincode, GSTNO, BillNo, VchType.Split(",")(0), PurchaseType, "", False, MultipleLedger, False, ItemGSTNO, State, Country, HSNCODE, ItemMasterIGST, reverseCharge, RoundOFF, PurchaseType, OpeningStock, OpeningRate, OpeningValue, GSTReg, BillRefType, BillRefNo, BillRefAmount, ItemDiscountSlab) Then
 
                                     ' Appending '' turns VchNo into text, so a numeric cell still
                                     ' matches the string parameter. Every row with this VchNo is
@@ -465,7 +465,7 @@ Partial Public Class FrmTally
                             End If
                         Next
 
-                        If ObjConMod.PostPurchaseVchImportUtility(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(Party), ObjConMod.ConverToEncode(ItemName), Qty, Unit, Rate, ObjConMod.ConverToEncode(TaxTypeCombine), TaxRateCombine, TaxAmtCombine.ToString(), NetAmount, txtIpAdd.Text + ":" + txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Naration), VCHDATE, Format(Now, "yyyyMMddHHmmssfff" + VchNo), ObjConMod.ConverToEncode(ItemMasterID), TaxRegNO, ItemDetails, Godown, ObjConMod.ConverToEncode(PartyAddress), "", State, Pincode, GSTNO, BillNo, VchType.Split(",")(0), PurchaseType, "", False, MultipleLedger, False, ItemGSTNO, State, Country, HSNCODE, ItemMasterIGST, reverseCharge, RoundOFF, PurchaseType, OpeningStock, OpeningRate, OpeningValue, GSTReg, BillRefType, BillRefNo, BillRefAmount, ItemDiscountSlab) Then
+                        If ObjConMod.PostPurchaseVchImportUtility(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(Party), ObjConMod.ConverToEncode(ItemName), Qty, Unit, Rate, ObjConMod.ConverToEncode(TaxTypeCombine), TaxRateCombine, TaxAmtCombine.ToString(), NetAmount, txtIpAdd.Text + ":" + txtPort.Text, txtPort.Text, ObjConMod.ConverToEncode(Naration), VCHDATE, Format(Now, "yyyyMMddHHmmssfff") + VchNo, ObjConMod.ConverToEncode(ItemMasterID), TaxRegNO, ItemDetails, Godown, ObjConMod.ConverToEncode(PartyAddress), "", State, Pincode, GSTNO, BillNo, VchType.Split(",")(0), PurchaseType, "", False, MultipleLedger, False, ItemGSTNO, State, Country, HSNCODE, ItemMasterIGST, reverseCharge, RoundOFF, PurchaseType, OpeningStock, OpeningRate, OpeningValue, GSTReg, BillRefType, BillRefNo, BillRefAmount, ItemDiscountSlab) Then
 
                             cmd = New OleDbCommand()
                             cmd.CommandText = "UPDATE [Purchase$]  SET Imported='Y' WHERE (VchNo & '')=?"
@@ -503,6 +503,7 @@ Partial Public Class FrmTally
         Catch ex As Exception
             ' Any failure, including mismatched comma lists, ends the run here. Vouchers posted
             ' before the failure remain marked Y.
+            If Conn IsNot Nothing Then Conn.Close()
             MsgBox("Not Imported.Please Check Tally or Excel file.")
 
         End Try

@@ -135,9 +135,9 @@ Partial Public Class FrmTally
                         ' "Y"; otherwise "0" is sent.
                         Dim Posted As Boolean
                         If SheetName = "Receipt" Then
-                            Posted = ObjConMod.PostCashReceiptVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(PartyName), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, VchRefNumber, BillRefName, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNumber), ObjConMod.ConverToEncode(Narration), ChequeNo, ChequeDate, PartyLedgerParent, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, BillRefType, BillRefNo, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillAmt)
+                            Posted = ObjConMod.PostCashReceiptVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(PartyName), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, VchRefNumber, BillRefName, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff") + VchNumber, ObjConMod.ConverToEncode(Narration), ChequeNo, ChequeDate, PartyLedgerParent, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, BillRefType, BillRefNo, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillAmt)
                         Else
-                            Posted = ObjConMod.PostCashPaymentVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(PartyName), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, VchRefNumber, BillRefName, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNumber), ObjConMod.ConverToEncode(Narration), ChequeNo, ChequeDate, PartyLedgerParent, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, BillRefType, BillRefNo, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillAmt)
+                            Posted = ObjConMod.PostCashPaymentVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(PartyName), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, VchRefNumber, BillRefName, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff") + VchNumber, ObjConMod.ConverToEncode(Narration), ChequeNo, ChequeDate, PartyLedgerParent, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, BillRefType, BillRefNo, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillAmt)
                         End If
                         If Posted Then
 
@@ -296,7 +296,7 @@ Partial Public Class FrmTally
                         BillRefNo = Trim(TmpRow.Item("BillRefNo").ToString())
                         BillAmt = Trim(TmpRow.Item("BillRefAmount").ToString())
 
-                        If ObjConMod.PostJournalVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(BankLedger), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, ObjConMod.ConverToEncode(BillRefName), ObjConMod.ConverToEncode(CashLedgerParent), TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNo), ObjConMod.ConverToEncode(VchNarration), VchRefNo, ChequeNo, ChequeDate, ObjConMod.ConverToEncode(Address), "", ObjConMod.ConverToEncode(State), Pincode, GstinNo, vchtype, BankAmount, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillRefType, BillRefNo, BillAmt, currRegType, LedgerGstType) Then
+                        If ObjConMod.PostJournalVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(BankLedger), vchtype, txtIpAdd.Text + ":" + txtPort.Text, Amount, ObjConMod.ConverToEncode(BillRefName), ObjConMod.ConverToEncode(CashLedgerParent), TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff") + VchNo, ObjConMod.ConverToEncode(VchNarration), VchRefNo, ChequeNo, ChequeDate, ObjConMod.ConverToEncode(Address), "", ObjConMod.ConverToEncode(State), Pincode, GstinNo, vchtype, BankAmount, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), BillRefType, BillRefNo, BillAmt, currRegType, LedgerGstType) Then
 
                             ' Here the connection is closed and reopened with "0" for every posted
                             ' voucher. The first time, this also closes the read connection, which
@@ -474,7 +474,7 @@ Partial Public Class FrmTally
                                 ' The list of debit amounts goes in the amount position of
                                 ' PostJournalVch.
                                 TmpVchRefNo = CashAmount
-                                If ObjConMod.PostJournalVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(BankLedger), ObjConMod.ConverToEncode(BankLedgerParent), vchtype, txtIpAdd.Text + ":" + txtPort.Text, TmpVchRefNo, ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(CashLedgerParent), TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNo), ObjConMod.ConverToEncode(VchNarration), VchRefNo, ChequeNo, ChequeDate, ObjConMod.ConverToEncode(Address), "", ObjConMod.ConverToEncode(State), Pincode, GstinNo, vchtype, BankAmount, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), "", "", "", "Regular", "INDIA") Then
+                                If ObjConMod.PostJournalVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(BankLedger), ObjConMod.ConverToEncode(BankLedgerParent), vchtype, txtIpAdd.Text + ":" + txtPort.Text, TmpVchRefNo, ObjConMod.ConverToEncode(CashLedger), ObjConMod.ConverToEncode(CashLedgerParent), TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff") + VchNo, ObjConMod.ConverToEncode(VchNarration), VchRefNo, ChequeNo, ChequeDate, ObjConMod.ConverToEncode(Address), "", ObjConMod.ConverToEncode(State), Pincode, GstinNo, vchtype, BankAmount, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), "", "", "", "Regular", "INDIA") Then
 
                                     ImpConn.Close()
 
@@ -532,7 +532,7 @@ Partial Public Class FrmTally
                     ' Posts the last gathered voucher. The loop never posts it, because posting
                     ' there happens only when a new VchNo appears.
                     TmpVchRefNo = CashAmount
-                    If ObjConMod.PostJournalVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(BankLedger), ObjConMod.ConverToEncode(BankLedgerParent), vchtype, txtIpAdd.Text + ":" + txtPort.Text, TmpVchRefNo, CashLedger, CashLedgerParent, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff" + VchNo), ObjConMod.ConverToEncode(VchNarration), VchRefNo, ChequeNo, ChequeDate, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, vchtype, BankAmount, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), "", "", "", "Regular", "INDIA") Then
+                    If ObjConMod.PostJournalVch(ObjConMod.ConverToEncode(lblCmpName.Text), ObjConMod.ConverToEncode(BankLedger), ObjConMod.ConverToEncode(BankLedgerParent), vchtype, txtIpAdd.Text + ":" + txtPort.Text, TmpVchRefNo, CashLedger, CashLedgerParent, TempVchNo, VchDate, Format(Now, "yyyyMMddHHmmssfff") + VchNo, ObjConMod.ConverToEncode(VchNarration), VchRefNo, ChequeNo, ChequeDate, ObjConMod.ConverToEncode(Address), "", State, Pincode, GstinNo, vchtype, BankAmount, IsManual, IIf(IsManual = "Y", VoucherNumber, "0"), "", "", "", "Regular", "INDIA") Then
 
                         ImpConn.Close()
 

@@ -105,6 +105,8 @@ Partial Public Class FrmTally
                                 PicLogoZenbenor.Image = My.Resources.registeredzaldabexsales
                                 PicLogoZenbenor.Tag = "Registered"
                             Catch ex As Exception
+                                ZedLoginID = "" : AuthPWD = "" : JalroRiaFromCode = ""
+                                MsgBox(ex.Message)
                             End Try
                             zedreader.Close()
                         End If
