@@ -39,11 +39,11 @@ Partial Public Class FrmBusy
                 ' culture. A shorter or non-numeric value throws and ends in the error log.
                 txtVdateInbox.Text = CDate(dttemp1.Substring(6, 2).ToString + MonthName(CInt(dttemp1.Substring(4, 2))) + dttemp1.Substring(0, 4))
 
-                ' BeginInvoke queues the call and returns at once. On that path the detail rows
-                ' may not be filled yet when PostVoucher or SkipVoucher runs below.
+                ' Invoke waits for the call, so the detail rows are filled before PostVoucher or
+                ' SkipVoucher runs below.
                 If LvVoucherDetail.InvokeRequired Then
                     Dim d As New ListViewPostItem_Delegate(AddressOf ListViewPostItem)
-                    Me.LvVoucherDetailInbox.BeginInvoke(d, New Object() { _
+                    Me.LvVoucherDetailInbox.Invoke(d, New Object() { _
                     LvVoucherInbox.SelectedItems(0).SubItems(6).Text, _
                     Math.Abs(Val(LvVoucherInbox.SelectedItems(0).SubItems(4).Text)), _
                     LvVoucherInbox.SelectedItems(0).SubItems(8).Text, LvVoucherInbox.SelectedItems(0).SubItems(9).Text, LvVoucherInbox.SelectedItems(0).SubItems(10).Text, LvVoucherInbox.SelectedItems(0).SubItems(11).Text, ""})
@@ -85,7 +85,7 @@ Partial Public Class FrmBusy
 
                 If LvVoucherDetail.InvokeRequired Then
                     Dim d As New ListViewPostItem_Delegate(AddressOf ListViewPostItem)
-                    Me.LvVoucherDetailInbox.BeginInvoke(d, New Object() { _
+                    Me.LvVoucherDetailInbox.Invoke(d, New Object() { _
                     LvVoucherInbox.SelectedItems(0).SubItems(6).Text, _
                     Math.Abs(Val(LvVoucherInbox.SelectedItems(0).SubItems(4).Text)), _
                     LvVoucherInbox.SelectedItems(0).SubItems(8).Text, LvVoucherInbox.SelectedItems(0).SubItems(9).Text, LvVoucherInbox.SelectedItems(0).SubItems(10).Text, LvVoucherInbox.SelectedItems(0).SubItems(11).Text, ""})
@@ -130,7 +130,7 @@ Partial Public Class FrmBusy
 
                 If LvVoucherDetail.InvokeRequired Then
                     Dim d As New ListViewPostItem_Delegate(AddressOf ListViewPostItem)
-                    Me.LvVoucherDetailInbox.BeginInvoke(d, New Object() { _
+                    Me.LvVoucherDetailInbox.Invoke(d, New Object() { _
                     LvVoucherInbox.SelectedItems(0).SubItems(6).Text, _
                     strEmptxt, _
                     LvVoucherInbox.SelectedItems(0).SubItems(8).Text, LvVoucherInbox.SelectedItems(0).SubItems(9).Text, LvVoucherInbox.SelectedItems(0).SubItems(10).Text, LvVoucherInbox.SelectedItems(0).SubItems(11).Text, strEmptxt1})
@@ -203,7 +203,7 @@ Partial Public Class FrmBusy
                 ObjConMod.CreateTable("Create Table MapItem(ID numeric(18,0),ElmeTroID nvarchar(100),PartyName nvarchar(200),orgItemName nvarchar(200),MapItemName nvarchar(200))")
                 If LvVoucherDetailSales.InvokeRequired Then
                     Dim d As New ListViewSalesDetailInboxAddItem_Delegate(AddressOf ListViewSalesDetailInboxAddItem)
-                    Me.LvVoucherDetailInbox.BeginInvoke(d, New Object() {LvVoucherInbox.SelectedItems(0).SubItems(5).Text, _
+                    Me.LvVoucherDetailInbox.Invoke(d, New Object() {LvVoucherInbox.SelectedItems(0).SubItems(5).Text, _
                         LvVoucherInbox.SelectedItems(0).SubItems(6).Text, LvVoucherInbox.SelectedItems(0).SubItems(8).Text, _
                         LvVoucherInbox.SelectedItems(0).SubItems(9).Text, LvVoucherInbox.SelectedItems(0).SubItems(10).Text, LvVoucherInbox.SelectedItems(0).SubItems(13).Text, LvVoucherInbox.SelectedItems(0).SubItems(11).Text, lblNetAmountInbox, lblItemAmountSalesInbox, lblItemDescSalesInbox})
                 Else
@@ -254,7 +254,7 @@ Partial Public Class FrmBusy
 
                 If LvVoucherDetailSales.InvokeRequired Then
                     Dim d As New ListViewSalesDetailInboxAddItem_Delegate(AddressOf ListViewSalesDetailInboxAddItem)
-                    Me.LvVoucherDetailInbox.BeginInvoke(d, New Object() {LvVoucherInbox.SelectedItems(0).SubItems(5).Text, _
+                    Me.LvVoucherDetailInbox.Invoke(d, New Object() {LvVoucherInbox.SelectedItems(0).SubItems(5).Text, _
                         LvVoucherInbox.SelectedItems(0).SubItems(6).Text, LvVoucherInbox.SelectedItems(0).SubItems(8).Text, _
                         LvVoucherInbox.SelectedItems(0).SubItems(9).Text, LvVoucherInbox.SelectedItems(0).SubItems(10).Text, LvVoucherInbox.SelectedItems(0).SubItems(13).Text, LvVoucherInbox.SelectedItems(0).SubItems(11).Text, lblNetAmountInbox, lblItemAmountSalesInbox, lblItemDescSalesInbox})
                 Else

@@ -320,8 +320,8 @@ Partial Public Class FrmODBC
             Dim stritem As String = ""
             If .Items.Count > 0 Then
                 stritem = TransactionID
-                stritem = Replace(Replace(stritem, """", "", 1, -1, CompareMethod.Binary), ",", "$", 1, -1, CompareMethod.Binary)
-                Dim itemV As ListViewItem = LvVoucherInbox.FindItemWithText(stritem, False, 0, True)
+                stritem = Replace(stritem, """", "")
+                Dim itemV As ListViewItem = LvVoucherInbox.FindItemWithText(stritem, False, 0, False)
                 If itemV IsNot Nothing Then
                     Exit Sub
                 Else

@@ -413,8 +413,7 @@ Line1:
             If .Items.Count > 0 Then
                 findmsgid = TransactionID
                 findmsgid = Replace(findmsgid, """", "")
-                findmsgid = Replace(findmsgid, ",", "$")
-                Dim lvir As ListViewItem = Me.LvVoucherInbox.FindItemWithText(findmsgid, False, 0, True)
+                Dim lvir As ListViewItem = Me.LvVoucherInbox.FindItemWithText(findmsgid, False, 0, False)
                 If lvir IsNot Nothing Then
                     Exit Sub
                 End If
@@ -504,11 +503,12 @@ Line1:
             Dim msgjson = JObject.Parse(ObjConMod.DecryptWithKey(st, "YOUR_ENCRYPTION_KEY"))
             Dim resp As String = msgjson.SelectToken("response").ToString
 
-            If resp.ToUpper = ControlChars.Quote & "OK" & ControlChars.Quote Then
+            If resp.ToUpper = "OK" Then
                 ObjConMod.AdRoasterTreeView(accid, CmpName, txtUserID.Text)
                 xmpp.PresenceGrabber.Add(New Jid(accid & UseSrvr), New BareJidComparer(), AddressOf PresenceCallback, Nothing)
                 xmpp.MesagageGrabber.Add(New Jid(accid & UseSrvr), New BareJidComparer(), AddressOf MessageCallBack, Nothing)
                 MsgBox("Added Successfully.")
+                AddContact = True
             Else
                 MsgBox("Add Failed.")
             End If

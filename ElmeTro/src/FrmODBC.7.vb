@@ -438,12 +438,12 @@ Partial Public Class FrmODBC
     Private Sub Button10_Click(sender As Object, e As EventArgs) Handles Button10.Click
         Try
 
-            ' Rejecting only sends unsubscribe. There is no web call, and the roster is left
+            ' Rejecting only sends unsubscribed. There is no web call, and the roster is left
             ' unchanged.
             If xmpp.Authenticated And ObjConMod.IsInternetOn Then
                 Dim p As New Presence
                 p.To = New Jid(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower & UseSrvr)
-                p.Type = PresenceType.unsubscribe
+                p.Type = PresenceType.unsubscribed
                 xmpp.Send(p)
                 xmpp.SendMyPresence()
                 MsgBox("You have rejected request of " & LvNotification.SelectedItems(0).SubItems(1).Text & " to add as your ElmeTro Partner.")

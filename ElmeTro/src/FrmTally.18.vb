@@ -25,13 +25,13 @@ Partial Public Class FrmTally
         End Try
     End Sub
     Private Sub UpdateLoadingLabel()
-        If pnlLoading.Visible = True Then
+        While pnlLoading.Visible = True
             Dim del As New UpdateLabelText_Delegate(AddressOf UpdateLabelText)
-            ' BeginInvoke queues the update on the thread that owns the label, because this code
-            ' runs on a worker thread.
-            lblLoading.BeginInvoke(del, New Object() {lblLoading.Text})
-            Call UpdateLoadingLabel()
-        End If
+            ' Invoke runs the update on the thread that owns the label and waits for it, because
+            ' this code runs on a worker thread.
+            lblLoading.Invoke(del, New Object() {lblLoading.Text})
+            System.Threading.Thread.Sleep(500)
+        End While
     End Sub
     Private Sub UpdateLabelText(ByRef lblText As String)
         Application.DoEvents()

@@ -41,7 +41,6 @@ Partial Public Class FrmURL
                 objWriter1.Close()
                 txtInboxMessage.SelectionStart = txtInboxMessage.Text.Length
                 txtInboxMessage.ScrollToCaret()
-                If txtOutboxMessage.Text = SentText Then txtOutboxMessage.Text = ""
                 txtOutboxMessage.Focus()
             Else
                 Label2.Text = "Internet not working. Please check internet."

@@ -418,8 +418,7 @@ Partial Public Class FrmURL
         If lsv.Items.Count > 0 Then
             TranID = TransactionID
             TranID = Replace(TranID, """", "")
-            TranID = Replace(TranID, ",", "$")
-            Dim FoundItem As ListViewItem = LvVoucherInbox.FindItemWithText(TranID, False, 0, True)
+            Dim FoundItem As ListViewItem = LvVoucherInbox.FindItemWithText(TranID, False, 0, False)
             If Not FoundItem Is Nothing Then
                 Exit Sub
             Else

@@ -427,7 +427,7 @@ Partial Public Class FrmURL
     End Sub
 
     ''' <summary>
-    ''' Rejecting only sends unsubscribe, with no server call, and then drops the notification the
+    ''' Rejecting only sends unsubscribed, with no server call, and then drops the notification the
     ''' same way as accepting.
     ''' </summary>
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
@@ -435,7 +435,7 @@ Partial Public Class FrmURL
             If xmpp.Authenticated = True And IsInternetOn() = True Then
                 Dim p As New agsXMPP.protocol.client.Presence
                 p.To = New Jid(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower & UseSrvr)
-                p.Type = agsXMPP.protocol.client.PresenceType.unsubscribe
+                p.Type = agsXMPP.protocol.client.PresenceType.unsubscribed
                 xmpp.Send(p)
                 xmpp.SendMyPresence()
                 MsgBox("You have rejected request of " & LvNotification.SelectedItems(0).SubItems(1).Text & " to add as your ElmeTro Partner.")
