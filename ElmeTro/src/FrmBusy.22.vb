@@ -457,13 +457,13 @@ Partial Public Class FrmBusy
     End Sub
 
     ''' <summary>
-    ''' Writes through the regKey that is already held, since this handler never opens it. That key
-    ''' must have been opened for writing beforehand.
+    ''' Opens the key for writing, as the sales-days handlers do, since other handlers close it.
     ''' </summary>
     Private Sub txtPaymentVoucherDays_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtPaymentVoucherDays.KeyDown
         If e.KeyCode = Keys.Enter Then
             SendKeys.Send(vbTab)
             ' Saves the day count under the user ID plus "pvdays".
+            regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
             regKey.SetValue(txtUserID.Text + "pvdays", Val(txtPaymentVoucherDays.Text))
         End If
     End Sub
@@ -489,6 +489,7 @@ Partial Public Class FrmBusy
     End Sub
 
     Private Sub txtPaymentVoucherDays_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPaymentVoucherDays.LostFocus
+        regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
         regKey.SetValue(txtUserID.Text + "pvdays", Val(txtPaymentVoucherDays.Text))
     End Sub
 

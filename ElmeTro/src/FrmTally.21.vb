@@ -273,6 +273,7 @@ Partial Public Class FrmTally
     Private Sub txtOutboxMessage_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txtOutboxMessage.MouseDown
     End Sub
     Private Sub txtOutboxMessage_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtOutboxMessage.TextChanged
+        If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
     Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
