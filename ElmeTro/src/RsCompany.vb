@@ -57,7 +57,7 @@ Public Class RsCompany
     End Sub
 
     Private Sub FillCompany()
-        ' Exceptions are swallowed. On the Busy path the previous table has already been cleared
+        ' An exception is shown. On the Busy path the previous table has already been cleared
         ' by then.
         Try
             If PnlBusy.Visible = True Then
@@ -82,6 +82,7 @@ Public Class RsCompany
                 Me.TxtName.ValueMember = "$Name"
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
 
     End Sub
