@@ -229,10 +229,10 @@ Public Class MainMDIForm
                         Next
                     End If
 
-                    ' The loop stops after index 25, so at most 26 companies are loaded. With 40
-                    ' companies, entries 0 to 25 get nodes and the remaining 14 are skipped. The
+                    ' The loop stops after index 24, so at most 25 companies are loaded. With 40
+                    ' companies, entries 0 to 24 get nodes and the remaining 15 are skipped. The
                     ' splash counter's total is capped at 25.
-                    If i = 25 Or i = obj.SelectToken("companies").Count - 1 Then
+                    If i = 24 Or i = obj.SelectToken("companies").Count - 1 Then
                         last = True
                         If last = True Then
                             SplashChange("Loading Completed.")
@@ -267,8 +267,8 @@ Public Class MainMDIForm
     Private Delegate Sub SplashChange_Delegate(ByVal StrStatus As String)
     ''' <summary>
     ''' Loading runs on the UI thread from Load, so DoEvents lets the splash label repaint between
-    ''' companies. The 200 ms sleep is paid on every call: 26 companies plus the final message add
-    ''' about 5.4 s.
+    ''' companies. The 200 ms sleep is paid on every call: 25 companies plus the final message add
+    ''' about 5.2 s.
     ''' </summary>
     Private Sub SplashChange(ByVal StrStatus As String)
         Application.DoEvents()
