@@ -589,7 +589,7 @@ Partial Public Class FrmBusy
             End If
         Catch ex As Exception
             Dim objW As StreamWriter = New StreamWriter(ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "errorlog.txt", True)
-            objW.Write("IncomingMsg" & ex.Message & " at " & Format(Date.Now, "yyyyMMddhhmmssfff") & vbNewLine)
+            objW.Write("IncomingMsg" & ex.Message & " at " & Format(Date.Now, "yyyyMMddHHmmssfff") & vbNewLine)
             objW.Close()
         End Try
 Finished:

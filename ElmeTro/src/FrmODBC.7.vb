@@ -248,7 +248,7 @@ Partial Public Class FrmODBC
         ' Ctrl+B sets bold only when the selection is Regular. Any other style, bold or not, goes
         ' back to Regular.
         If e.KeyCode = Keys.B AndAlso e.Modifiers = Keys.Control Then
-            If txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
+            If txtOutboxMessage.SelectionFont Is Nothing OrElse txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily,
                                                                   txtOutboxMessage.Font.Size,
                                                                   FontStyle.Bold)

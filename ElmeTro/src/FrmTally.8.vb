@@ -25,7 +25,7 @@ Partial Public Class FrmTally
                         Dim xDom As New MSXML2.DOMDocument30Class()
                         xDom.async = False
                         xDom.loadXML(Msg.ToString())
-                        Dim sndrcpt As String = "<message from=""" & txtUserID.Text & (UseSrvr & """ to=""" & CStr(Msg.From.ToString & """ type=""chatsuccess"" id=""" & xDom.getElementsByTagName("message/received").item(0).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>")
+                        Dim sndrcpt As String = "<message from=""" & txtUserID.Text & (UseSrvr & """ to=""" & CStr(System.Security.SecurityElement.Escape(Msg.From.ToString) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(xDom.getElementsByTagName("message/received").item(0).attributes.item(2).text)) & """><received xmlns=""urn:xmpp:receipts""></received></message>")
                         xmpp.Send(sndrcpt)
                     Catch ex As Exception
 
@@ -298,6 +298,7 @@ Partial Public Class FrmTally
                             sw.Close()
                             ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Green, FontStyle.Bold)
                         End If
+                        Exit Function
                     End If
                     lstBox = Nothing
 
@@ -338,6 +339,7 @@ Partial Public Class FrmTally
                                 txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & sndrNm & " ->  " & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("message").ToString.Replace("""", "").Replace("\n", vbCrLf)
                                 Exit Function
                             End If
+                            Exit Function
                         Else
 
                             Dim w As New System.IO.StreamWriter(fpath, True)
@@ -633,7 +635,7 @@ Partial Public Class FrmTally
             End If
         Catch ex As Exception
             Dim wa As New StreamWriter(LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "errorlog.txt", True)
-            wa.Write("IncomingMsg" & ex.Message & " at " & Format(Date.Now, "yyyyMMddhhmmssfff") & vbCrLf)
+            wa.Write("IncomingMsg" & ex.Message & " at " & Format(Date.Now, "yyyyMMddHHmmssfff") & vbCrLf)
             wa.Close()
         End Try
     End Function

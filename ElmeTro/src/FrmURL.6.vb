@@ -237,7 +237,7 @@ Partial Public Class FrmURL
         ' style reverts to Regular. The box's own font family and size are used, not the
         ' selection's.
         If e.KeyCode = Keys.B AndAlso e.Modifiers = Keys.Control Then
-            If txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
+            If txtOutboxMessage.SelectionFont Is Nothing OrElse txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Bold)
             Else
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Regular)

@@ -123,6 +123,10 @@ Public Class TallyJobsTests
     <Fact>
     Public Sub StatementFromThePartnerIsShownInTheGrid()
         Dim xml As String = "<ENVELOPE><DSPVCHDATE>1-Apr-24</DSPVCHDATE><DSPVCHLEDACCOUNT>Cash</DSPVCHLEDACCOUNT><DSPVCHTYPE>Rcpt</DSPVCHTYPE><DSPVCHDRAMT>-1500</DSPVCHDRAMT><DSPVCHCRAMT></DSPVCHCRAMT><DSPVCHLEDBALANCE>-1500</DSPVCHLEDBALANCE><DSPEXPLVCHNUMBER>R1</DSPEXPLVCHNUMBER></ENVELOPE>"
+        Dim inbox As String = Path.Combine(ElmeTro.ObjConMod.LocalFolder, ElmeTro.ObjConMod.FileNameEncode(Co) & "VoucherInbox.txt")
+        File.Delete(inbox)
+        File.Delete(Path.Combine(ElmeTro.ObjConMod.LocalFolder, ElmeTro.ObjConMod.FileNameEncode(Co) & "notification.txt"))
+        Dim main As New ElmeTro.MainMDIForm() ' the company tree that the window marks
         Dim json As String = "{""msgid"":""st" & Guid.NewGuid().ToString("N") & """,""vtype"":""statement"",""period"":""1-Apr-2024 to 30-Apr-2024"",""detail"":""" & Uri.EscapeDataString(xml) & """,""fromuser"":""" & Partner & """}"
         Dim msg As New agsXMPP.protocol.client.Message(New agsXMPP.Jid(Co & "@localhost"), agsXMPP.protocol.client.MessageType.chat, ElmeTro.ObjConMod.EncryptWithKey(json, "YOUR_ENCRYPTION_KEY"))
         msg.From = New agsXMPP.Jid(Partner & "@localhost/x") : msg.Id = Guid.NewGuid().ToString("N")
@@ -133,6 +137,8 @@ Public Class TallyJobsTests
         Run(frm, "NotificationClick")
         Assert.Equal("Cash", frm.gvAccountStatement.Cell(1, 2).Text)
         Assert.Equal("1500.00 Dr", frm.gvAccountStatement.Cell(1, 6).Text)
+        ' A statement is no voucher: the voucher inbox's file does not take it.
+        Assert.False(File.Exists(inbox) AndAlso File.ReadAllText(inbox).Trim() <> "")
     End Sub
 
     <Fact>
