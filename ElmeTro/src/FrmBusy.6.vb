@@ -168,7 +168,7 @@ Partial Public Class FrmBusy
 
                     If vtype.ToUpper = "DELVACK" Then
                         If lv.Items.Count > 0 Then
-                            Dim lvi As ListViewItem = lv.FindItemWithText(msgid, False, 0, True)
+                            Dim lvi As ListViewItem = lv.FindItemWithText(msgid, False, 0, False)
                             If Not lvi Is Nothing Then
                                 lv.Items(lvi.Index).BackColor = Color.LightGreen
                                 Exit Function
@@ -343,7 +343,7 @@ Partial Public Class FrmBusy
                     If lv.Items.Count > 0 Then
                         msgid = jItem.SelectToken("msgid").ToString()
                         msgid = Replace(msgid, Chr(34), "")
-                        Dim lvi As ListViewItem = lv.FindItemWithText(msgid, False, 0, True)
+                        Dim lvi As ListViewItem = lv.FindItemWithText(msgid, False, 0, False)
                         If Not lvi Is Nothing Then
                             Exit Function
                         Else

@@ -211,7 +211,7 @@ Partial Public Class FrmODBC
                 With LvVoucherOutbox
                     If VType.ToUpper = "DELVACK" Then
                         If .Items.Count > 0 Then
-                            Dim itemDelV As ListViewItem = .FindItemWithText(MsgID, False, 0, True)
+                            Dim itemDelV As ListViewItem = .FindItemWithText(MsgID, False, 0, False)
                             If itemDelV IsNot Nothing Then
                                 .Items(itemDelV.Index).BackColor = Color.LightGreen
                                 Exit Function
@@ -226,7 +226,7 @@ Partial Public Class FrmODBC
                     If .Items.Count > 0 Then
                         MsgID = json.SelectToken("msgid").ToString
                         MsgID = Replace(MsgID, """", "", 1, -1, CompareMethod.Binary)
-                        Dim itemV As ListViewItem = .FindItemWithText(MsgID, False, 0, True)
+                        Dim itemV As ListViewItem = .FindItemWithText(MsgID, False, 0, False)
                         If itemV IsNot Nothing Then
                             Exit Function
                         Else

@@ -278,7 +278,7 @@ Partial Public Class FrmURL
                 ' ack is never itself acknowledged.
                 If vtype.ToUpper() = "DELVACK" Then
                     If lsv.Items.Count > 0 Then
-                        Dim FoundItem As ListViewItem = lsv.FindItemWithText(msgid, False, 0, True)
+                        Dim FoundItem As ListViewItem = lsv.FindItemWithText(msgid, False, 0, False)
                         If Not FoundItem Is Nothing Then
                             lsv.Items(FoundItem.Index).BackColor = Color.LightGreen
                             Exit Function
@@ -296,7 +296,7 @@ Partial Public Class FrmURL
                 If lsvIm.Items.Count > 0 Then
                     msgid = json.SelectToken("msgid").ToString
                     msgid = Replace(msgid, """", "")
-                    Dim FoundItem As ListViewItem = lsvIm.FindItemWithText(msgid, False, 0, True)
+                    Dim FoundItem As ListViewItem = lsvIm.FindItemWithText(msgid, False, 0, False)
                     If Not FoundItem Is Nothing Then
                         Exit Function
                     Else

@@ -177,9 +177,8 @@ Public Class MainMDIForm
             ' The roaster table is replaced by the first table of the friend-list XML, discarding
             ' the columns defined above. The lookups on CompanyID, LedgerID, LedgerName and IsApi
             ' therefore depend on the server response carrying those columns. A reply with no
-            ' tables makes Tables(0) throw, which lands in the Catch below with only the root node
-            ' in the tree.
-            ObjConMod.dtRoaster = ResDs.Tables(0)
+            ' tables keeps the empty roster built above.
+            If ResDs.Tables.Count > 0 Then ObjConMod.dtRoaster = ResDs.Tables(0)
 
             ' Every backslash in the decrypted text is doubled before parsing. A value such as a
             ' DSN path holding C:\Data is then read as literal characters rather than as a JSON
@@ -253,11 +252,15 @@ Public Class MainMDIForm
                     RegisterCompany()
                 End If
 
+            Else
+                Splash.Close()
+                MsgBox("Unable to load companies.")
             End If
         Catch ex As Exception
-            ' Any failure during loading only closes the splash; the tree keeps whatever nodes
-            ' were added so far.
+            ' Any failure during loading closes the splash and shows a message; the tree keeps
+            ' whatever nodes were added so far.
             Splash.Close()
+            MsgBox("Unable to load companies.")
         End Try
     End Sub
 
