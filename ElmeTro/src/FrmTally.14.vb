@@ -92,7 +92,7 @@ Partial Public Class FrmTally
             Else
                 LvVoucherInbox.Columns(0).ListView.Sorting = SortOrder.Ascending
             End If
-            LvVoucherInbox.ListViewItemSorter = New InboxColumnSorter(e.Column, LvVoucherInbox.Sorting)
+            LvVoucherInbox.ListViewItemSorter = New ListViewItemDateComparer(e.Column, LvVoucherInbox.Sorting)
         Catch en As Exception
         End Try
 
@@ -133,24 +133,5 @@ Partial Public Class FrmTally
         Dim q As String = Newtonsoft.Json.JsonConvert.ToString(s)
         Return q.Substring(1, q.Length - 2)
     End Function
-
-    Private Class InboxColumnSorter
-        Implements System.Collections.IComparer
-        Private ReadOnly col As Integer
-        Private ReadOnly order As SortOrder
-        Public Sub New(ByVal column As Integer, ByVal direction As SortOrder)
-            col = column
-            order = direction
-        End Sub
-        Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
-            Dim a As ListViewItem = CType(x, ListViewItem)
-            Dim b As ListViewItem = CType(y, ListViewItem)
-            Dim ta As String = If(col < a.SubItems.Count, a.SubItems(col).Text, "")
-            Dim tb As String = If(col < b.SubItems.Count, b.SubItems(col).Text, "")
-            Dim result As Integer = String.Compare(ta, tb)
-            If order = SortOrder.Descending Then result = -result
-            Return result
-        End Function
-    End Class
 
 End Class

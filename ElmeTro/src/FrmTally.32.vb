@@ -37,8 +37,8 @@ Friend Class ListViewItemDateComparer
     Private col As Integer
     Private _sort As SortOrder = SortOrder.Ascending
     ''' <summary>
-    ''' Column must be a valid subitem index for every row compared, or SubItems throws. Any sort
-    ''' other than Descending, including SortOrder.None, gives ascending order.
+    ''' A row without the column, such as one added before its subitems, compares as empty text.
+    ''' Any sort other than Descending, including SortOrder.None, gives ascending order.
     ''' </summary>
     Public Sub New(ByVal column As Integer, ByVal sort As SortOrder)
         col = column
@@ -50,8 +50,8 @@ Friend Class ListViewItemDateComparer
         Dim ans As Integer = -1
         ' Both arguments must be ListViewItem; DirectCast throws InvalidCastException for anything
         ' else.
-        obj1 = DirectCast(x, ListViewItem).SubItems(col).Text
-        obj2 = DirectCast(y, ListViewItem).SubItems(col).Text
+        obj1 = If(col < DirectCast(x, ListViewItem).SubItems.Count, DirectCast(x, ListViewItem).SubItems(col).Text, "")
+        obj2 = If(col < DirectCast(y, ListViewItem).SubItems.Count, DirectCast(y, ListViewItem).SubItems(col).Text, "")
         ' String.Compare uses the current culture's rules, so the order of accented or mixed-case
         ' text can change with the machine's culture.
         ans = String.Compare(obj1, obj2)
