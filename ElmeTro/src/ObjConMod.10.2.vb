@@ -394,6 +394,7 @@ Partial Module ObjConMod
                 ' Invoke runs the add on the thread that owns the tree, so this can be called from
                 ' a non-UI thread. Any failure is ignored.
                 MainMDIForm.TvCompany.Invoke(UpdateTreeDelegate, New Object() {tmpnode, tNode(0)})
+                AdRoasterTreeView = True
                 Application.DoEvents()
             Catch ex As Exception
             End Try
@@ -446,7 +447,7 @@ Partial Module ObjConMod
 
 
         ' already: color==font color, fontname, fontsize (short)
-        Color = Box.SelectionColor.ToKnownColor().ToString()
+        Color = System.Drawing.ColorTranslator.ToHtml(Box.SelectionColor)
 
         bold = Box.SelectionFont.Bold
         italic = Box.SelectionFont.Italic
@@ -462,7 +463,7 @@ Partial Module ObjConMod
             html &= "<i>"
         End If
 
-        html &= Box.Text.Substring(0, 1)
+        html &= Box.Text.Substring(0, 1).Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")
 
         ' Loop over other characters until new formatting found.
         For i = 2 To Box.Text.Length
@@ -471,11 +472,11 @@ Partial Module ObjConMod
             If Box.Text.Substring(i - 1, 1) = Convert.ToChar(10) Then
                 html &= "<br>"
             End If
-            If Box.SelectionColor.ToKnownColor().ToString() <> Color _
+            If System.Drawing.ColorTranslator.ToHtml(Box.SelectionColor) <> Color _
                     Or Box.SelectionFont.FontFamily.Name <> family _
                     Or Box.SelectionFont.Size <> size Then
 
-                html &= "</span><span style=""font-family: " & Box.SelectionFont.FontFamily.Name & "; font-size: " & Box.SelectionFont.Size & "pt; color: " & Box.SelectionColor.ToKnownColor().ToString() & """>"
+                html &= "</span><span style=""font-family: " & Box.SelectionFont.FontFamily.Name & "; font-size: " & Box.SelectionFont.Size & "pt; color: " & System.Drawing.ColorTranslator.ToHtml(Box.SelectionColor) & """>"
             End If
 
             If Box.SelectionFont.Bold <> bold Then
@@ -494,12 +495,12 @@ Partial Module ObjConMod
                 End If
             End If
 
-            html &= Mid(Box.Text, i, 1)
+            html &= Mid(Box.Text, i, 1).Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")
 
             ' store all properties of current char
             ' to compare with those of next char
 
-            Color = Box.SelectionColor.ToKnownColor().ToString()
+            Color = System.Drawing.ColorTranslator.ToHtml(Box.SelectionColor)
 
             bold = Box.SelectionFont.Bold
             italic = Box.SelectionFont.Italic
@@ -508,11 +509,11 @@ Partial Module ObjConMod
         Next i
 
         If bold = True Then
-            html &= ""
+            html &= "</b>"
         End If
 
         If italic = True Then
-            html &= ""
+            html &= "</i>"
         End If
 
         html &= "</span></html>"
