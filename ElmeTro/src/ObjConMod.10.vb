@@ -90,8 +90,8 @@ Partial Module ObjConMod
                         itemQty = ""
                     End Try
                     If IsExist(CmpName, "StockItem", "$Name", ItemsNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                        PostData = PostData + "<TALLYMESSAGE xmlns:UDF=" + Chr(34) + "TallyUDF" + Chr(34) + ">" + vbCrLf + "<STOCKITEM NAME=" + Chr(34) + ItemsNew(i) + Chr(34) + " ACTION=" + Chr(34) + "Create" + Chr(34) + ">" + vbCrLf + "<NAME.LIST>" + vbCrLf + "<NAME>" + ItemsNew(i) + "</NAME>" + vbCrLf + "</NAME.LIST>" + vbCrLf + "<BASEUNITS>" + UnitNew(i) + "</BASEUNITS>" + vbCrLf + "<ISBATCHWISEON>" & IIf(BatchNameNew.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & RateNew(i) & "</RATE>"
-                        If Val(OpeningBalNew(i)) <> 0 Then
+                        PostData = PostData + "<TALLYMESSAGE xmlns:UDF=" + Chr(34) + "TallyUDF" + Chr(34) + ">" + vbCrLf + "<STOCKITEM NAME=" + Chr(34) + TallyXmlText(ItemsNew(i)) + Chr(34) + " ACTION=" + Chr(34) + "Create" + Chr(34) + ">" + vbCrLf + "<NAME.LIST>" + vbCrLf + "<NAME>" + TallyXmlText(ItemsNew(i)) + "</NAME>" + vbCrLf + "</NAME.LIST>" + vbCrLf + "<BASEUNITS>" + UnitNew(i) + "</BASEUNITS>" + vbCrLf + "<ISBATCHWISEON>" & IIf(BatchNameNew.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & RateNew(i) & "</RATE>"
+                        If i < OpeningBalNew.Length AndAlso Val(OpeningBalNew(i)) <> 0 Then
                             PostData = PostData & "<OPENINGBALANCE> " & OpeningBalNew(i) & " " & UnitNew(i) & "</OPENINGBALANCE><OPENINGVALUE>-" & OpeningValNew(i) & "</OPENINGVALUE><OPENINGRATE>" & OpeningRateNew(i) & "</OPENINGRATE>"
                         End If
                         If HSN_Code <> "" Or GSTN_No <> "" Then
@@ -99,7 +99,7 @@ Partial Module ObjConMod
                             PostData = PostData & "<GSTDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<APPLICABLEFROM>20170701</APPLICABLEFROM>" + vbCrLf
                             PostData = PostData & "<CALCULATIONTYPE>On Value</CALCULATIONTYPE>" + vbCrLf
-                            PostData = PostData & "<HSNCODE>" & HSN_CodeNew(i) & "</HSNCODE>" + vbCrLf
+                            PostData = PostData & "<HSNCODE>" & If(i < HSN_CodeNew.Length, HSN_CodeNew(i), "") & "</HSNCODE>" + vbCrLf
                             PostData = PostData & "<HSNMASTERNAME/>" + vbCrLf
                             PostData = PostData & "<TAXABILITY>Taxable</TAXABILITY>" + vbCrLf
                             PostData = PostData & "<ISREVERSECHARGEAPPLICABLE>No</ISREVERSECHARGEAPPLICABLE>" + vbCrLf
@@ -110,17 +110,17 @@ Partial Module ObjConMod
                             PostData = PostData & "<RATEDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>" + vbCrLf
                             PostData = PostData & "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + vbCrLf
-                            PostData = PostData & "<GSTRATE> " & Val(IGST_Item_SlabNew(i)) / 2 & "</GSTRATE>" + vbCrLf
+                            PostData = PostData & "<GSTRATE> " & Val(If(i < IGST_Item_SlabNew.Length, IGST_Item_SlabNew(i), "")) / 2 & "</GSTRATE>" + vbCrLf
                             PostData = PostData & "</RATEDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<RATEDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>" + vbCrLf
                             PostData = PostData & "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + vbCrLf
-                            PostData = PostData & "<GSTRATE> " & Val(IGST_Item_SlabNew(i)) / 2 & "</GSTRATE>" + vbCrLf
+                            PostData = PostData & "<GSTRATE> " & Val(If(i < IGST_Item_SlabNew.Length, IGST_Item_SlabNew(i), "")) / 2 & "</GSTRATE>" + vbCrLf
                             PostData = PostData & "</RATEDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<RATEDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>" + vbCrLf
                             PostData = PostData & "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + vbCrLf
-                            PostData = PostData & "<GSTRATE> " & Val(IGST_Item_SlabNew(i)) & "</GSTRATE>" + vbCrLf
+                            PostData = PostData & "<GSTRATE> " & Val(If(i < IGST_Item_SlabNew.Length, IGST_Item_SlabNew(i), "")) & "</GSTRATE>" + vbCrLf
                             PostData = PostData & "</RATEDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<RATEDETAILS.LIST>" + vbCrLf
                             PostData = PostData & "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>" + vbCrLf
@@ -137,7 +137,7 @@ Partial Module ObjConMod
                 End If
             Next
             If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "Party" & Chr(34) & " if it does not exist -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & PartyName & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & PartyName & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>Sundry Creditors</PARENT>" & vbCrLf & "<Address>" & Address1 & ", " & Address2 & "</Address>" & vbCrLf & "<StateName>" & StateName.Replace("&amp;", "&").Replace("&", "&amp;") & "</StateName>" & vbCrLf & "<VATTINNumber>" & TinNo & "</VATTINNumber>" & vbCrLf & "<ISBILLWISEON>" & IIf(BillRefNo = "", "NO", "YES") & "</ISBILLWISEON>" & vbCrLf & "<PINCode>" & PinCode & "</PINCode>" & vbCrLf
+                PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "Party" & Chr(34) & " if it does not exist -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & TallyXmlText(PartyName) & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & TallyXmlText(PartyName) & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>Sundry Creditors</PARENT>" & vbCrLf & "<Address>" & TallyXmlText(Address1) & ", " & TallyXmlText(Address2) & "</Address>" & vbCrLf & "<StateName>" & StateName.Replace("&amp;", "&").Replace("&", "&amp;") & "</StateName>" & vbCrLf & "<VATTINNumber>" & TinNo & "</VATTINNumber>" & vbCrLf & "<ISBILLWISEON>" & IIf(BillRefNo = "", "NO", "YES") & "</ISBILLWISEON>" & vbCrLf & "<PINCode>" & PinCode & "</PINCode>" & vbCrLf
 
                 PostData = PostData & "<GSTREGISTRATIONTYPE>" + GSTREGISTRATIONTYPE + "</GSTREGISTRATIONTYPE>" + vbCrLf
 
@@ -190,7 +190,7 @@ Partial Module ObjConMod
                     If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameNew(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                         PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "VAT Output @4%" & Chr(34) & " -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & Replace(Replace(TaxNameNew(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT") & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & Replace(Replace(TaxNameNew(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT") & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>" & parent & "</PARENT>" & vbCrLf
                         If parent = "Duties &amp; Taxes" Then
-                            PostData = PostData & "<RATEOFTAXCALCULATION>" & IIf((TaxNameNew(i).ToUpper.Contains("IGST")), TaxRateNew(i), Val(TaxRateNew(0)) / 2) & "</RATEOFTAXCALCULATION>" & vbCrLf
+                            PostData = PostData & "<RATEOFTAXCALCULATION>" & IIf((TaxNameNew(i).ToUpper.Contains("IGST")), TaxRateNew(i), Val(TaxRateNew(i)) / 2) & "</RATEOFTAXCALCULATION>" & vbCrLf
                         End If
                         PostData = PostData & "</LEDGER>" & vbCrLf & "</TALLYMESSAGE>" & vbCrLf & vbCrLf
                     End If
@@ -220,13 +220,13 @@ Partial Module ObjConMod
                                     "<ASPAYSLIP>No</ASPAYSLIP>" & vbCrLf & _
                                     "<GUID>" & GUID & "</GUID>" & vbCrLf & _
                                     "<REFERENCE>" & IIf(Narration.Contains("ÿ"), Narration.Split("ÿ")(1), "") & "</REFERENCE>" & vbCrLf & _
-                                    "<PARTYLEDGERNAME>" & PartyName & "</PARTYLEDGERNAME>" & vbCrLf & _
+                                    "<PARTYLEDGERNAME>" & TallyXmlText(PartyName) & "</PARTYLEDGERNAME>" & vbCrLf & _
                                     "<NARRATION>" & Narration.Split("ÿ")(0) & "</NARRATION>" & vbCrLf & _
                                     "<LEDGERENTRIES.LIST>" & vbCrLf & _
                                       "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & vbCrLf & _
                                        "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & vbCrLf & _
                                        "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & vbCrLf & _
-                                       "<LEDGERNAME>" & PartyName & "</LEDGERNAME>" & vbCrLf & _
+                                       "<LEDGERNAME>" & TallyXmlText(PartyName) & "</LEDGERNAME>" & vbCrLf & _
                                        "<AMOUNT>" & Math.Abs(Val(NetAmount)) + RoundOff & "</AMOUNT>"
 
             If (BillRefNo <> "") Then
@@ -299,12 +299,12 @@ Partial Module ObjConMod
                 Catch ex As Exception
                     IGST_Item_SlabNewDis = ""
                 End Try
-                PostData = PostData + "<ALLINVENTORYENTRIES.LIST>" + vbCrLf + "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" + vbCrLf + "<STOCKITEMNAME>" + ItemsNew(i) + "</STOCKITEMNAME>" + vbCrLf + "<AMOUNT>-" & Math.Abs(Val(ItemAmountNew(i))) & "</AMOUNT>" + vbCrLf + "<ACTUALQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</ACTUALQTY>" + vbCrLf + "<BILLEDQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</BILLEDQTY>" + vbCrLf & IIf(IGST_Item_SlabNewDis = "", "", "<DISCOUNT>" & IGST_Item_SlabNewDis & "</DISCOUNT>") & vbCrLf & "<RATE>" & itemRate & "</RATE>" & vbCrLf
+                PostData = PostData + "<ALLINVENTORYENTRIES.LIST>" + vbCrLf + "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" + vbCrLf + "<STOCKITEMNAME>" + TallyXmlText(ItemsNew(i)) + "</STOCKITEMNAME>" + vbCrLf + "<AMOUNT>-" & Math.Abs(Val(ItemAmountNew(i))) & "</AMOUNT>" + vbCrLf + "<ACTUALQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</ACTUALQTY>" + vbCrLf + "<BILLEDQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</BILLEDQTY>" + vbCrLf & IIf(IGST_Item_SlabNewDis = "", "", "<DISCOUNT>" & IGST_Item_SlabNewDis & "</DISCOUNT>") & vbCrLf & "<RATE>" & itemRate & "</RATE>" & vbCrLf
                 Dim ItemsBatchAlloc As String = ""
                 If IsConvertDescToBatch = False Then
                     If IsConvertBatchToDesc = False Then
-                        Dim convertItem() As String = BatchNameNew(i).Split(",")
-                        Dim convertItemName As String = BatchNameNew(i)
+                        Dim convertItem() As String = If(i < BatchNameNew.Length, BatchNameNew(i), "").Split(",")
+                        Dim convertItemName As String = If(i < BatchNameNew.Length, BatchNameNew(i), "")
                         For z = 0 To convertItem.Length - 1
                             Dim line() As String = convertItem(z).Split("ÿ")
                             If Trim(convertItem(z)) <> "" Then
