@@ -25,7 +25,7 @@ Partial Module ObjConMod
             Dim pUrlPort As String = CType(UrlPort, String)
             DArr = pUrlPort.Split(":")
             Dim port As Integer = 0
-            If DArr.Length = 0 Then
+            If DArr.Length = 0 OrElse pUrlPort = "" Then
                 UrlPort = "127.0.0.1"
                 port = 9000
             ElseIf DArr.Length = 1 Then
@@ -71,13 +71,15 @@ Partial Module ObjConMod
                 ' The stop flags are stored per user as the strings "True"/"False" under UserID &
                 ' "fpv" (payment) and UserID & "fsv" (sales). Missing values are written as
                 ' "False" so later reads find them.
-                If Registry.CurrentUser.OpenSubKey(_RegPath) Is Nothing Then
+                Dim probeKey As RegistryKey = Registry.CurrentUser.OpenSubKey(_RegPath)
+                If probeKey Is Nothing Then
                     regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\elmeTro", RegistryKeyPermissionCheck.ReadWriteSubTree)
                     regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
                     regKey.SetValue(UserID & "fsv", "False")
                     regKey.SetValue(UserID & "fpv", "False")
                     regKey.Close()
                 Else
+                    probeKey.Close()
                     regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
                     Try
                         stopPmtVoucher = CType(regKey.GetValue(UserID & "fpv"), String)
@@ -95,6 +97,8 @@ Partial Module ObjConMod
                     Catch ex As Exception
                         regKey.SetValue(UserID & "fpv", "False")
                         regKey.SetValue(UserID & "fsv", "False")
+                    Finally
+                        regKey.Close()
                     End Try
                 End If
             Catch ex As Exception
@@ -281,12 +285,13 @@ Partial Module ObjConMod
     Public Function CreateTable(ByVal sql As String) As Boolean
         CreateTable = False
         Try
-            Dim connection As New SQLite.SQLiteConnection(dbConnection)
+            Using connection As New SQLite.SQLiteConnection(dbConnection)
             connection.Open()
             Dim command As New SQLite.SQLiteCommand(connection)
             command.CommandText = sql
             command.ExecuteNonQuery()
             CreateTable = True
+            End Using
         Catch ex As Exception
             CreateTable = False
         End Try
@@ -298,13 +303,14 @@ Partial Module ObjConMod
     Public Function ExecuteNonQuery(ByVal sql As String) As Integer
         Dim rows As Integer
 
-        Dim connection As New SQLite.SQLiteConnection(dbConnection)
+        Using connection As New SQLite.SQLiteConnection(dbConnection)
         connection.Open()
 
         Dim command As New SQLite.SQLiteCommand(connection)
         command.CommandText = sql
         rows = command.ExecuteNonQuery()
         connection.Close()
+        End Using
 
         ExecuteNonQuery = rows
     End Function
@@ -315,12 +321,13 @@ Partial Module ObjConMod
     Public Function ExecuteScalar(ByVal sql As String) As Boolean
         ExecuteScalar = False
         Dim Val As Object
-        Dim connection As New SQLite.SQLiteConnection(dbConnection)
+        Using connection As New SQLite.SQLiteConnection(dbConnection)
         connection.Open()
         Dim command As New SQLite.SQLiteCommand(connection)
         command.CommandText = sql
         Val = command.ExecuteScalar()
         connection.Close()
+        End Using
         If Val Is Nothing Then
             ExecuteScalar = False
         Else
