@@ -11,7 +11,7 @@ Partial Module ObjConMod
         Dim ErrMsg As String = ""
         Try
             Dim RetVal As String
-            If ParentName = "" Then PartyName = "Primary"
+            If ParentName = "" AndAlso MasterType.ToUpper() = "LEDGER" Then ParentName = "Primary"
             Dim tallyObj As New RTSlinkDLL.RTSlink
             tallyObj.Init("YOUR_RTSLINK_LICENSE_KEY")
             ' Lines are separated with CRLF. The request imports "All Masters" into the company
@@ -51,7 +51,7 @@ Partial Module ObjConMod
                     If Val(OpeningBal) <> 0 Then
                         ' The opening balance is sent as quantity followed by unit, for example "
                         ' 10 Nos".
-                        Msg = Msg & "<OPENINGBALANCE> " & TallyXmlText(OpeningBal) & " " & TallyXmlText(OpeningUnit) & "</OPENINGBALANCE><OPENINGVALUE>-" & TallyXmlText(OpeningVal) & "</OPENINGVALUE><OPENINGRATE>" & TallyXmlText(OpeningVal) & "</OPENINGRATE>"
+                        Msg = Msg & "<OPENINGBALANCE> " & TallyXmlText(OpeningBal) & " " & TallyXmlText(OpeningUnit) & "</OPENINGBALANCE><OPENINGVALUE>-" & TallyXmlText(OpeningVal) & "</OPENINGVALUE><OPENINGRATE>" & TallyXmlText(OpeningRate) & "</OPENINGRATE>"
                     End If
                     ' The GST block is written when either HSN code or GSTIN is given. With only a
                     ' GSTIN, HSNCODE goes out empty.
