@@ -134,7 +134,7 @@ Partial Module ObjConMod
                         SemuDownCreationXML = SemuDownCreationXML & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" &
                                         NewLine & "<STOCKITEM NAME=""" & EscapeTallyText(StockItem(m)) & """ ACTION=""Create"">" & NewLine &
                                         "<NAME.LIST>" & NewLine & "<NAME>" & EscapeTallyText(StockItem(m)) & "</NAME>" & NewLine & "</NAME.LIST>" & NewLine &
-                                         IIf(Part_No <> "", "<MAILINGNAME.LIST TYPE=""String""><MAILINGNAME>" & EscapeTallyText(Part_No_array(m)) & "</MAILINGNAME></MAILINGNAME.LIST>", "") &
+                                         If(Part_No <> "", "<MAILINGNAME.LIST TYPE=""String""><MAILINGNAME>" & EscapeTallyText(Part_No_array(m)) & "</MAILINGNAME></MAILINGNAME.LIST>", "") &
                                         "<BASEUNITS>" & EscapeTallyText(StockItemUnit) & "</BASEUNITS>" & NewLine &
                                         "<ISBATCHWISEON>" & IIf(BatchNameArray.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" &
                                         "<RATE>" & EscapeTallyText(Rate_Item) & "</RATE>"
@@ -278,14 +278,14 @@ Partial Module ObjConMod
                     ' This holds the entity form because it is inserted without EscapeTallyText.
                     Dim Major_Parent As String = "Duties &amp; Taxes"
 
-                    If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameArray(m).ToUpper(), "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                        SemuDownCreationXML = SemuDownCreationXML + "<!-- Create Ledger named ""VAT Output @4%"" -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(TaxNameArray(m).ToUpper()) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>" + Major_Parent + "</PARENT>" + NewLine
+                    If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                        SemuDownCreationXML = SemuDownCreationXML + "<!-- Create Ledger named ""VAT Output @4%"" -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>" + Major_Parent + "</PARENT>" + NewLine
                         ' The comparison is with the entity form, so the caller must pass the
                         ' parent as "Duties &amp; Taxes", and only the first parent is checked.
                         ' Names containing IGST get their own rate. All other names get half of
                         ' the first rate in TaxRate, so 18 gives 9.
                         If TaxParentArray(0) = "Duties &amp; Taxes" Then
-                            SemuDownCreationXML = SemuDownCreationXML & "<RATEOFTAXCALCULATION>" & IIf(TaxNameArray(m).ToUpper().Contains("IGST"), EscapeTallyText(TaxRateArray(m)), Val(TaxRateArray(0)) / 2) & "</RATEOFTAXCALCULATION>" & NewLine
+                            SemuDownCreationXML = SemuDownCreationXML & "<RATEOFTAXCALCULATION>" & If(TaxNameArray(m).ToUpper().Contains("IGST"), EscapeTallyText(TaxRateArray(m)), CStr(Val(TaxRateArray(0)) / 2)) & "</RATEOFTAXCALCULATION>" & NewLine
                         End If
                         SemuDownCreationXML = SemuDownCreationXML + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                     End If
@@ -354,7 +354,7 @@ Partial Module ObjConMod
                     ' The voucher posts tax to the upper-cased OUTPUT spelling of the name,
                     ' whichever spelling the caller passed.
                     SemuDownCreationXML = SemuDownCreationXML & "<LEDGERENTRIES.LIST>" & NewLine & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine & "<LEDGERNAME>" & Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT") & "</LEDGERNAME>" & NewLine &
-                    "<AMOUNT>" & IIf(Val(TaxAmountArray(m)) > 0, Math.Abs(Val(TaxAmountArray(m))), "-" & EscapeTallyText(TaxAmountArray(m))) & "</AMOUNT>" & NewLine &
+                    "<AMOUNT>" & IIf(Val(TaxAmountArray(m)) > 0, Math.Abs(Val(TaxAmountArray(m))), "-" & Math.Abs(Val(TaxAmountArray(m)))) & "</AMOUNT>" & NewLine &
                     "</LEDGERENTRIES.LIST>" & NewLine
                 Else
                     Exit For
@@ -406,7 +406,7 @@ Partial Module ObjConMod
                                 "<AMOUNT>" & Math.Abs(Val(ItemAmountArray(m))) & "</AMOUNT>" & NewLine &
                                 "<ACTUALQTY>" & EscapeTallyText(QtyArray(m)) & " " & EscapeTallyText(StockItemUnit) & "</ACTUALQTY>" & NewLine &
                                 "<BILLEDQTY>" & EscapeTallyText(QtyArray(m)) & " " & EscapeTallyText(StockItemUnit) & "</BILLEDQTY>" & NewLine &
-                                 IIf(Item_DiscountSlab = "", "", "<DISCOUNT>" & EscapeTallyText(Item_DiscountSlab_Array(m)) & "</DISCOUNT>") & NewLine &
+                                 If(Item_DiscountSlab = "", "", "<DISCOUNT>" & EscapeTallyText(Item_DiscountSlab_Array(m)) & "</DISCOUNT>") & NewLine &
                                 "<RATE>" & EscapeTallyText(RateArray(m)) & "</RATE>" & NewLine
                         ' BatchNameArray(m) is read without a guard, so BatchName needs one
                         ' þ-separated entry for every item, even an empty one. Within an entry,
