@@ -30,8 +30,9 @@ Partial Module ObjConMod
     End Function
     Public Function SendNotification(ByVal OutMessage As String, ByRef SendFrom As String, ByRef Sendto As String, ByVal Pwd As String) As Boolean
         Try
-            Dim Auth As String = " {""reqtype"":""sendnotification"",""userid"":""" & SendFrom & """,""passwd"":""" & Pwd & """,""message"":""" & OutMessage & """,""receiveraccid"":""" & Sendto & """}"
-            WRequestNew(ApiUrl, "POST", EncryptWithKey(Auth, encKey))
+            Dim Auth As String = " {""reqtype"":""sendnotification"",""userid"":""" & SendFrom & """,""passwd"":""" & Pwd & """,""message"":""" & OutMessage.Replace("\", "\\").Replace("""", "\""") & """,""receiveraccid"":""" & Sendto & """}"
+            Dim Reply As String = WRequestNew(ApiUrl, "POST", EncryptWithKey(Auth, encKey))
+            SendNotification = Reply <> "" AndAlso Not Reply.StartsWith("An error occurred: ")
         Catch ex As Exception
         End Try
     End Function
@@ -62,7 +63,7 @@ Partial Module ObjConMod
                         OutStr = OutMessage.Substring(j * 4000, OutMessage.Length - i)
                     End If
 
-                    Dim xml As String = "<message id=""" & iDate & mssg.Id & Convert.ToDouble(j) & """ to=""" & Sendto.Bare & """ from=""" & SendFrom.Bare & """ type=""chat""><body>" & OutStr & "MultipartMsg=" & j + 1 & "/" & Convert.ToInt32(lCount) & "/" & iDate & mssg.Id & """}</body><thread>" & iDate & mssg.Id & Convert.ToDouble(j) & "</thread><request xmlns=""urn:xmpp:receipts""></request></message>"
+                    Dim xml As String = "<message id=""" & iDate & mssg.Id & Convert.ToDouble(j) & """ to=""" & Sendto.Bare & """ from=""" & SendFrom.Bare & """ type=""chat""><body>" & System.Security.SecurityElement.Escape(OutStr) & "MultipartMsg=" & j + 1 & "/" & Convert.ToInt32(lCount) & "/" & iDate & mssg.Id & """}</body><thread>" & iDate & mssg.Id & Convert.ToDouble(j) & "</thread><request xmlns=""urn:xmpp:receipts""></request></message>"
                     If xmppConnection.Authenticated = True Then
                         xmppConnection.Send(xml)
                         SendXmppMessage = True
@@ -72,7 +73,7 @@ Partial Module ObjConMod
                     End If
                 Next
             Else
-                Dim xml As String = "<message id=""" & iDate & mssg.Id & """ to=""" & Sendto.Bare & """ from=""" & SendFrom.Bare & """ type=""chat""><body>" & OutMessage & "</body><thread>" & iDate & mssg.Id & "</thread><request xmlns=""urn:xmpp:receipts""></request></message>"
+                Dim xml As String = "<message id=""" & iDate & mssg.Id & """ to=""" & Sendto.Bare & """ from=""" & SendFrom.Bare & """ type=""chat""><body>" & System.Security.SecurityElement.Escape(OutMessage) & "</body><thread>" & iDate & mssg.Id & "</thread><request xmlns=""urn:xmpp:receipts""></request></message>"
 
                 If xmppConnection.Authenticated = True Then
                     xmppConnection.Send(xml)
@@ -153,6 +154,7 @@ Partial Module ObjConMod
                 .async = False
                 If (Not (.loadXML(xTinyObj.GetResponse()))) Then
                     strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
+                    Exit Function
                 Else
                     Dim masterData As IXMLDOMNode
                     masterData = write.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE")
