@@ -171,11 +171,12 @@ Partial Module ObjConMod
                                                         ElseIf colval1.ToUpper = "NARRATION" Then
                                                             Try
                                                                 ' Narration and reference are joined with "ÿ". If
-                                                                ' REFERENCE is missing, the whole narration cell
-                                                                ' becomes empty.
+                                                                ' REFERENCE is missing, the narration is kept with
+                                                                ' an empty reference.
                                                                 row(j) = olist.item(i).selectNodes(colval1).item(0).text & ("ÿ") & "Reference No:" & olist.item(i).selectNodes("REFERENCE").item(0).text
                                                             Catch ex As Exception
                                                                 row(j) = ""
+                                                                If olist.item(i).selectNodes(colval1).length > 0 Then row(j) = olist.item(i).selectNodes(colval1).item(0).text & ("ÿ") & "Reference No:"
                                                             End Try
                                                         ElseIf colval1.ToUpper = "GUID" Then
                                                             row(j) = olist.item(i).selectNodes(colval1).item(0).text
@@ -286,10 +287,10 @@ Partial Module ObjConMod
                                                         ElseIf colval1.ToUpper = "GODOWNNAME" Then
                                                             Dim gdn As String = ""
                                                             Try
-                                                                olistn1 = .getElementsByTagName("BATCHALLOCATIONS.LIST")
+                                                                olistn1 = olistn.item(m).selectNodes("BATCHALLOCATIONS.LIST")
                                                                 For p = 0 To olistn1.length - 1
 
-                                                                    gdn = gdn & .getElementsByTagName("BATCHALLOCATIONS.LIST").item(p).selectNodes("GODOWNNAME").item(0).text & ","
+                                                                    gdn = gdn & olistn1.item(p).selectNodes("GODOWNNAME").item(0).text & ","
 
 
                                                                 Next
@@ -350,6 +351,7 @@ Partial Module ObjConMod
                     End If
                 Else
                     strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
+                    Exit Function
                 End If
             End With
             lRet = True
