@@ -292,6 +292,7 @@ Partial Module ObjConMod
                     End If
                 Else
                     strout &= "Parse Error: " & .parseError.reason & .parseError.srcText
+                    Return False
                 End If
             End With
             Success = True

@@ -119,6 +119,16 @@ Public Class ComponentTests
     End Sub
 
     <Fact>
+    Public Sub GetSingleSalesVchAllFailsOnAnAnswerCutShort()
+        Dim dt As New DataTable()
+        Dim strout As String = ""
+        Assert.False(ElmeTro.ObjConMod.GetSingleSalesVchAll("Co", Fields, "Sales", "127.0.0.1:9000", "", dt, strout, "g-1", Answer.Substring(0, 200)))
+        Assert.StartsWith("Parse Error", strout)
+        Assert.Equal(0, dt.Rows.Count)
+    End Sub
+
+
+    <Fact>
     Public Sub FillGridShowsHeaderSnoAndCellsAndReplacesEarlierRows()
         Dim dt As New DataTable()
         dt.Columns.Add("Party")
