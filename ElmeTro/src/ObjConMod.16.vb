@@ -22,10 +22,13 @@ Partial Module ObjConMod
                 ' ServerIp must be "host:port". A value without a port throws here, and the catch
                 ' returns False.
                 If PullData(CmpName, "vouchertype", ServerIp.Split(":")(0), "$Name", " $Parent in ('Sales') or $Name like 'Sale%' or $Name Like 'Credit Note%'", dtVchType, strout, "", "", CInt(ServerIp.Split(":")(1)), "") Then
+                    RetResult = dtVchType.Rows.Count > 0
                     For i = 0 To dtVchType.Rows.Count - 1
-                        ' Every call fills the same dt, and RetResult keeps only the last voucher
-                        ' type's result.
-                        RetResult = GetPartySalesVchAll(CmpName, SelectFields, dtVchType.Rows(i).Item(0).ToString(), ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank, lblLoading, IsZedSales, PreLoadXMl)
+                        ' Every call fills the same dt, and RetResult stays True only if every
+                        ' voucher type succeeds. The first failure ends the loop, so strout keeps
+                        ' its message.
+                        RetResult = GetPartySalesVchAll(CmpName, SelectFields, dtVchType.Rows(i).Item(0).ToString(), ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank, lblLoading, IsZedSales, PreLoadXMl) And RetResult
+                        If Not RetResult Then Exit For
                     Next
                 Else
                     Return False
@@ -42,6 +45,7 @@ Partial Module ObjConMod
                 Next
             End If
         Catch ex As Exception
+            strout = ex.Message
             GetPartySalesVch = False
             Exit Function
         End Try
@@ -126,31 +130,42 @@ Partial Module ObjConMod
                                 ' A line's narration is replaced only when both its position
                                 ' equals the index and its encoded name equals the encoded
                                 ' LedgerName. For "ABC$2", only the third ledger entry can change.
-                                If ConverToEncode(xmldom.getElementsByTagName("ALLLEDGERENTRIES.LIST/LEDGERNAME").item(i).text) = ConverToEncode(LedgerName) And iMapIndex = i Then
-                                    xmldom.getElementsByTagName("ALLLEDGERENTRIES.LIST/NARRATION").item(i).text = Status
+                                Dim objEntry As MSXML2.IXMLDOMNode = ledgerlist.item(i)
+                                If ConverToEncode(objEntry.selectSingleNode("LEDGERNAME").text) = ConverToEncode(LedgerName) And iMapIndex = i Then
+                                    Dim objNarr As MSXML2.IXMLDOMNode = objEntry.selectSingleNode("NARRATION")
+                                    If objNarr Is Nothing Then
+                                        objNarr = objEntry.appendChild(xmldom.createElement("NARRATION"))
+                                    End If
+                                    objNarr.text = Status
                                 End If
-                                xmlout = xmlout & xmldom.getElementsByTagName("ALLLEDGERENTRIES.LIST/ISDEEMEDPOSITIVE").item(i).xml
-                                xmlout = xmlout & ConverToEncode(xmldom.getElementsByTagName("ALLLEDGERENTRIES.LIST/LEDGERNAME").item(i).xml)
-                                xmlout = xmlout & xmldom.getElementsByTagName("ALLLEDGERENTRIES.LIST/AMOUNT").item(i).xml
-                                xmlout = xmlout & xmldom.getElementsByTagName("ALLLEDGERENTRIES.LIST/NARRATION").item(i).xml
+                                xmlout = xmlout & ChildXml(objEntry, "ISDEEMEDPOSITIVE")
+                                xmlout = xmlout & ConverToEncode(ChildXml(objEntry, "LEDGERNAME"))
+                                xmlout = xmlout & ChildXml(objEntry, "AMOUNT")
+                                xmlout = xmlout & ChildXml(objEntry, "NARRATION")
                                 xmlout = xmlout & "</ALLLEDGERENTRIES.LIST>"
                             Next
                             ' This wraps the copied fields in an Import request whose Alter action
                             ' targets the voucher named by TagName and MasterID. If no voucher
-                            ' matched the remote id, xmlout is left as it came in, yet the
-                            ' function still returns True.
+                            ' matched the remote id, xmlout is left as it came in and the
+                            ' function returns False.
                             xmlout = "<ENVELOPE><HEADER><TALLYREQUEST>Import Data</TALLYREQUEST></HEADER><BODY><IMPORTDATA><REQUESTDESC><REPORTNAME>All Masters</REPORTNAME><STATICVARIABLES><SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY></STATICVARIABLES></REQUESTDESC><REQUESTDATA><TALLYMESSAGE  xmlns:UDF=""TallyUDF""><VOUCHER DATE=""" & VDate & """ TAGNAME= """ & TagName & """ TAGVALUE=""" & MasterID & """ Action=""Alter"" VCHTYPE= ""Payment"">" & xmlout & "</VOUCHER></TALLYMESSAGE></REQUESTDATA></IMPORTDATA></BODY></ENVELOPE>"
+                            IsError = True
                         End If
                     End If
                 End With
-                IsError = True
             End If
         Catch ex As Exception
             IsError = False
             xmlout = "<ERROR>Tally and Selected Company should be open. Please Check Again.</ERROR>"
         End Try
-        ' True means the request was built. False means an exception or an empty reply.
+        ' True means the request was built. False means an exception, an empty or unparsable
+        ' reply, or no matching voucher.
         Return IsError
+    End Function
+    Private Function ChildXml(ByVal objParent As MSXML2.IXMLDOMNode, ByVal ChildName As String) As String
+        Dim objChild As MSXML2.IXMLDOMNode = objParent.selectSingleNode(ChildName)
+        If objChild Is Nothing Then Return ""
+        Return objChild.xml
     End Function
     Public Function GetSingleSalesVoucherXML(ByVal CmpName As String, ByVal LedgerName As String, ByVal Status As String, ByVal Guid As String, ByVal MasterID As Integer, ByVal VDate As String, ByVal ServerIp As String, ByRef xmlout As String, Optional ByRef FullXML As String = "") As Boolean
         Dim IsError As Boolean = False

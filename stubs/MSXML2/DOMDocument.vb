@@ -132,6 +132,11 @@ Public Class DOMDocument30
 
     Private lastError As New IXMLDOMParseError("", "")
 
+    ''' <summary>A new element named tagName, of this document but not yet placed in it.</summary>
+    Public Function createElement(tagName As String) As IXMLDOMElement
+        Return New IXMLDOMElement(Document.CreateElement(tagName))
+    End Function
+
     ''' <summary>Why the last loadXML failed (empty after a success).</summary>
     Public ReadOnly Property parseError As IXMLDOMParseError
         Get
