@@ -81,13 +81,16 @@ Partial Module ObjConMod
                     NewNarr = "***" & Status
                 End If
             ElseIf Status = "***" Then
-                If Not NewNarr.StartsWith("$$") Then
+                If Not NewNarr.StartsWith("$$") And Not NewNarr.StartsWith("***$$") Then
                     NewNarr = Status
                 Else
                     NewNarr = Status & "$$"
                 End If
             End If
             If (Not NewNarr.Contains("$$") And Not NewNarr.Contains("***")) Then Return bReturn
+            Dim BaseNarr As String = Narration.Split(Chr(255))(0)
+            If BaseNarr.StartsWith("***") Then BaseNarr = BaseNarr.Substring(3)
+            If BaseNarr.StartsWith("$$") Then BaseNarr = BaseNarr.Substring(2)
 
             strXML = "<ENVELOPE>" & _
                 "<HEADER>" & _
@@ -105,7 +108,7 @@ Partial Module ObjConMod
                           "<TALLYMESSAGE  xmlns:UDF=""TallyUDF"">" & _
                             "<VOUCHER DATE=""" & vDate & """ TAGNAME= ""MasterID"" TAGVALUE=""" & strout & """ Action=""Alter"" VCHTYPE= """ & VoucherType & """>" & _
                               "<DATE>" & vDate & "</DATE>" & _
-                                 "<NARRATION>" & NewNarr & Narration.Split(Chr(255))(0) & "</NARRATION>" & _
+                                 "<NARRATION>" & NewNarr & BaseNarr & "</NARRATION>" & _
                             "</VOUCHER>" & _
                         "</TALLYMESSAGE>" & _
                       "</REQUESTDATA>" & _
@@ -333,7 +336,11 @@ Partial Module ObjConMod
                 Exit Function
             End If
 
-            bReturn = True
+            Dim xmlDoc As New DOMDocument30
+            xmlDoc.async = False
+            Dim oNode As MSXML2.IXMLDOMNode = Nothing
+            If xmlDoc.loadXML(objRTS.GetResponse()) Then oNode = xmlDoc.selectSingleNode("/RESPONSE/ALTERED")
+            bReturn = oNode IsNot Nothing AndAlso Val(oNode.text) > 0
             strout = objRTS.GetResponse()
 
         Catch ex As Exception
