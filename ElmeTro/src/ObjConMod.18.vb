@@ -155,7 +155,7 @@ Partial Module ObjConMod
                                                                 "    <NAME>" & TallyXmlText(arr2(j)) & "</NAME>" & _
                                                                 "    <BILLTYPE>" & TallyXmlText(arr1(j)) & "</BILLTYPE>" & _
                                                                 "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & _
-                                                                "    <AMOUNT>" & TallyXmlText(IIf(BillRefAmount = "", Amount, arr3(j))) & "</AMOUNT>" & _
+                                                                "    <AMOUNT>" & TallyXmlText(If(BillRefAmount = "", Amount, arr3(j))) & "</AMOUNT>" & _
                                                                 "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & _
                                                                 "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & _
                                                               "</BILLALLOCATIONS.LIST>"
