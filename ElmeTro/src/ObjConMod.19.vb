@@ -116,7 +116,7 @@ Partial Module ObjConMod
                                             "    <NAME>" & bRefNo(i) & "</NAME>" & _
                                             "    <BILLTYPE>" & bRefType(i) & "</BILLTYPE>" & _
                                             "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & _
-                                            "    <AMOUNT>-" & IIf(BillRefAmount = "", Amount, bRefAmt(i)) & "</AMOUNT>" & _
+                                            "    <AMOUNT>-" & If(BillRefAmount = "", Amount, bRefAmt(i)) & "</AMOUNT>" & _
                                             "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & _
                                             "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & _
                                             "</BILLALLOCATIONS.LIST>"
