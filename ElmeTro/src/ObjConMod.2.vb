@@ -346,7 +346,7 @@ ExitHandler:
     ''' Same request as GetLedgerDetail, but in XML form with bill and voucher-number detail and a
     ''' running balance.
     ''' </summary>
-    Function GetLedgerDetailXML(ByVal CmpName As String, ByVal LedgerName As String, ByVal ServerIp As String, ByVal PortNo As Integer, Optional FrmDate As String = "", Optional ToDate As String = "", Optional strout As String = "") As String
+    Function GetLedgerDetailXML(ByVal CmpName As String, ByVal LedgerName As String, ByVal ServerIp As String, ByVal PortNo As Integer, Optional FrmDate As String = "", Optional ToDate As String = "", Optional ByRef strout As String = "") As String
         Dim ChkResp As String = ""
         Try
             Dim Rs As New RTSlinkDLL.RTSlink
@@ -414,7 +414,7 @@ ExitHandler:
                             Next
                         End If
                     Else
-                        strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
+                        strchk = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
                     End If
                 End With
                 Doc = Nothing
