@@ -87,6 +87,7 @@ Partial Module ObjConMod
                 LedgerName = LedName(strCls).Trim
                 ' The loop stops at the first blank name, so "A,,B" creates only ledger A.
                 If LedgerName.Trim = "" Then Exit For
+                LedgerParent = If(strCls < LedParentStr.Length, LedParentStr(strCls), LedParentStr(0)).Trim
 
                 ' ServerIp must have the form host:port. Without a colon, the index 1 lookup
                 ' throws and the outer Catch returns False.
@@ -98,12 +99,12 @@ Partial Module ObjConMod
                              "<NAME.LIST>" & vbCrLf & _
                              "<NAME>" & TallyXmlValue(LedgerName) & "</NAME>" & vbCrLf & _
                              "</NAME.LIST>" & vbCrLf & _
-                             "<PARENT>" & LedParentStr(strCls) & "</PARENT>" & vbCrLf & _
+                             "<PARENT>" & LedgerParent & "</PARENT>" & vbCrLf & _
                              "<ISBILLWISEON>" & IIf(BillRefNo = "", "NO", "YES") & "</ISBILLWISEON>" & vbCrLf & _
                              "<AFFECTSSTOCK>No</AFFECTSSTOCK>" & vbCrLf & _
                              "<OPENINGBALANCE>0</OPENINGBALANCE>" & vbCrLf
 
-                    If LedParentStr(strCls).ToUpper = "SUNDRY DEBTORS" Or LedParentStr(strCls).ToUpper = "SUNDRY CREDITORS" Then
+                    If LedgerParent.ToUpper = "SUNDRY DEBTORS" Or LedgerParent.ToUpper = "SUNDRY CREDITORS" Then
 
                         REQXML = REQXML & _
                                     "<ADDRESS>" & Address1 & " " & Address2 & "</ADDRESS>" & vbCrLf
@@ -111,7 +112,7 @@ Partial Module ObjConMod
                     ' GST details are written only when a TIN is given and the parent is Sundry
                     ' Debtors or Sundry Creditors. The same address, TIN, state and country go
                     ' onto every ledger created in this call.
-                    If TinNo <> "" And (LedParentStr(strCls).ToUpper = "SUNDRY DEBTORS" Or LedParentStr(strCls).ToUpper = "SUNDRY CREDITORS") Then
+                    If TinNo <> "" And (LedgerParent.ToUpper = "SUNDRY DEBTORS" Or LedgerParent.ToUpper = "SUNDRY CREDITORS") Then
 
                         REQXML = REQXML & _
                                     "<GSTREGISTRATIONTYPE>" & GSTREGISTRATIONTYPE & "</GSTREGISTRATIONTYPE>" & vbCrLf
@@ -160,7 +161,7 @@ Partial Module ObjConMod
                              "<MOBILENO></MOBILENO>" & vbCrLf & _
                              "<ADDRESS>" & Address1 & " " & Address2 & "</ADDRESS>" & vbCrLf
                     Try
-                        If TinNo <> "" And (Parentx(strCls).ToUpper = "SUNDRY DEBTORS" Or Parentx(strCls).ToUpper = "SUNDRY CREDITORS") Then
+                        If TinNo <> "" And (PartyParent.ToUpper = "SUNDRY DEBTORS" Or PartyParent.ToUpper = "SUNDRY CREDITORS") Then
 
                             REQXML = REQXML & _
                                         "<GSTREGISTRATIONTYPE>" & GSTREGISTRATIONTYPE & "</GSTREGISTRATIONTYPE>" & vbCrLf
@@ -247,7 +248,7 @@ Partial Module ObjConMod
                                 "    <NAME>" & BillRefNoArr(i) & "</NAME>" & _
                                 "    <BILLTYPE>" & BillRefTypeArr(i) & "</BILLTYPE>" & _
                                 "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & _
-                                "    <AMOUNT>" & IIf(BillRefAmount = "", PartAmtStr(strPrt), BillRefAmountArr(i)) & "</AMOUNT>" & _
+                                "    <AMOUNT>" & If(BillRefAmount = "", PartAmtStr(strPrt), BillRefAmountArr(i)) & "</AMOUNT>" & _
                                 "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & _
                                 "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & _
                                 "</BILLALLOCATIONS.LIST>"
@@ -320,7 +321,7 @@ Partial Module ObjConMod
                                          "    <NAME>" & BillRefNoArr(j) & "</NAME>" & vbCrLf & _
                                          "    <BILLTYPE>" & BillRefTypeArr(j) & "</BILLTYPE>" & vbCrLf & _
                                          "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & vbCrLf & _
-                                         "    <AMOUNT>-" & IIf(BillRefAmount = "", PartAmtStr(i), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
+                                         "    <AMOUNT>-" & If(BillRefAmount = "", PartAmtStr(i), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
                                          "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & vbCrLf & _
                                          "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & vbCrLf & _
                                          "</BILLALLOCATIONS.LIST>" & vbCrLf
@@ -373,7 +374,7 @@ Partial Module ObjConMod
                                      "    <NAME>" & BillRefNoArr(j) & "</NAME>" & vbCrLf & _
                                      "    <BILLTYPE>" & BillRefTypeArr(j) & "</BILLTYPE>" & vbCrLf & _
                                      "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & vbCrLf & _
-                                     "    <AMOUNT>" & IIf(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
+                                     "    <AMOUNT>" & If(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
                                        "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" &
                                    "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & vbCrLf & _
                                      "</BILLALLOCATIONS.LIST>" & vbCrLf
@@ -438,7 +439,7 @@ Partial Module ObjConMod
                                      "    <NAME>" & BillRefNoArr(j) & "</NAME>" & vbCrLf & _
                                      "    <BILLTYPE>" & BillRefTypeArr(j) & "</BILLTYPE>" & vbCrLf & _
                                      "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & vbCrLf & _
-                                     "    <AMOUNT>" & IIf(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
+                                     "    <AMOUNT>" & If(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
                                     "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & _
                                   "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & vbCrLf & _
                                      "</BILLALLOCATIONS.LIST>" & vbCrLf
