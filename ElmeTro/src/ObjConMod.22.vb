@@ -22,7 +22,7 @@ Partial Module ObjConMod
             request = WebRequest.Create(Url)
             'Set the method to POST
             proxyObject.BypassProxyOnLocal = True
-            request.Proxy = proxyObject
+            request.Proxy = WebRequest.DefaultWebProxy
             request.Method = "POST"
             Dim MyRec As String = postdata
             'Obtain the bytes from the message content
@@ -140,7 +140,7 @@ Partial Module ObjConMod
                 SaleItemList = String.Concat(SaleItemList, """", Replace(TempImeiArray(j), ",", "", , , CompareMethod.Binary), """,")
             Next j
             ' Removes the trailing comma left after the last IMEI.
-            SaleItemList = SaleItemList.Remove(SaleItemList.Length - 1, 1)
+            If SaleItemList.EndsWith(",") Then SaleItemList = SaleItemList.Remove(SaleItemList.Length - 1, 1)
             SaleItemList = String.Concat(SaleItemList, "]", "}")
             If i < SkuCodeArray.Length - 1 Then
                 SaleItemList = String.Concat(SaleItemList, ",")
@@ -514,10 +514,14 @@ Partial Module ObjConMod
             SqlCmd.Parameters.AddWithValue("@ElmeTroID", ElmeTroID)
             SqlCmd.Parameters.AddWithValue("@MapType", MapType)
             sqlRdr = SqlCmd.ExecuteReader()
-            If sqlRdr.Read() = True Then
-                Stitle = sqlRdr("MapFinalName")
-            End If
-            sqlRdr.Close()
+            Try
+                If sqlRdr.Read() = True Then
+                    Stitle = sqlRdr("MapFinalName")
+                End If
+            Finally
+                sqlRdr.Close()
+                SqlCmd.Dispose()
+            End Try
         Catch ex As Exception
             Stitle = ""
         End Try
