@@ -38,22 +38,29 @@ Partial Module ObjConMod
                     Next
                 Next
             Catch ex As Exception
-
+                Throw
             End Try
             oBook.SaveAs(oDlg.FileName)
-            oExcel.Workbooks.Close()
-            oExcel.Quit()
             GridExportToExcel = True
             lblStatus.Text = "Exported to " & oDlg.FileName
-            ObjConMod.ReleaseObject(oSheet)
-            ObjConMod.ReleaseObject(oBook)
-            ObjConMod.ReleaseObject(oExcel)
 
 
         Catch ex As Exception
             lblStatus.Text = "Export Failed."
             GridExportToExcel = False
             MsgBox(ex.Message)
+        Finally
+            If oExcel IsNot Nothing Then
+                Try
+                    oExcel.DisplayAlerts = False
+                    oExcel.Workbooks.Close()
+                    oExcel.Quit()
+                Catch
+                End Try
+            End If
+            ObjConMod.ReleaseObject(oSheet)
+            ObjConMod.ReleaseObject(oBook)
+            ObjConMod.ReleaseObject(oExcel)
         End Try
         Return GridExportToExcel
     End Function
@@ -66,10 +73,10 @@ Partial Module ObjConMod
 
         Try
             oDlg.Title = "Save Picture File"
-            oDlg.Filter = "Picture files (*.png)|*.jpg|Picture Files (*.png)|*.jpg"
+            oDlg.Filter = "Picture files (*.png)|*.png"
             oDlg.ShowDialog()
             If oDlg.FileName = "" Then Return False
-            PicBox.Image.Save(oDlg.FileName)
+            PicBox.Image.Save(oDlg.FileName, System.Drawing.Imaging.ImageFormat.Png)
             Return True
 
         Catch ex As Exception
@@ -229,13 +236,14 @@ Partial Module ObjConMod
         Return ItemName
     End Function
     Public Function ExecuteScalar(ByVal sql As String) As Boolean
-        Dim command As New SQLiteCommand(SqlConn)
+        Using command As New SQLiteCommand(SqlConn)
 
-        command.CommandText = sql
-        Dim res As Object = command.ExecuteScalar()
-        If res IsNot Nothing Then
-            Return True
-        End If
+            command.CommandText = sql
+            Dim res As Object = command.ExecuteScalar()
+            If res IsNot Nothing Then
+                Return True
+            End If
+        End Using
 
         Return False
     End Function

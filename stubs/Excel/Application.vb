@@ -21,6 +21,9 @@ Public Class Application
     ''' <summary>The workbook added last (Nothing when none is open).</summary>
     Public Property ActiveWorkbook As Workbook
 
+    ''' <summary>Whether Excel asks before it drops unsaved work; nothing here asks, so it is only kept.</summary>
+    Public Property DisplayAlerts As Boolean = True
+
     ''' <summary>Ends the program; open workbooks are dropped unsaved.</summary>
     Public Sub Quit()
         Workbooks.Close()
