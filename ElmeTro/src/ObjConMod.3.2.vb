@@ -92,6 +92,7 @@ Partial Module ObjConMod
 
                 Else
                     strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
+                    Return False
                 End If
 
             End With
@@ -114,7 +115,7 @@ Partial Module ObjConMod
             Dim SN As String
             Dim MS As String = ""
             Dim dt As New DataTable
-            If PullData(CmpName, "Ledger", ServerIp, "$Name,$Narration", "$Name=""" & ConverToEncode(PartyName) & """ or $Parent=""Sundry Debtors""", dt, MS, "", "", TallyPort) = False Then
+            If PullData(CmpName, "Ledger", ServerIp, "$Name,$Narration", "$Name=""" & ConverToEncode(PartyName) & """", dt, MS, "", "", TallyPort) = False Then
                 Exit Function
             Else
                 Dim Vch() As String
