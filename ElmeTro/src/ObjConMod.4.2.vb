@@ -39,6 +39,8 @@ Partial Module ObjConMod
             For jCtr = 0 To SubArr.Length - 1
                 If SubArr(jCtr) = "" Then
 
+                ElseIf Array.IndexOf(SubArr, SubArr(jCtr)) < jCtr Then
+
                 ElseIf IsExist(CmpName, "Unit", "$Name", SubArr(jCtr), ServerIp.Split(CChar(":"))(0).ToString, TallyPort) = False Then
                     ' A unit is created only if neither its $Name nor its OriginalName matches, so
                     ' an existing unit is not created twice.
@@ -72,7 +74,7 @@ Partial Module ObjConMod
                     End Try
                     ' This reads SubArr and ResArr directly, so a new item with no matching unit
                     ' or rate throws and the whole post fails.
-                    If IsExist(CmpName, "StockItem", "$Name", NodeArr(jCtr), ServerIp.Split(CChar(":"))(0).ToString, TallyPort) = False Then
+                    If Array.IndexOf(NodeArr, NodeArr(jCtr)) = jCtr AndAlso IsExist(CmpName, "StockItem", "$Name", NodeArr(jCtr), ServerIp.Split(CChar(":"))(0).ToString, TallyPort) = False Then
                         Result = Result + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & "<STOCKITEM NAME=""" & ConverToEncode(NodeArr(jCtr)) & """ ACTION=""Create"">" & vbCrLf
                         Result = Result + "<NAME.LIST>" + vbCrLf + "<NAME>" & ConverToEncode(NodeArr(jCtr)) & "</NAME>" + vbCrLf + "</NAME.LIST>" + vbCrLf
                         Result = Result + "<BASEUNITS>" & ConverToEncode(SubArr(jCtr)) & "</BASEUNITS>" & vbCrLf
