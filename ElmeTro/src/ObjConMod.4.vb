@@ -17,7 +17,6 @@ Partial Module ObjConMod
             Str = Replace(Str, "&amp;", "&")
             Str = Replace(Str, "&amp;", "&")
             Str = Replace(Str, "&", "&amp;")
-            Str = Replace(Str, ".", "")
             ' Apostrophes get the same decode-then-encode step, so "&apos;" stays a single
             ' "&apos;".
             Str = Replace(Str, "&apos;", "'")
@@ -105,7 +104,7 @@ Partial Module ObjConMod
                     .async = False
                     ' A character reference such as "&#4;" names a control character that XML 1.0
                     ' does not allow, so these references are removed before parsing.
-                    If .loadXML(Rts.GetResponse.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "").Replace("&#", "")) = True Then
+                    If .loadXML(Rts.GetResponse.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "")) = True Then
 
                         Dim RowDescree As MSXML2.IXMLDOMNode
                         Dim SingleColumn As MSXML2.IXMLDOMNode
@@ -153,6 +152,7 @@ Partial Module ObjConMod
                         End If
                     Else
                         strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
+                        Return False
                     End If
                 End With
                 xmlDoc = Nothing

@@ -127,6 +127,11 @@ Public Class ComponentTests
         Assert.Equal(0, dt.Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub ConverToEncodeEscapesTheAmpersandAndKeepsDots()
+        Assert.Equal("Sharma &amp; Sons Pvt. Ltd. 2.5mm", ElmeTro.ObjConMod.ConverToEncode("Sharma & Sons Pvt. Ltd. 2.5mm"))
+    End Sub
+
 
     <Fact>
     Public Sub FillGridShowsHeaderSnoAndCellsAndReplacesEarlierRows()
