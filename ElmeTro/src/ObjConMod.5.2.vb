@@ -66,7 +66,7 @@ Partial Module ObjConMod
             ' entry.
             For Ind = 0 To MulUnit.Length - 1
 
-                If MulUnit(Ind) = "" Then
+                If MulUnit(Ind) = "" Or Array.IndexOf(MulUnit, MulUnit(Ind)) < Ind Then
                     Continue For
                 End If
 
@@ -136,7 +136,7 @@ Partial Module ObjConMod
                 End If
             Next
 
-            ' A missing party ledger is created under Sundry Creditors.
+            ' A missing party ledger is created under Sundry Debtors.
             If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                 xData = xData _
                         & "<!-- Create Ledger named ""Sample Party"" if it does not exist -->" & vbCrLf _
@@ -145,7 +145,7 @@ Partial Module ObjConMod
                         & "<NAME.LIST>" & vbCrLf _
                         & "<NAME>" & ConverToEncode(PartyName) & "</NAME>" & vbCrLf _
                         & "</NAME.LIST>" & vbCrLf _
-                        & "<PARENT>Sundry Creditors</PARENT>" & vbCrLf _
+                        & "<PARENT>Sundry Debtors</PARENT>" & vbCrLf _
                         & "</LEDGER>" & vbCrLf _
                         & "</TALLYMESSAGE>" & vbCrLf & vbCrLf
             End If
@@ -189,7 +189,7 @@ Partial Module ObjConMod
                 TaxParents(x) = ConverToEncode(TaxParents(x))
 
                 ' Tax ledger names are upper-cased before lookup and creation.
-                If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNames(x).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNames(x).ToUpper, "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                     xData = xData _
                             & "<!-- Create Ledger named ""VAT Output @4%"" -->" & vbCrLf _
                             & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf _
@@ -241,12 +241,12 @@ Partial Module ObjConMod
                 If TaxNames(x) = "" Then
                     Exit For
                 End If
-                TaxNames(x) = ConverToEncode(TaxNames(x))
+                TaxNames(x) = ConverToEncode(Replace(Replace(TaxNames(x).ToUpper, "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"))
                 sendData = sendData & "<LEDGERENTRIES.LIST>" & vbCrLf _
                            & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & vbCrLf _
                            & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & vbCrLf _
                            & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & vbCrLf _
-                           & "<LEDGERNAME>" & Replace(Replace(TaxNames(x).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT") & "</LEDGERNAME>" & vbCrLf _
+                           & "<LEDGERNAME>" & TaxNames(x) & "</LEDGERNAME>" & vbCrLf _
                            & "<AMOUNT>" & IIf((Val(TaxAmounts(x)) > 0), Math.Abs(Val(TaxAmounts(x))), "-" & ConverToEncode(TaxAmounts(x))) & "</AMOUNT>" & vbCrLf _
                            & "</LEDGERENTRIES.LIST>" & vbCrLf
             Next
@@ -283,7 +283,7 @@ Partial Module ObjConMod
                 sendData = sendData & "<ALLINVENTORYENTRIES.LIST>" & vbCrLf _
                            & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & vbCrLf _
                            & "<STOCKITEMNAME>" & MulItem(Ind) & "</STOCKITEMNAME>" & vbCrLf _
-                           & "<AMOUNT>" & Math.Abs(Val(Itemamount)) & "</AMOUNT>" & vbCrLf _
+                           & "<AMOUNT>" & Math.Abs(Val(ItemAmountss(Ind))) & "</AMOUNT>" & vbCrLf _
                            & "<ACTUALQTY>" & ConverToEncode(MulQty(Ind)) & "</ACTUALQTY>" & vbCrLf _
                            & "<BILLEDQTY>" & ConverToEncode(MulQty(Ind)) & "</BILLEDQTY>" & vbCrLf _
                            & "<RATE>" & ConverToEncode(mulRat(Ind)) & "</RATE>" & vbCrLf
@@ -320,7 +320,7 @@ Partial Module ObjConMod
                            & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & vbCrLf _
                            & "<TAXCLASSIFICATIONNAME/>" & vbCrLf _
                            & "<LEDGERNAME>Sales</LEDGERNAME>" & vbCrLf _
-                           & "<AMOUNT>" & Math.Abs(Val(Itemamount)) & "</AMOUNT>" & vbCrLf _
+                           & "<AMOUNT>" & Math.Abs(Val(ItemAmountss(Ind))) & "</AMOUNT>" & vbCrLf _
                            & "</ACCOUNTINGALLOCATIONS.LIST>" & vbCrLf _
                            & "</ALLINVENTORYENTRIES.LIST>"
 
