@@ -47,13 +47,17 @@ Partial Module ObjConMod
 
 
             Dim ConXML As String = ""
-            If rs.RecordCount > 0 Then
-                rs.MoveFirst()
-                While Not rs.EOF
-                    ConXML = ConXML & FI.GetVchXML(Trim(rs.Fields("Vchcode").Value))
-                    rs.MoveNext()
-                End While
-            End If
+            Try
+                If rs.RecordCount > 0 Then
+                    rs.MoveFirst()
+                    While Not rs.EOF
+                        ConXML = ConXML & FI.GetVchXML(Trim(rs.Fields("Vchcode").Value))
+                        rs.MoveNext()
+                    End While
+                End If
+            Finally
+                rs.Close()
+            End Try
             Dim XML As String = ""
             ' Voucher XML fragments are concatenated, so a single root element is needed for them
             ' to parse as one document. With no vouchers this is an empty ENVELOP, which loads,
@@ -342,10 +346,13 @@ Partial Module ObjConMod
                                                     ElseIf ColName.ToUpper = "GODOWNNAME" Then
                                                         Dim GodownStr1 As String = ""
                                                         Try
+                                                            Dim godownDoc1 As MSXML2.DOMDocument30 = New MSXML2.DOMDocument30Class()
+                                                            godownDoc1.async = False
+                                                            godownDoc1.loadXML(ItemNode.item(h).xml)
                                                             Dim batchnodelist1 As MSXML2.IXMLDOMNodeList
-                                                            batchnodelist1 = docN.getElementsByTagName("BatchEntries/BatchDetails")
+                                                            batchnodelist1 = godownDoc1.getElementsByTagName("BatchEntries/BatchDetails")
                                                             For b = 0 To batchnodelist1.length - 1
-                                                                GodownStr1 = GodownStr1 & docN.getElementsByTagName("MC").item(0).text & ","
+                                                                GodownStr1 = GodownStr1 & godownDoc1.getElementsByTagName("MC").item(0).text & ","
                                                             Next
                                                             GodownStr1 = GodownStr1 & "þ"
                                                         Catch ex As Exception
@@ -399,6 +406,7 @@ Partial Module ObjConMod
                     End If
                 Else
                     strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
+                    Return False
                 End If
             End With
             GetPartySalesVchBusyAll = True

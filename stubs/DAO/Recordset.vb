@@ -1,11 +1,12 @@
 ' Stand-in for DAO.Recordset, DAO.Fields and DAO.Field (the Access data-access COM library).
 ' Replaces the recordsets the Busy host program hands back from GetRecordset: a forward list of
 ' rows taken from a DataTable, with the members ElmeTro calls (RecordCount, MoveFirst, MoveNext,
-' EOF, Fields by number or name, Field.Name, Field.Value).
+' EOF, Close, Fields by number or name, Field.Name, Field.Value).
 
 Public Class Recordset
     Private ReadOnly Table As DataTable
     Private Position As Integer
+    Private Closed As Boolean
     Private ReadOnly FieldList As Fields
 
     ''' <summary>A recordset over the rows of table, standing on the first row.</summary>
@@ -44,13 +45,20 @@ Public Class Recordset
         Position += 1
     End Sub
 
+    ''' <summary>Closes the recordset; like DAO, reading it afterwards fails.</summary>
+    Public Sub Close()
+        Closed = True
+    End Sub
+
     Friend ReadOnly Property Columns As DataColumnCollection
         Get
+            If Closed Then Throw New InvalidOperationException("Object invalid or no longer set.")
             Return Table.Columns
         End Get
     End Property
 
     Friend Function CurrentValue(column As Integer) As Object
+        If Closed Then Throw New InvalidOperationException("Object invalid or no longer set.")
         If EOF Then Throw New InvalidOperationException("No current record.")
         Return Table.Rows(Position)(column)
     End Function
