@@ -200,6 +200,7 @@ Partial Module ObjConMod
 
                 Else
                     strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
+                    Exit Function
                 End If
             End With
 
