@@ -63,7 +63,7 @@ Partial Module ObjConMod
                 While rs.EOF = False
                     dr = dt.NewRow
                     For i = 0 To rs.Fields.Count - 1
-                        dr(i) = Trim(rs.Fields(rs.Fields.Item(i).Name).Value)
+                        dr(i) = If(IsDBNull(rs.Fields(rs.Fields.Item(i).Name).Value), "", Trim(rs.Fields(rs.Fields.Item(i).Name).Value))
                     Next i
                     dt.Rows.Add(dr)
                     rs.MoveNext()
@@ -83,6 +83,7 @@ Partial Module ObjConMod
             strout = "Please check Busy."
         End Try
 Nextline:
+        If rs IsNot Nothing Then rs.Close()
         Return returnrecord
 
     End Function
@@ -114,6 +115,7 @@ Nextline:
             Try
                 FI.ExecuteQuery(qry)
             Catch ex As Exception
+                Throw
             End Try
 
             returnrecord = True

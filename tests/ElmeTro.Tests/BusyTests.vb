@@ -136,7 +136,16 @@ Public Class BusyTests
     End Sub
 
     <Fact>
+    Public Sub MarkThatTheBooksRefuseIsReportedAsNotWritten()
+        Dim msg As String = ""
+        Assert.True(ElmeTro.ObjConMod.ExecuteQueryInBusy(Conn, "VchOtherInfo", Conn, "", " Set Narration1='***' where VchCode=1", msg, "", "", 17, "msaccess"), msg)
+        Assert.False(ElmeTro.ObjConMod.ExecuteQueryInBusy(Conn, "VchOtherInfo", Conn, "", " Set Remark='***' where VchCode=1", msg, "", "", 17, "msaccess"))
+        Assert.Equal("Please Check Busy.", msg)
+    End Sub
+
+    <Fact>
     Public Sub LedgerStatementListsTheLedgersVouchers()
+
         Dim fi As Object = Nothing
         Dim code As String = Pull("Master1", "Code", " where Name='Gupta Stores' and MasterType=2").Rows(0)(0)
         Dim from As String = Date.Today.AddDays(-5).ToString("yyyyMMdd"), upto As String = Date.Today.ToString("yyyyMMdd")
