@@ -73,9 +73,8 @@ Partial Module ObjConMod
                             InnerVoucherList = InnVch.getElementsByTagName("LEDGERENTRIES.LIST")
 
                             ' Vouchers whose narration begins with "***" are left out. A voucher
-                            ' without a NARRATION node throws here and ends the whole call with
-                            ' False.
-                            If Left(VoucherList.Item(i).selectNodes("NARRATION").Item(0).text, 3) <> "***" Then
+                            ' without a NARRATION node is kept.
+                            If VoucherList.Item(i).selectNodes("NARRATION").length = 0 OrElse Left(VoucherList.Item(i).selectNodes("NARRATION").Item(0).text, 3) <> "***" Then
 
                                 ' A voucher becomes a row only when the whole tree holds a node
                                 ' keyed UserID & "#" & the GetUserID result for its party ledger.
@@ -204,12 +203,15 @@ Partial Module ObjConMod
                                                 ElseIf NodeVal.ToUpper = "GODOWNNAME" Then
                                                     Dim val As String = ""
                                                     Try
-                                                        ' Batch allocations are read from the whole voucher,
-                                                        ' not from the current inventory entry, so every
-                                                        ' inventory entry appends the same godown list.
-                                                        Dim BatchList As MSXML2.IXMLDOMNodeList = InnVch.getElementsByTagName("BATCHALLOCATIONS.LIST")
+                                                        ' Batch allocations are read from the current
+                                                        ' inventory entry, so each entry appends its own
+                                                        ' godown list.
+                                                        Dim gdn As New MSXML2.DOMDocument30
+                                                        gdn.async = False
+                                                        gdn.loadXML(InvVoucherList.Item(k).xml)
+                                                        Dim BatchList As MSXML2.IXMLDOMNodeList = gdn.getElementsByTagName("BATCHALLOCATIONS.LIST")
                                                         For a As Integer = 0 To BatchList.length - 1
-                                                            val = val & InnVch.getElementsByTagName("BATCHALLOCATIONS.LIST").Item(a).selectNodes("GODOWNNAME").Item(0).text & ","
+                                                            val = val & BatchList.Item(a).selectNodes("GODOWNNAME").Item(0).text & ","
                                                         Next
                                                         val = val & "þ"
                                                     Catch ex As Exception
@@ -235,6 +237,7 @@ Partial Module ObjConMod
                     End If
                 Else
                     strout &= "Parse Error: " & .parseError.reason & .parseError.srcText
+                    Return retval
                 End If
             End With
 
@@ -262,9 +265,14 @@ Partial Module ObjConMod
             ' accumulate in dt.
             If PullData(CmpName, "vouchertype", ServerIp.Split(":")(0), "$Name", " $Parent in ('Sales')", dtVchType, strout, "", "", ServerIp.Split(":")(1)) Then
                 For i = 0 To dtVchType.Rows.Count - 1
-                    ' retval holds the result of the last voucher type alone. With no types it
-                    ' stays False.
-                    retval = GetPartySalesVchAll(CmpName, SelectFields, dtVchType.Rows(i)(0).ToString, ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank)
+                    ' retval is True only when every voucher type succeeds, and strout keeps the
+                    ' first failure's message. With no types it stays False.
+                    If i = 0 Then retval = True : strout = ""
+                    Dim vchOut As String = ""
+                    If Not GetPartySalesVchAll(CmpName, SelectFields, dtVchType.Rows(i)(0).ToString, ServerIp, LedgerName, dt, vchOut, FrmDate, ToDate, UserID, dtBank) Then
+                        If retval Then strout = vchOut
+                        retval = False
+                    End If
                 Next
             Else
                 retval = False
