@@ -43,6 +43,7 @@ Partial Module ObjConMod
             Try
             Catch ex1 As Exception
             End Try
+            FI = Nothing
             ExecuteMasterXMLInBusy = False
             StrOut = "Please check Busy."
             Exit Function
@@ -101,7 +102,7 @@ Partial Module ObjConMod
         Dim strStatus As String
         Dim myTable As DataTable
         Try
-            UpdatePartyStatusBusy = True
+            UpdatePartyStatusBusy = False
             intCount = 0
             strErr = ""
             strStatus = ""
@@ -143,6 +144,7 @@ Partial Module ObjConMod
 
 
         Catch ex As Exception
+            UpdatePartyStatusBusy = False
         End Try
     End Function
 
@@ -170,7 +172,7 @@ Partial Module ObjConMod
             strStatus = ""
             strErr = ""
             myTable = New DataTable
-            If PullData(CmpName, "Ledger", ServerIp, "$Name,$Narration", "$Name=""" & ConverToEncode(PartyName) & """ or $Parent=""Sundry Debtors""", myTable, strErr, "", "", TallyPort, "") = False Then
+            If PullData(CmpName, "Ledger", ServerIp, "$Name,$Narration", "$Name=""" & ConverToEncode(PartyName) & """", myTable, strErr, "", "", TallyPort, "") = False Then
                 Exit Function
             End If
             Dim str As String()
