@@ -62,7 +62,7 @@ Partial Module ObjConMod
                 With xmlDomcheck
                     .async = False
                     ' If the reply does not parse or no voucher matches, xmlout keeps its incoming
-                    ' value and the function still returns True.
+                    ' value and the function returns False.
                     If .loadXML(RTSlinkObj.GetResponse()) = True Then
                         xmlNodecheck = xmlDomcheck.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE")
                         element = xmlNodecheck
@@ -128,7 +128,7 @@ Partial Module ObjConMod
                 xmlDomcheck = Nothing
             End If
 
-            bRet = True
+            bRet = (nodecheck IsNot Nothing AndAlso nodecheck.length > 0)
         Catch ex As Exception
             bRet = False
             xmlout = "<ERROR>Tally and Selected Company should be open. Please Check Again.</ERROR>"
