@@ -105,8 +105,8 @@ Partial Module ObjConMod
                         vImportVch = vImportVch & "<NAME.LIST>" & vbNewLine
                         vImportVch = vImportVch & "<NAME>" & arrItem(i) & "</NAME>" & vbNewLine
                         vImportVch = vImportVch & "</NAME.LIST>" & vbNewLine
-                        vImportVch = vImportVch & "<BASEUNITS>" & arrUnit(i) & "</BASEUNITS>" & vbNewLine
-                        vImportVch = vImportVch & "<ISBATCHWISEON>" & IIf(arrBatchName.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & arrRate(i) & "</RATE>" & " </STOCKITEM>" + vbNewLine & "</TALLYMESSAGE>" + vbNewLine & "" & vbNewLine
+                        vImportVch = vImportVch & "<BASEUNITS>" & vUnit & "</BASEUNITS>" & vbNewLine
+                        vImportVch = vImportVch & "<ISBATCHWISEON>" & IIf(arrBatchName.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & vRate & "</RATE>" & " </STOCKITEM>" + vbNewLine & "</TALLYMESSAGE>" + vbNewLine & "" & vbNewLine
                     End If
                 End If
 
@@ -269,8 +269,10 @@ Partial Module ObjConMod
                         Dim arrBatch() As String
                         Dim strBatchNumberProduct As String
 
-                        arrBatch = arrBatchName(i).Split(",")
-                        strBatchNumberProduct = arrBatchName(i)
+                        Dim vBatchName As String = ""
+                        If i < arrBatchName.Length Then vBatchName = arrBatchName(i)
+                        arrBatch = vBatchName.Split(",")
+                        strBatchNumberProduct = vBatchName
 
                         For j = 0 To arrBatch.Length - 1
                             Dim arrBatchInner() As String
