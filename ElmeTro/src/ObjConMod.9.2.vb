@@ -133,7 +133,7 @@ Partial Module ObjConMod
             objRTS.Init("YOUR_RTSLINK_LICENSE_KEY")
             ' Each value is escaped for XML before it is concatenated into the request, and
             ' Nothing becomes an empty string.
-            VoucherType = "Receipt"
+            VoucherType = "Payment"
             CmpName = EscapeTallyXml(CmpName)
             PartyName = EscapeTallyXml(PartyName)
             PartyParent = EscapeTallyXml(PartyParent)
@@ -200,7 +200,7 @@ Partial Module ObjConMod
  "<!-- Credit Ledger (Party or Expenses Ledger)-->" &
  "<ALLLEDGERENTRIES.LIST> " &
   "<LEDGERNAME>" & PartyName & "</LEDGERNAME>" &
-  "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" &
+  "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" &
   "<!-- Postive amount means CREDIT amount -->" &
   "<AMOUNT>-" & Amount & "</AMOUNT>" &
   "<!-- Specify the Bill against which the cash/cheque is Received -->" &
@@ -208,7 +208,7 @@ Partial Module ObjConMod
  "<!-- Cash or Bank A/c Debit -->" &
  "<ALLLEDGERENTRIES.LIST>" &
   "<LEDGERNAME>" & LedgerName & "</LEDGERNAME>" &
-  "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" &
+  "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" &
   "<!-- Negative amount means DEBIT amount -->" &
  "<AMOUNT>" & Amount & "</AMOUNT>" & IIf(LedgerParent = "Bank Accounts", "<BANKALLOCATIONS.LIST><DATE>" & chdate & "</DATE><INSTRUMENTDATE>" & chdate & "</INSTRUMENTDATE><INSTRUMENTNUMBER>" & Chno &
                                         "</INSTRUMENTNUMBER><TRANSACTIONTYPE>" & Transby & "</TRANSACTIONTYPE><PAYMENTFAVOURING>" & CmpName & "</PAYMENTFAVOURING><AMOUNT>" & Amount &
