@@ -64,7 +64,7 @@ Partial Module ObjConMod
             ItemDesc_Array = ItemDesc.Split("þ")
             Batch_Array = BatchName.Split("þ")
             For nI = 0 To unitname.Length - 1
-                If unitname(nI) <> "" Then
+                If unitname(nI) <> "" AndAlso Not mRes.Contains("<UNIT NAME=""" & EscapeXmlValue(unitname(nI)) & """ ACTION=""CREATE"">") Then
                     ' The lookup gets the host without the port, while Send below receives the
                     ' full ServerIp.
                     If Not IsExist(CmpName, "Unit", "$Name", unitname(nI), ServerIp.Split(":")(0).ToString(), TallyPort) Then
@@ -108,7 +108,7 @@ Partial Module ObjConMod
                 Catch ex As System.Exception
                     ItmQty = ""
                 End Try
-                If Not IsExist(CmpName, "StockItem", "$Name", itemname(nI), ServerIp.Split(":")(0).ToString(), TallyPort) Then
+                If Not mRes.Contains("<STOCKITEM NAME=""" & EscapeXmlValue(itemname(nI)) & """ ACTION=""Create"">") AndAlso Not IsExist(CmpName, "StockItem", "$Name", itemname(nI), ServerIp.Split(":")(0).ToString(), TallyPort) Then
                     ' Batch tracking is switched on for every new item whenever BatchName contains
                     ' a "þ", that is, holds more than one group. It is not decided per item.
                     mRes &= "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & "<STOCKITEM NAME=""" & EscapeXmlValue(itemname(nI)) & """ ACTION=""Create"">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & EscapeXmlValue(itemname(nI)) & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<BASEUNITS>" & EscapeXmlValue(ItmUnit) & "</BASEUNITS>" & vbCrLf & "<ISBATCHWISEON>" & IIf(Batch_Array.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & EscapeXmlValue(ItmRate) & "</RATE>"
@@ -175,7 +175,7 @@ Partial Module ObjConMod
                         "<NAME.LIST>" & vbNewLine & _
                         "<NAME>" & EscapeXmlValue(PartyName) & "</NAME>" & vbNewLine & _
                         "</NAME.LIST>" & vbNewLine & _
-                        "<PARENT>Sundry Creditors</PARENT>" & vbNewLine & _
+                        "<PARENT>Sundry Debtors</PARENT>" & vbNewLine & _
                         "<Address>" & EscapeXmlValue(Address1) & ", " & EscapeXmlValue(Address2) & "</Address>" & vbNewLine & _
                         "<StateName>" & EscapeXmlValue(StateName) & "</StateName>" & vbNewLine & _
                         "<VATTINNumber>" & EscapeXmlValue(TinNo) & "</VATTINNumber>" & vbNewLine & _
@@ -232,10 +232,10 @@ Partial Module ObjConMod
                 ' The parent is inserted as returned by ConverToEncode, without EscapeXmlValue.
                 ' The check below therefore compares against the entity form "Duties &amp; Taxes".
                 TaxPr(NI1) = ConverToEncode(TaxPr(NI1))
-                ' The existence check and the created ledger use different INPUT/OUTPUT mappings.
+                ' The existence check and the created ledger use the same INPUT/OUTPUT mapping.
                 ' The created name and the posting name use the same mapping, so the voucher
                 ' entries refer to the ledger created here.
-                If Not IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxN(NI1).ToUpper(), "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0).ToString(), TallyPort) Then
+                If Not IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxN(NI1).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0).ToString(), TallyPort) Then
                     mRes &= "<!-- Create Ledger named ""VAT Output @4%"" -->" & vbCrLf & _
                           "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & _
                           "<LEDGER NAME=""" & EscapeXmlValue(Replace(Replace(TaxN(NI1).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) & """ ACTION=""Create"">" & vbCrLf & _
@@ -269,7 +269,7 @@ Partial Module ObjConMod
                    "<DIFFACTUALQTY>No</DIFFACTUALQTY>" & vbNewLine & _
                    "<ASPAYSLIP>No</ASPAYSLIP>" & vbNewLine & _
                    "<GUID>" & EscapeXmlValue(GUID) & "</GUID>" & vbNewLine & _
-                   "<REFERENCE>" & EscapeXmlValue(If(Narration = "" Or Not Narration.Contains("ÿ".ToUpper), "", Narration.Split("ÿ".ToUpper)(1).Split(":")(1))) & "" & "</REFERENCE>" & vbNewLine & _
+                   "<REFERENCE>" & EscapeXmlValue(If(Narration = "" Or Not Narration.Contains("ÿ".ToUpper) OrElse Not Narration.Split("ÿ".ToUpper)(1).Contains(":"), "", Narration.Split("ÿ".ToUpper)(1).Split(":")(1))) & "" & "</REFERENCE>" & vbNewLine & _
                    "<PARTYLEDGERNAME>" & EscapeXmlValue(PartyName) & "</PARTYLEDGERNAME>" & vbNewLine & _
                    "<NARRATION>" & EscapeXmlValue(Narration.Split("ÿ".ToUpper)(0)) & "</NARRATION>" & vbNewLine & _
                    "<LEDGERENTRIES.LIST>" & vbNewLine & _
@@ -288,7 +288,7 @@ Partial Module ObjConMod
                         "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" + vbCrLf & _
                         "<LEDGERFROMITEM>No</LEDGERFROMITEM>" + vbCrLf & _
                         "<LEDGERNAME>" & Replace(Replace(TaxN(NI1).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT") & "</LEDGERNAME>" + vbCrLf & _
-                        "<AMOUNT>" & IIf(Val(TaxAMT(NI1)) > 0, System.Math.Abs(Val(TaxAMT(NI1))), "-" & EscapeXmlValue(TaxAMT(NI1))) & "</AMOUNT>" + vbCrLf & _
+                        "<AMOUNT>" & IIf(Val(TaxAMT(NI1)) > 0, System.Math.Abs(Val(TaxAMT(NI1))), "-" & System.Math.Abs(Val(TaxAMT(NI1)))) & "</AMOUNT>" + vbCrLf & _
                         "</LEDGERENTRIES.LIST>" + vbCrLf
             Next
             For NI1 = 0 To itemname.Length - 1
@@ -311,9 +311,9 @@ Partial Module ObjConMod
                 "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & vbCrLf & _
                 "<STOCKITEMNAME>" & itemname(NI1) & "</STOCKITEMNAME>" & vbCrLf & _
                 "<AMOUNT>" & Math.Abs(Val(Itemamt(NI1))) & "</AMOUNT>" & vbCrLf & _
-                "<ACTUALQTY>" & EscapeXmlValue(Qty1(NI1)) & "</ACTUALQTY>" & vbCrLf & _
-                "<BILLEDQTY>" & EscapeXmlValue(Qty1(NI1)) & "</BILLEDQTY>" & vbCrLf & _
-                "<RATE>" & EscapeXmlValue(rate1(NI1)) & "</RATE>" & vbCrLf
+                "<ACTUALQTY>" & EscapeXmlValue(ItmQty) & "</ACTUALQTY>" & vbCrLf & _
+                "<BILLEDQTY>" & EscapeXmlValue(ItmQty) & "</BILLEDQTY>" & vbCrLf & _
+                "<RATE>" & EscapeXmlValue(ItmRate) & "</RATE>" & vbCrLf
                 ' A group is needed for every posted item, or indexing throws and the import
                 ' returns False. Entries are comma separated, and each holds "ÿ"-separated fields:
                 ' 0 batch, 1 actual qty, 2 billed qty, 3 amount, 4 godown, 5 order no. An entry
