@@ -50,6 +50,9 @@ Partial Module ObjConMod
         Dim attCount As Integer = 0
         OpenConn = False
         jidSender = New Jid(UserID & UseSrvr)
+        If xmpp IsNot Nothing Then
+            xmpp.Close()
+        End If
         xmpp = New XmppClientConnection(Srvr, PortNo)
         With xmpp
             .Status = "Online" : .Priority = 5
@@ -68,6 +71,7 @@ Partial Module ObjConMod
             attCount = attCount + 1
         Next
         If xmpp.Authenticated = False Then
+            xmpp.Close()
             OpenConn = False
         Else
             OpenConn = True
