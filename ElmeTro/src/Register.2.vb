@@ -25,6 +25,7 @@ Public Class Register
 
         Else
             TextBox1.BackColor = Color.Yellow
+            PictureBox1.Visible = False
 
 
         End If
@@ -69,6 +70,7 @@ Public Class Register
 
     Private Function SendOTP(ByVal Email As String) As Boolean
         Try
+            _boolResult = False
             MainModule.jsonString = "{""reqtype"":""reqotp"",""email"":""" & Email & """}"
             MainModule.result_post = objMaster.SendRequest(ObjConMod.EncryptWithKey(MainModule.jsonString, "<encryption-key>"))
             MainModule.readingJson = JObject.Parse(ObjConMod.DecryptWithKey(MainModule.result_post, "<encryption-key>"))
@@ -84,6 +86,7 @@ Public Class Register
 
         Catch ex As Exception
             _boolResult = False
+            _GlobalMsg = "Sorry, We are unable to process your request..Try After Some time!"
         End Try
         Return _boolResult
     End Function
@@ -180,6 +183,7 @@ Public Class Register
                 MessageBox.Show("Invalid OTP!", _Company)
             End If
         Catch ex As Exception
+            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
         End Try
     End Sub
 
@@ -307,6 +311,7 @@ Public Class Register
             End If
 
         Catch ex As Exception
+            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
         End Try
         BtnSetPassw.Enabled = True
     End Sub
@@ -336,6 +341,9 @@ Public Class Register
             End If
 
         Catch ex As Exception
+            BtnGetPassw.Text = "Get Your Password"
+            BtnGetPassw.Enabled = True
+            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
         End Try
     End Sub
 
@@ -349,6 +357,7 @@ Public Class Register
 
         Else
             TxtfEmail.BackColor = Color.Yellow
+            PictureBox2.Visible = False
 
 
         End If
