@@ -17,6 +17,7 @@ Public Class Register
         If objMaster.emailaddresscheck(email) Then
             PictureBox1.Visible = True
         Else
+            PictureBox1.Visible = False
             TextBox1.BackColor = Color.Yellow
         End If
     End Sub
@@ -74,6 +75,7 @@ Public Class Register
             End If
         Catch ex As Exception
             _boolResult = False
+            _GlobalMsg = "Sorry, We are unable to process your request..Try After Some time!"
         End Try
         Return _boolResult
     End Function
@@ -181,7 +183,7 @@ Public Class Register
                 MessageBox.Show("Invalid OTP!", _Company)
             End If
         Catch ex As Exception
-
+            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
         End Try
 
     End Sub
@@ -301,7 +303,7 @@ Public Class Register
                 MessageBox.Show("Invalid New Password", _Company)
             End If
         Catch ex As Exception
-
+            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
         End Try
         BtnSetPassw.Enabled = True
     End Sub
@@ -332,7 +334,9 @@ Public Class Register
                 MessageBox.Show("invalid email", _Company)
             End If
         Catch ex As Exception
-
+            Me.BtnGetPassw.Text = "Get Your Password"
+            Me.BtnGetPassw.Enabled = True
+            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
         End Try
     End Sub
 
@@ -353,6 +357,7 @@ Public Class Register
         If objMaster.emailaddresscheck(email) Then
             PictureBox3.Visible = True
         Else
+            PictureBox3.Visible = False
             TxtUserName.BackColor = Color.Yellow
         End If
     End Sub
