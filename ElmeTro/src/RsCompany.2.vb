@@ -153,17 +153,17 @@ Public Class RsCompany
 					Exit Sub
 				End If
 			End If
-			MainModule.jsonString = "{""reqtype"":""register"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass _
-			 & """,""compname"":""" & TxtName.Text.Trim & """,""contactto"":""" & TxtContactTo.Text & """,""address"":""" & TxtAddress.Text & """,""emailid"":""" & TxtEmail.Text _
-			 & """,""phoneno"":""" & TxtPhNo.Text & """,""mobileno"":""" & IIf(Val(TxtMobileNo.Text) > 0, cmbISDCode.Text + TxtMobileNo.Text, "") _
-			 & """,""website"":""" & TxtWebsite.Text & """,""countrycode"":""" & CmbCountry.SelectedValue _
-			 & """,""statecode"":""" & CmbState.SelectedValue & """,""citycode"":""" & CmbCity.SelectedValue & """,""tinno"":""" & TxtTinNo.Text _
-			 & """,""panno"":""" & TxtPanNo.Text & """,""stno"":""" & TxtSTN.Text & """,""softtype"":""" & IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text) _
-			 & """,""softpath"":""" & TxtIp.Text & ":" & txtPort.Text & """,""isshare"":""" & IIf(ChkShare.Checked = True, "Y", "N") _
+			MainModule.jsonString = "{""reqtype"":""register"",""userid"":""" & JsonText(_UserEmail) & """,""passwd"":""" & JsonText(_Password) _
+			 & """,""compname"":""" & JsonText(TxtName.Text.Trim) & """,""contactto"":""" & JsonText(TxtContactTo.Text) & """,""address"":""" & JsonText(TxtAddress.Text) & """,""emailid"":""" & JsonText(TxtEmail.Text) _
+			 & """,""phoneno"":""" & JsonText(TxtPhNo.Text) & """,""mobileno"":""" & IIf(Val(TxtMobileNo.Text) > 0, JsonText(cmbISDCode.Text + TxtMobileNo.Text), "") _
+			 & """,""website"":""" & JsonText(TxtWebsite.Text) & """,""countrycode"":""" & CmbCountry.SelectedValue _
+			 & """,""statecode"":""" & CmbState.SelectedValue & """,""citycode"":""" & CmbCity.SelectedValue & """,""tinno"":""" & JsonText(TxtTinNo.Text) _
+			 & """,""panno"":""" & JsonText(TxtPanNo.Text) & """,""stno"":""" & JsonText(TxtSTN.Text) & """,""softtype"":""" & JsonText(If(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text)) _
+			 & """,""softpath"":""" & JsonText(TxtIp.Text & ":" & txtPort.Text) & """,""isshare"":""" & IIf(ChkShare.Checked = True, "Y", "N") _
 			 & """,""imei"":""" & "" & """,""ipaddress"":""" & objMain.GetIPAddress & """,""macaddress"":""" & objMain.getMacAddress _
-			 & """,""actvcode"":""" & txtActvCode.Text.ToLower & """,""software"":""" & IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text) _
-			 & """,""dsn"":""" & IIf(pnlUrl.Visible = True, txtUrl.Text, txtDsnName.Text) & """,""dsnid"":""" & If(pnlUrl.Visible, cmbMethod.Text, txtDsnUID.Text) _
-			 & """,""dsnpwd"":""" & txtDSNPwd.Text & """,""frmbooksdate"":""" & txtBooksFrom.Text & """}"
+			 & """,""actvcode"":""" & JsonText(txtActvCode.Text.ToLower) & """,""software"":""" & JsonText(If(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text)) _
+			 & """,""dsn"":""" & JsonText(If(pnlUrl.Visible = True, txtUrl.Text, txtDsnName.Text)) & """,""dsnid"":""" & JsonText(If(pnlUrl.Visible, cmbMethod.Text, txtDsnUID.Text)) _
+			 & """,""dsnpwd"":""" & JsonText(txtDSNPwd.Text) & """,""frmbooksdate"":""" & JsonText(txtBooksFrom.Text) & """}"
 			' The request is encrypted and the reply decrypted with the same key before it is
 			' parsed as JSON.
 			MainModule.result_post = MainModule.objMaster.SendRequest(ObjConMod.EncryptWithKey(MainModule.jsonString, "ENCRYPTION_KEY_PLACEHOLDER"))
@@ -180,8 +180,13 @@ Public Class RsCompany
 				MessageBox.Show(Replace(MainModule.readingJson("response").ToString, """", ""))
 			End If
 		Catch ex As Exception
+			MsgBox(ex.Message)
 		End Try
 	End Sub
+	Private Function JsonText(ByVal s As String) As String
+		Dim q As String = Newtonsoft.Json.JsonConvert.ToString(s)
+		Return q.Substring(1, q.Length - 2)
+	End Function
 	Public Sub AdNewNodeCompany(ByVal UserID As String, ByVal CompanyName As String, ByVal UrlPort As String, ByRef tv As TreeView, ByRef FrmSource As Form)
 		Try
 			Dim str As String = UrlPort.ToString()
@@ -429,6 +434,7 @@ Public Class RsCompany
 		Try
 			Dim myConnection As OdbcConnection = New OdbcConnection(MyConnectionString)
 			myConnection.Open()
+			myConnection.Close()
 			Button4.Text = "OK"
 			pnlOdbc.Enabled = False
 			BtnSubmit.Enabled = True
@@ -436,7 +442,7 @@ Public Class RsCompany
 			MsgBox("Please check DSN.")
 			TxtName.Focus()
 			BtnSubmit.Enabled = False
-			Button1.Text = "Retry"
+			Button4.Text = "Retry"
 		End Try
 	End Sub
 
@@ -451,11 +457,13 @@ Public Class RsCompany
 					pnlConfig.Visible = True
 					pnlTally.Visible = True
 					pnlOdbc.Visible = False
+					pnlUrl.Visible = False
 				ElseIf CmbSoftware.Text = "ODBC" Then
 					pnlConfig.Visible = False
 					grpConfigure.Visible = False
 					pnlTally.Visible = False
 					pnlOdbc.Visible = True
+					pnlUrl.Visible = False
 				ElseIf CmbSoftware.Text = "URL / HTTP Post" Then
 					pnlConfig.Visible = False
 					grpConfigure.Visible = False
