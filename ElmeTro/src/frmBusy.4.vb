@@ -19,7 +19,7 @@ Partial Public Class FrmBusy
 
             Dim i As Integer = 0
             If File.Exists(vfilename) Then
-                Dim sr As New StreamReader(vfilename)
+                Using sr As New StreamReader(vfilename)
                 While sr.Peek <> -1
                     i = i + 1
                     Dim ln As String = sr.ReadLine()
@@ -40,11 +40,17 @@ Partial Public Class FrmBusy
                         If vtype = "Payment Voucher" Then vtype = "Payment"
                         Dim batchname As String = "", godownname As String = ""
                         Dim itemdesc As String = ""
-                        ' All three optional fields share one Try. If batchname is missing,
-                        ' godownname and itemdesc stay empty even when they are present.
+                        ' Each optional field has its own Try, so a missing field leaves only
+                        ' that field empty.
                         Try
                             batchname = o.SelectToken("batchname").ToString
+                        Catch
+                        End Try
+                        Try
                             godownname = o.SelectToken("godownname").ToString
+                        Catch
+                        End Try
+                        Try
                             itemdesc = o.SelectToken("itemdesc").ToString
                         Catch ex As Exception
 
@@ -163,7 +169,7 @@ Partial Public Class FrmBusy
                     End If
 
                 End While
-                sr.Close()
+                End Using
 
             End If
         Catch ex As Exception
