@@ -60,7 +60,7 @@ Partial Public Class FrmTally
                     Else
                         ' The recipient comes from column 10 of the selected ListView2 row, so a
                         ' row must be selected here.
-                        outMessage = "{""msgid"":""" & PartyguId & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ListView2.SelectedItems(0).SubItems(10).Text & """,""vtype"":""" & lblVoucherType.Text & """,""vdate"":""" & lblVDate.Text & """,""eledger"":""" & LvVoucherDetail.Items(0).Text.ToString & """,""parent"":""" & LvVoucherDetail.Items(0).SubItems(3).Text.ToString & """,""transby"":""" & LvVoucherDetail.Items(0).SubItems(4).Text.ToString & """,""chdate"":""" & LvVoucherDetail.Items(0).SubItems(6).Text.ToString & """,""chno"":""" & LvVoucherDetail.Items(0).SubItems(5).Text.ToString & """,""amount"":""" & LvVoucherDetail.Items(0).SubItems(1).Text.ToString & """,""currency"":""" & dtCurrency.Rows(0).Item(0).ToString & """,""narration"":""" & IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text) & """,""fromuser"":""" & txtUserID.Text & """}"
+                        outMessage = "{""msgid"":""" & PartyguId & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & ListView2.SelectedItems(0).SubItems(10).Text & """,""vtype"":""" & lblVoucherType.Text & """,""vdate"":""" & lblVDate.Text & """,""eledger"":""" & JsonText(LvVoucherDetail.Items(0).Text.ToString) & """,""parent"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(3).Text.ToString) & """,""transby"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(4).Text.ToString) & """,""chdate"":""" & LvVoucherDetail.Items(0).SubItems(6).Text.ToString & """,""chno"":""" & JsonText(LvVoucherDetail.Items(0).SubItems(5).Text.ToString) & """,""amount"":""" & LvVoucherDetail.Items(0).SubItems(1).Text.ToString & """,""currency"":""" & dtCurrency.Rows(0).Item(0).ToString & """,""narration"":""" & JsonText(CStr(IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text))) & """,""fromuser"":""" & txtUserID.Text & """}"
                         outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
                     End If
                     Button1.Enabled = False
@@ -77,6 +77,7 @@ Partial Public Class FrmTally
 
                         If ObjConMod.UpdateVchStatus(ObjConMod.ConverToEncode(CmbCompany.Text.Replace("&&", "&")), lblVDate.Text, lblmasterid.Text, 2, ipadd, msg, txtNarration.Text, GUID.Text, ObjConMod.ConverToEncode(lblPartyName.Text.Replace("&&", "&"))) = True Then
                             st = 2
+                            PostVoucher = True
                             Label2.Text = "Posted Successfully. "
                             Label2.Text += msg
                             ListView2.Items.Remove(ListView2.Items(ListView2.SelectedItems(0).Index))
@@ -148,6 +149,7 @@ Partial Public Class FrmTally
                     ' comes from column 1 of the detail row.
                     If ObjConMod.PostCashReceiptVch(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "Sundry Creditors", "Receipt", ipadd, LvVoucherDetailInbox.Items(0).SubItems(1).Text, ObjConMod.ConverToEncode(eledger), ObjConMod.ConverToEncode(ledgername), msg, lblVDateInbox.Text, GUIDInbox.Text, ObjConMod.ConverToEncode(txtNarrationInbox.Text), vouchertype, partyname, fromUser) = True Then
                         Label2.Text = "Posted Successfully."
+                        PostVoucher = True
                         ' delete voucher from voucherinbox.txt
                         Dim fpath, buff, temp As String
                         ' The inbox file is per user: LocalFolder\<user id>VoucherInbox.txt.
@@ -234,6 +236,7 @@ Partial Public Class FrmTally
                     ' Debtors.
                     If ObjConMod.PostCashPaymentVch(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "Sundry Debtors", "Payment", ipadd, LvVoucherDetailInbox.Items(0).SubItems(1).Text, ObjConMod.ConverToEncode(eledger), ObjConMod.ConverToEncode(ledgername), msg, lblVDateInbox.Text, GUIDInbox.Text, ObjConMod.ConverToEncode(txtNarrationInbox.Text), vouchertype, partyname, fromUser) = True Then
                         Label2.Text = "Posted Successfully."
+                        PostVoucher = True
                         ' delete voucher from voucherinbox.txt
                         Dim fpath, buff, temp As String
                         fpath = ObjConMod.LocalFolder & "\" & txtUserID.Text & "VoucherInbox.txt"
@@ -306,6 +309,7 @@ Partial Public Class FrmTally
                     ' comes from column 13 of the selected inbox row.
                     If ObjConMod.PostJournalVch(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "Sundry Debtors", "Journal", txtIpAdd.Text & ":" & txtPort.Text, LvVoucherInbox.SelectedItems(0).SubItems(13).Text, ObjConMod.ConverToEncode(eledger), ObjConMod.ConverToEncode(ledgername), msg, lblVDateInbox.Text, GUIDInbox.Text, ObjConMod.ConverToEncode(txtNarrationInbox.Text), vouchertype, partyname, fromUser) = True Then
                         Label2.Text = "Posted Successfully."
+                        PostVoucher = True
                         'delete voucher from voucherinbox.txt
                         Dim fpath, buff, temp As String
                         fpath = ObjConMod.LocalFolder & "\" & txtUserID.Text & "VoucherInbox.txt"
