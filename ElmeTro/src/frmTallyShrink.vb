@@ -77,7 +77,7 @@ Public Class frmTallyShrink
             UpdateLabelText("Loading Voucher Type...")
             Dim TallyMessage As String = ""
             ' The server box must read "host:port". Without a colon, index 1 throws and the load
-            ' stops with no message.
+            ' stops and shows the error.
             If Not ObjConMod.PullData(ObjConMod.ConverToEncode(CompName), "VoucherType", txtServerIp.Text.Trim.Split(":")(0), "$Name,$NumberingMethod,$Parent", "$Parent='Sales'", dtvType, TallyMessage, "", "", txtServerIp.Text.Trim.Split(":")(1), "") Then
                 UpdateLabelText("Please check Tally...")
                 Exit Sub
@@ -87,6 +87,7 @@ Public Class frmTallyShrink
             lvVoucherType.ValueMember = "$NumberingMethod"
             UpdateLabelText("Load Complete.")
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
 
@@ -98,11 +99,11 @@ Public Class frmTallyShrink
             Dim dtvVoucher As New DataTable
             Dim VchType As String = ""
             For i = 0 To lvVoucherType.SelectedItems.Count - 1
-                VchType &= DirectCast(lvVoucherType.SelectedItems(i), DataRowView)(0).ToString() & ","
+                VchType &= DirectCast(lvVoucherType.SelectedItems(i), DataRowView)(0).ToString() & "','"
             Next
-            ' This drops the trailing comma. With no type selected the length is zero, Remove
-            ' throws and the load ends silently, so callers check the selection first.
-            VchType = VchType.Remove(VchType.Length - 1, 1)
+            ' This drops the trailing separator. With no type selected the length is zero, Remove
+            ' throws and the load ends with an error message, so callers check the selection first.
+            VchType = VchType.Remove(VchType.Length - 3, 3)
             Dim TallyMessage As String = ""
             UpdateLabelText("Loading Voucher Number..")
             Dim filter As String = ""
@@ -132,6 +133,7 @@ Public Class frmTallyShrink
                 End If
             Next
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         End Try
         
@@ -265,8 +267,10 @@ Public Class frmTallyShrink
             End If
         Catch ex As Exception
 
+            UpdateLabelText("Load (" & CountNo & " of " & TotalCount & ") Failed of Voucher No. " & VoucherNumer & " of " & VoucherType & ": " & ex.Message)
+            Exit Sub
         End Try
-        ' This always overwrites the per-voucher result, except when the server call failed.
+        ' This always overwrites the per-voucher result, except when the server call failed or an error occurred.
         UpdateLabelText("Syncronized (" & CountNo & " of " & TotalCount & ") Voucher No. " & VoucherNumer & " of " & VoucherType)
     End Sub
 
