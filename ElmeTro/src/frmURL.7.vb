@@ -56,7 +56,7 @@ Partial Public Class FrmURL
 
     Dim ShKey As String = "YOUR_SHARED_KEY" ' Change by the individual key and keep long for security
 
-    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
+    Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
     ''' <summary>
     ''' The field initializers above run before InitializeComponent, so xmpp and the tables already
