@@ -32,7 +32,7 @@ Public Class frmProcess
         ' sleeps throughout.
         System.Threading.Thread.Sleep(5000)
         For i As Integer = 0 To 9
-            Me.Opacity = Me.Opacity - 10
+            Me.Opacity = Me.Opacity - 0.1
             Thread.Sleep(500)
         Next
         Me.Close()
