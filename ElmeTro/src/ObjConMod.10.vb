@@ -241,7 +241,7 @@ Partial Module ObjConMod
                                 & "    <NAME>" & BillRefNoNew(j) & "</NAME>" _
                                 & "    <BILLTYPE>" & BillRefTypeNew(j) & "</BILLTYPE>" _
                                 & "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" _
-                                & "    <AMOUNT>" & IIf(BillRefAmount = "", Math.Abs(Val(NetAmount)) + RoundOff, BillRefAmountNew(j)) & "</AMOUNT>" _
+                                & "    <AMOUNT>" & If(BillRefAmount = "", CStr(Math.Abs(Val(NetAmount)) + RoundOff), BillRefAmountNew(j)) & "</AMOUNT>" _
                                 & "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" _
                                 & "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" _
                                 & "</BILLALLOCATIONS.LIST>"

@@ -283,9 +283,9 @@ Partial Module ObjConMod
                         ' The comparison is with the entity form, so the caller must pass the
                         ' parent as "Duties &amp; Taxes", and only the first parent is checked.
                         ' Names containing IGST get their own rate. All other names get half of
-                        ' the first rate in TaxRate, so 18 gives 9.
+                        ' their own rate (the first one when TaxRate is shorter), so 18 gives 9.
                         If TaxParentArray(0) = "Duties &amp; Taxes" Then
-                            SemuDownCreationXML = SemuDownCreationXML & "<RATEOFTAXCALCULATION>" & If(TaxNameArray(m).ToUpper().Contains("IGST"), EscapeTallyText(TaxRateArray(m)), CStr(Val(TaxRateArray(0)) / 2)) & "</RATEOFTAXCALCULATION>" & NewLine
+                            SemuDownCreationXML = SemuDownCreationXML & "<RATEOFTAXCALCULATION>" & If(TaxNameArray(m).ToUpper().Contains("IGST"), EscapeTallyText(TaxRateArray(m)), CStr(Val(TaxRateArray(If(m < TaxRateArray.Length, m, 0))) / 2)) & "</RATEOFTAXCALCULATION>" & NewLine
                         End If
                         SemuDownCreationXML = SemuDownCreationXML + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                     End If
@@ -338,7 +338,7 @@ Partial Module ObjConMod
                         ' When BillRefAmount is blank, each allocation gets the full party amount,
                         ' such as -1000.4 in the example above.
                         SemuDownCreationXML = SemuDownCreationXML & "<BILLALLOCATIONS.LIST>" &
-                "    <NAME>" & EscapeTallyText(BillRefNo_Array(k)) & "</NAME>" & "    <BILLTYPE>" & EscapeTallyText(BillRefTypeArray(k)) & "</BILLTYPE>" & "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & "    <AMOUNT>-" & IIf(BillRefAmount = "", Math.Abs(Val(NetAmount)) + RoundOff, EscapeTallyText(BillRefAmount_Array(k))) & "</AMOUNT>" &
+                "    <NAME>" & EscapeTallyText(BillRefNo_Array(k)) & "</NAME>" & "    <BILLTYPE>" & EscapeTallyText(BillRefTypeArray(k)) & "</BILLTYPE>" & "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & "    <AMOUNT>-" & If(BillRefAmount = "", CStr(Math.Abs(Val(NetAmount)) + RoundOff), EscapeTallyText(BillRefAmount_Array(k))) & "</AMOUNT>" &
                 "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & "</BILLALLOCATIONS.LIST>"
                     End If
                 Next

@@ -52,9 +52,9 @@ Partial Module ObjConMod
             ''''''''Code Create Ledger''''''''
             If IsExist(CmpName, "LEDGER", "$Name", LedgerName, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString) = False Then
                 CashPayment = CashPayment & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf _
-                         & "<LEDGER NAME=""" & LedgerName & """ ACTION=""Create"">" & vbCrLf _
+                         & "<LEDGER NAME=""" & TallyXmlText(LedgerName) & """ ACTION=""Create"">" & vbCrLf _
                          & "<NAME.LIST>" & vbCrLf _
-                         & "<NAME>" & LedgerName & "</NAME>" & vbCrLf _
+                         & "<NAME>" & TallyXmlText(LedgerName) & "</NAME>" & vbCrLf _
                          & "</NAME.LIST>" & vbCrLf _
                          & "<PARENT>" & LedgerParent & "</PARENT>" & vbCrLf _
                          & "<ISBILLWISEON>" & IIf(BillRefNo = "", "NO", "YES") & "</ISBILLWISEON>" & vbCrLf _
@@ -74,15 +74,15 @@ Partial Module ObjConMod
             If IsExist(CmpName, "LEDGER", "$Name", PartyName, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString) = False Then
                 CashPayment = CashPayment & "<!-- Create Ledger named ""Sample Party"" if it does not exist -->" & vbCrLf _
                     & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf _
-                    & "<LEDGER NAME=""" & PartyName & """ ACTION=""Create"">" & vbCrLf _
+                    & "<LEDGER NAME=""" & TallyXmlText(PartyName) & """ ACTION=""Create"">" & vbCrLf _
                     & "<NAME.LIST>" & vbCrLf _
-                    & "<NAME>" & PartyName & "</NAME>" & vbCrLf _
+                    & "<NAME>" & TallyXmlText(PartyName) & "</NAME>" & vbCrLf _
                     & "</NAME.LIST>" & vbCrLf _
                     & "<PARENT>" & PartyParent & "</PARENT>" & vbCrLf _
                     & "<ISBILLWISEON>" & IIf(BillRefNo = "", "NO", "YES") & "</ISBILLWISEON>" & vbCrLf _
                     & "<AFFECTSSTOCK>No</AFFECTSSTOCK>" & vbCrLf _
                     & "<MOBILENO></MOBILENO>" & vbCrLf _
-                         & "<Address>" & Address1 & ", " & Address2 & "</Address>" & vbCrLf _
+                         & "<Address>" & TallyXmlText(Address1) & ", " & TallyXmlText(Address2) & "</Address>" & vbCrLf _
                          & "<StateName>" & StateName & "</StateName>" & vbCrLf _
                          & "<VATTINNumber>" & TinNo & "</VATTINNumber>" & vbCrLf _
                          & "<PINCode>" & PinCode & "</PINCode>" & vbCrLf _
@@ -99,7 +99,7 @@ Partial Module ObjConMod
             CashPayment = CashPayment _
                     & "<TALLYMESSAGE xmlns:UDF=""TallyUDF""><VOUCHER REMOTEID=""" & MsgID & """ VCHTYPE=""" & VoucherType & """ ACTION=""Create""><VOUCHERTYPENAME>" & VoucherType & "</VOUCHERTYPENAME><DATE>" & vDate & "</DATE><EFFECTIVEDATE>" & vDate & "</EFFECTIVEDATE><ISINVOICE>No</ISINVOICE><VOUCHERNUMBER>" & ManualVoucherNumber & "</VOUCHERNUMBER><NARRATION>" & Narration & "</NARRATION><GUID>" & MsgID & "</GUID>" &
                     "<!-- Credit Ledger (Party or Expenses Ledger)-->" &
-                    "<ALLLEDGERENTRIES.LIST> <LEDGERNAME>" & PartyName & "</LEDGERNAME>" &
+                    "<ALLLEDGERENTRIES.LIST> <LEDGERNAME>" & TallyXmlText(PartyName) & "</LEDGERNAME>" &
                     "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" &
                     "<!-- Postive amount means CREDIT amount --><AMOUNT>-" & Amount & "</AMOUNT>" &
                     "<!-- Specify the Bill against which the cash/cheque is Received -->"
@@ -128,7 +128,7 @@ Partial Module ObjConMod
             CashPayment = CashPayment & "</ALLLEDGERENTRIES.LIST>" & _
                       "<!-- Cash or Bank A/c Debit -->" & _
                       "<ALLLEDGERENTRIES.LIST>" & _
-                      "<LEDGERNAME>" & LedgerName & "</LEDGERNAME>" & _
+                      "<LEDGERNAME>" & TallyXmlText(LedgerName) & "</LEDGERNAME>" & _
                       "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & _
                       "<!-- Negative amount means DEBIT amount -->" & _
                       "<AMOUNT>" & Amount & "</AMOUNT>" & _
@@ -138,7 +138,7 @@ Partial Module ObjConMod
                       "<INSTRUMENTDATE>" & chdate & "</INSTRUMENTDATE>" & _
                      "<INSTRUMENTNUMBER>" & Chno & "</INSTRUMENTNUMBER>" & _
                       "<TRANSACTIONTYPE>" & Transby & "</TRANSACTIONTYPE>" & _
-                      "<PAYMENTFAVOURING>" & PartyName & "</PAYMENTFAVOURING>" & _
+                      "<PAYMENTFAVOURING>" & TallyXmlText(PartyName) & "</PAYMENTFAVOURING>" & _
                       "<AMOUNT>" & Amount & "</AMOUNT>" & _
                       "<PAYMENTMODE>Transacted</PAYMENTMODE>" & _
                       "<NAME>" & Format(Date.Now, "ddMMyyyyHHmmssfff") & "</NAME>" & _

@@ -506,7 +506,7 @@ Partial Module ObjConMod
                                        "    <NAME>" & BillRefNoArr(j) & "</NAME>" & vbCrLf & _
                                        "    <BILLTYPE>" & BillRefTypeArr(j) & "</BILLTYPE>" & vbCrLf & _
                                        "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & vbCrLf & _
-                                       "    <AMOUNT>" & IIf(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
+                                       "    <AMOUNT>" & If(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
                                       "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & _
                                     "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & vbCrLf & _
                                        "</BILLALLOCATIONS.LIST>" & vbCrLf
@@ -571,7 +571,7 @@ Partial Module ObjConMod
                                      "    <NAME>" & BillRefNoArr(j) & "</NAME>" & vbCrLf & _
                                      "    <BILLTYPE>" & BillRefTypeArr(j) & "</BILLTYPE>" & vbCrLf & _
                                      "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & vbCrLf & _
-                                     "    <AMOUNT>" & IIf(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
+                                     "    <AMOUNT>" & If(BillRefAmount = "", PartAmtStr(j), BillRefAmountArr(j)) & "</AMOUNT>" & vbCrLf & _
                                     "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & _
                                   "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & vbCrLf & _
                                      "</BILLALLOCATIONS.LIST>" & vbCrLf

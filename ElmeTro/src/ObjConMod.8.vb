@@ -101,9 +101,9 @@ Partial Module ObjConMod
                     End Try
                     If IsExist(CmpName, "StockItem", "$Name", arrItem(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
                         vImportVch = vImportVch & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine
-                        vImportVch = vImportVch & "<STOCKITEM NAME=""" & arrItem(i) & """ ACTION=""Create"">" & vbNewLine
+                        vImportVch = vImportVch & "<STOCKITEM NAME=""" & TallyXmlText(arrItem(i)) & """ ACTION=""Create"">" & vbNewLine
                         vImportVch = vImportVch & "<NAME.LIST>" & vbNewLine
-                        vImportVch = vImportVch & "<NAME>" & arrItem(i) & "</NAME>" & vbNewLine
+                        vImportVch = vImportVch & "<NAME>" & TallyXmlText(arrItem(i)) & "</NAME>" & vbNewLine
                         vImportVch = vImportVch & "</NAME.LIST>" & vbNewLine
                         vImportVch = vImportVch & "<BASEUNITS>" & vUnit & "</BASEUNITS>" & vbNewLine
                         vImportVch = vImportVch & "<ISBATCHWISEON>" & IIf(arrBatchName.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & vRate & "</RATE>" & " </STOCKITEM>" + vbNewLine & "</TALLYMESSAGE>" + vbNewLine & "" & vbNewLine
@@ -115,12 +115,12 @@ Partial Module ObjConMod
             If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
                 vImportVch = vImportVch & "<!-- Create Ledger named ""Sample Party"" if it does not exist -->" & vbNewLine
                 vImportVch = vImportVch & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine
-                vImportVch = vImportVch & "<LEDGER NAME=""" & PartyName & """ ACTION=""Create"">" & vbNewLine
+                vImportVch = vImportVch & "<LEDGER NAME=""" & TallyXmlText(PartyName) & """ ACTION=""Create"">" & vbNewLine
                 vImportVch = vImportVch & "<NAME.LIST>" & vbNewLine
-                vImportVch = vImportVch & "<NAME>" & PartyName & "</NAME>" & vbNewLine
+                vImportVch = vImportVch & "<NAME>" & TallyXmlText(PartyName) & "</NAME>" & vbNewLine
                 vImportVch = vImportVch & "</NAME.LIST>" & vbNewLine
                 vImportVch = vImportVch & "<PARENT>Sundry Creditors</PARENT>" & vbNewLine
-                vImportVch = vImportVch & "<Address>" & Address1 & ", " & Address2 & "</Address>" & vbNewLine
+                vImportVch = vImportVch & "<Address>" & TallyXmlText(Address1) & ", " & TallyXmlText(Address2) & "</Address>" & vbNewLine
                 vImportVch = vImportVch & "<StateName>" & StateName & "</StateName>" & vbNewLine
                 vImportVch = vImportVch & "<VATTINNumber>" & TinNo & "</VATTINNumber>" & vbNewLine
                 vImportVch = vImportVch & "<PINCode>" & PinCode & "</PINCode>" & vbNewLine
@@ -207,13 +207,13 @@ Partial Module ObjConMod
             vImportVch = vImportVch & "<ASPAYSLIP>No</ASPAYSLIP>" & vbNewLine
             vImportVch = vImportVch & "<GUID>" & GUID & "</GUID>" & vbNewLine
             vImportVch = vImportVch & "<REFERENCE>" & strReference & "</REFERENCE>" & vbNewLine
-            vImportVch = vImportVch & "<PARTYLEDGERNAME>" & PartyName & "</PARTYLEDGERNAME>" & vbNewLine
+            vImportVch = vImportVch & "<PARTYLEDGERNAME>" & TallyXmlText(PartyName) & "</PARTYLEDGERNAME>" & vbNewLine
             vImportVch = vImportVch & "<NARRATION>" & Narration.Split("ÿ".ToUpper)(0) & "</NARRATION>" & vbNewLine
             vImportVch = vImportVch & "<LEDGERENTRIES.LIST>" & vbNewLine
             vImportVch = vImportVch & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & vbNewLine
             vImportVch = vImportVch & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & vbNewLine
             vImportVch = vImportVch & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & vbNewLine
-            vImportVch = vImportVch & "<LEDGERNAME>" & PartyName & "</LEDGERNAME>" & vbNewLine
+            vImportVch = vImportVch & "<LEDGERNAME>" & TallyXmlText(PartyName) & "</LEDGERNAME>" & vbNewLine
             vImportVch = vImportVch & "<AMOUNT>" & Math.Abs(Val(NetAmount)) & "</AMOUNT>" & vbNewLine
             vImportVch = vImportVch & "</LEDGERENTRIES.LIST>"
 
@@ -255,7 +255,7 @@ Partial Module ObjConMod
 
                 vImportVch = vImportVch + "<ALLINVENTORYENTRIES.LIST>" & vbNewLine
                 vImportVch = vImportVch + "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" & vbNewLine
-                vImportVch = vImportVch + "<STOCKITEMNAME>" & arrItem(i) & "</STOCKITEMNAME>" & vbNewLine
+                vImportVch = vImportVch + "<STOCKITEMNAME>" & TallyXmlText(arrItem(i)) & "</STOCKITEMNAME>" & vbNewLine
                 vImportVch = vImportVch + "<AMOUNT>-" & Math.Abs(Val(arrItemAmount(i))) & "</AMOUNT>" & vbNewLine
                 vImportVch = vImportVch + "<ACTUALQTY>" & vQty.Split(" ")(0) & " " & vUnit & "</ACTUALQTY>" & vbNewLine
                 vImportVch = vImportVch + "<BILLEDQTY>" & vQty.Split(" ")(0) & " " & vUnit & "</BILLEDQTY>" & vbNewLine
