@@ -52,7 +52,7 @@ Partial Module ObjConMod
 
 
             For i = 0 To UnitNew.Length - 1
-                If UnitNew(i) = "" Then
+                If UnitNew(i) = "" OrElse Array.IndexOf(UnitNew, UnitNew(i)) < i Then
                 ElseIf IsExist(CmpName, "Unit", "$Name", UnitNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                     If IsExist(CmpName, "Unit", "OriginalName", UnitNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                         PostData += "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf + _
@@ -89,7 +89,7 @@ Partial Module ObjConMod
                     Catch ex As Exception
                         itemQty = ""
                     End Try
-                    If IsExist(CmpName, "StockItem", "$Name", ItemsNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If Array.IndexOf(ItemsNew, ItemsNew(i)) = i AndAlso IsExist(CmpName, "StockItem", "$Name", ItemsNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                         PostData = PostData + "<TALLYMESSAGE xmlns:UDF=" + Chr(34) + "TallyUDF" + Chr(34) + ">" + vbCrLf + "<STOCKITEM NAME=" + Chr(34) + TallyXmlText(ItemsNew(i)) + Chr(34) + " ACTION=" + Chr(34) + "Create" + Chr(34) + ">" + vbCrLf + "<NAME.LIST>" + vbCrLf + "<NAME>" + TallyXmlText(ItemsNew(i)) + "</NAME>" + vbCrLf + "</NAME.LIST>" + vbCrLf + "<BASEUNITS>" + UnitNew(i) + "</BASEUNITS>" + vbCrLf + "<ISBATCHWISEON>" & IIf(BatchNameNew.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & RateNew(i) & "</RATE>"
                         If i < OpeningBalNew.Length AndAlso Val(OpeningBalNew(i)) <> 0 Then
                             PostData = PostData & "<OPENINGBALANCE> " & OpeningBalNew(i) & " " & UnitNew(i) & "</OPENINGBALANCE><OPENINGVALUE>-" & OpeningValNew(i) & "</OPENINGVALUE><OPENINGRATE>" & OpeningRateNew(i) & "</OPENINGRATE>"

@@ -91,7 +91,7 @@ Partial Module ObjConMod
             ' Blank unit entries are skipped rather than ending the loop, unlike the item and tax
             ' loops.
             For m = 0 To unitArray.Length - 1
-                If (unitArray(m) <> "") Then
+                If (unitArray(m) <> "") AndAlso Array.IndexOf(unitArray, unitArray(m)) = m Then
                     ' Only the host part of ServerIp goes to IsExist, with the port taken from
                     ' TallyPort. Send uses the full ServerIp. A unit is created only when it
                     ' matches neither $Name nor OriginalName.
@@ -130,7 +130,7 @@ Partial Module ObjConMod
                         ItemQty = ""
                     End Try
 
-                    If IsExist(CmpName, "StockItem", "$Name", StockItem(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If Array.IndexOf(StockItem, StockItem(m)) = m AndAlso IsExist(CmpName, "StockItem", "$Name", StockItem(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                         SemuDownCreationXML = SemuDownCreationXML & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" &
                                         NewLine & "<STOCKITEM NAME=""" & EscapeTallyText(StockItem(m)) & """ ACTION=""Create"">" & NewLine &
                                         "<NAME.LIST>" & NewLine & "<NAME>" & EscapeTallyText(StockItem(m)) & "</NAME>" & NewLine & "</NAME.LIST>" & NewLine &

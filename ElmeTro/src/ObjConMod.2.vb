@@ -393,10 +393,9 @@ ExitHandler:
                     .async = False
                     ' External DTDs and entities are not fetched while the reply is parsed.
                     .resolveExternals = False
-                    ' Removing "&#" turns each numeric character reference into plain text, so
-                    ' "&#4;" becomes "4;". A reference to a character that XML 1.0 forbids can
-                    ' then no longer make loadXML fail.
-                    If .loadXML(ChkResp.ToString.Replace("&#", "").Replace("<NAME>", "<VOUCHERNUMBER>").Replace("</NAME>", "</VOUCHERNUMBER>").Replace("<NAME/>", "<VOUCHERNUMBER/>")) Then
+                    ' "&#4;" names a character that XML 1.0 forbids, so it is removed (with the
+                    ' line breaks) before parsing; other references are decoded by loadXML.
+                    If .loadXML(ChkResp.ToString.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "").Replace("<NAME>", "<VOUCHERNUMBER>").Replace("</NAME>", "</VOUCHERNUMBER>").Replace("<NAME/>", "<VOUCHERNUMBER/>")) Then
                         strchk = ""
                         ' Only direct children of the first document node are read. Nested
                         ' elements and any element not listed below are ignored.

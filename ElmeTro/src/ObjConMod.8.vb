@@ -59,7 +59,7 @@ Partial Module ObjConMod
             arrBatchName = BatchName.Split("þ")
 
             For i = 0 To arrUnit.Length - 1
-                If arrUnit(i) <> "" Then
+                If arrUnit(i) <> "" AndAlso Array.IndexOf(arrUnit, arrUnit(i)) = i Then
                     If IsExist(CmpName, "Unit", "$Name", arrUnit(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
                         If IsExist(CmpName, "Unit", "OriginalName", arrUnit(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
 
@@ -99,7 +99,7 @@ Partial Module ObjConMod
                     Catch ex As Exception
                         vQty = ""
                     End Try
-                    If IsExist(CmpName, "StockItem", "$Name", arrItem(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
+                    If Array.IndexOf(arrItem, arrItem(i)) = i AndAlso IsExist(CmpName, "StockItem", "$Name", arrItem(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
                         vImportVch = vImportVch & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine
                         vImportVch = vImportVch & "<STOCKITEM NAME=""" & TallyXmlText(arrItem(i)) & """ ACTION=""Create"">" & vbNewLine
                         vImportVch = vImportVch & "<NAME.LIST>" & vbNewLine
@@ -183,7 +183,7 @@ Partial Module ObjConMod
             Next
 
             Dim strReference As String = ""
-            If Narration = "" Or Narration.Contains("ÿ".ToUpper) = False Then
+            If Narration = "" Or Narration.Contains("ÿ".ToUpper) = False OrElse Narration.Split("ÿ".ToUpper)(1).Contains(":") = False Then
                 strReference = ""
             Else
                 strReference = Narration.Split("ÿ".ToUpper)(1).Split(":")(1)
@@ -297,8 +297,8 @@ Partial Module ObjConMod
                         Dim arrBatch() As String
                         Dim strBatchNumberProduct As String
 
-                        arrBatch = arrBatchName(i).Split(",")
-                        strBatchNumberProduct = arrBatchName(i)
+                        arrBatch = If(i < arrBatchName.Length, arrBatchName(i), "").Split(",")
+                        strBatchNumberProduct = If(i < arrBatchName.Length, arrBatchName(i), "")
                         Dim cntBatch As Integer = 0
 
                         For j = 0 To arrBatch.Length - 1
@@ -330,9 +330,9 @@ Partial Module ObjConMod
                     Dim arrBatchItems() As String
                     Dim strBatchNumberProduct As String
 
-                    arrBatch = arrBatchName(i).Split(",")
+                    arrBatch = If(i < arrBatchName.Length, arrBatchName(i), "").Split(",")
                     arrBatchItems = arrItemDesc(i).Split(",")
-                    strBatchNumberProduct = arrBatchName(i)
+                    strBatchNumberProduct = If(i < arrBatchName.Length, arrBatchName(i), "")
 
                     For j = 0 To arrBatchItems.Length - 1
                         If Trim(arrBatchItems(j)) <> "" Then

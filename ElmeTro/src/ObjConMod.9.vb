@@ -314,11 +314,11 @@ Partial Module ObjConMod
                 "<ACTUALQTY>" & EscapeXmlValue(ItmQty) & "</ACTUALQTY>" & vbCrLf & _
                 "<BILLEDQTY>" & EscapeXmlValue(ItmQty) & "</BILLEDQTY>" & vbCrLf & _
                 "<RATE>" & EscapeXmlValue(ItmRate) & "</RATE>" & vbCrLf
-                ' A group is needed for every posted item, or indexing throws and the import
-                ' returns False. Entries are comma separated, and each holds "ÿ"-separated fields:
+                ' An item without a group gets no batch allocations. Entries are comma
+                ' separated, and each holds "ÿ"-separated fields:
                 ' 0 batch, 1 actual qty, 2 billed qty, 3 amount, 4 godown, 5 order no. An entry
                 ' with fewer than six fields makes the whole call return False.
-                Dim Batch_Array_Trim() As String = Batch_Array(NI1).Split(",")
+                Dim Batch_Array_Trim() As String = If(NI1 < Batch_Array.Length, Batch_Array(NI1), "").Split(",")
                 For bCount = 0 To Batch_Array_Trim.Length - 1
                     If Not Trim(Batch_Array_Trim(bCount)) = "" Then
                         Dim Ledger_Trim As String() = Batch_Array_Trim(bCount).Split("ÿ")
