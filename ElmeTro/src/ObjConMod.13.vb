@@ -202,7 +202,7 @@ Partial Module ObjConMod
                                             End If
                                         ElseIf FieldName.ToUpper = "NARRATION1" Then
                                             Try
-                                                dr(k) = write2.getElementsByTagName("ALLLEDGERENTRIES.LIST/NARRATION").item(j).text
+                                                dr(k) = xn2.item(j).selectSingleNode("NARRATION").text
                                             Catch ex As Exception
                                                 dr(k) = ""
                                             End Try

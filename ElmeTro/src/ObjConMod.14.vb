@@ -137,9 +137,10 @@ Partial Module ObjConMod
                                     ' list is processed.
                                     Application.DoEvents()
                                     ' Vouchers whose narration starts with the marker are skipped.
-                                    ' A missing NARRATION or VOUCHERNUMBER node throws, and the
-                                    ' catch below drops that voucher.
-                                    If Strings.Left(olist.item(i).selectNodes("NARRATION").item(0).text, NarrationHeader.Length) <> NarrationHeader Then
+                                    ' A voucher without a NARRATION node is kept. A missing
+                                    ' VOUCHERNUMBER node throws, and the catch below drops that
+                                    ' voucher.
+                                    If olist.item(i).selectNodes("NARRATION").length = 0 OrElse Strings.Left(olist.item(i).selectNodes("NARRATION").item(0).text, NarrationHeader.Length) <> NarrationHeader Then
                                         Dim sNodes() As TreeNode = MainMDIForm.TvCompany.Nodes.Find(UserID & "#" & GetUserID(.selectSingleNode("VOUCHER/PARTYLEDGERNAME").text, dtRoaster, "LedgerName", UserID), True)
                                         ' This compares the dates as strings, so the order holds
                                         ' only for fixed-width formats such as yyyyMMdd. When it

@@ -126,11 +126,12 @@ Partial Module ObjConMod
                                         ElseIf TmpColName.ToUpper = "NARRATION" Then
                                             Try
                                                 ' Narration and reference are joined by "ÿ". If
-                                                ' either node is missing, the whole cell is left
-                                                ' empty.
+                                                ' REFERENCE is missing, the narration is kept with
+                                                ' an empty reference.
                                                 nrow(i) = xn.item(v).selectNodes(TmpColName).item(0).text & "ÿ" & "Reference No:" & xn.item(v).selectNodes("REFERENCE").item(0).text
                                             Catch ex As Exception
                                                 nrow(i) = ""
+                                                If xn.item(v).selectNodes(TmpColName).length > 0 Then nrow(i) = xn.item(v).selectNodes(TmpColName).item(0).text & "ÿ" & "Reference No:"
                                             End Try
                                         Else
                                             If TmpColName.ToUpper = "GUID" Then
@@ -230,12 +231,12 @@ Partial Module ObjConMod
                                         ElseIf TmpColName.ToUpper = "GODOWNNAME" Then
                                             Dim GodownNames As String = ""
                                             Try
-                                                ' This reads Doc, the whole voucher, so each
-                                                ' inventory entry appends every godown in the
-                                                ' voucher, followed by "þ" and a comma.
-                                                Dim msBatch As IXMLDOMNodeList = Doc.getElementsByTagName("BATCHALLOCATIONS.LIST")
+                                                ' This reads the current inventory entry, so each
+                                                ' entry appends its own godowns, followed by "þ"
+                                                ' and a comma.
+                                                Dim msBatch As IXMLDOMNodeList = yn1.item(j).selectNodes("BATCHALLOCATIONS.LIST")
                                                 For bat = 0 To msBatch.length - 1
-                                                    GodownNames = GodownNames & Doc.getElementsByTagName("BATCHALLOCATIONS.LIST").item(bat).selectNodes("GODOWNNAME").item(0).text & ","
+                                                    GodownNames = GodownNames & msBatch.item(bat).selectNodes("GODOWNNAME").item(0).text & ","
                                                 Next
                                                 GodownNames = GodownNames & "þ"
                                             Catch ex As Exception

@@ -42,6 +42,7 @@ Partial Module ObjConMod
                         Exit For
                     End If
                     RetResult = GetPartySalesVchAll(CmpName, SelectFields, strAr(i), ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank, lblLoading, IsZedSales, PreLoadXMl)
+                    If Not RetResult Then Exit For
                 Next
             End If
         Catch ex As Exception

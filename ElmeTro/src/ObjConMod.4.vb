@@ -194,9 +194,9 @@ Partial Module ObjConMod
 
             End Try
             Try
-                ' This result replaces the first call's result, so the return value reflects only
-                ' this call.
-                IsExecuted = GetPartySalesVchBusyAll(CmpName, SelectFields, "3", ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank, lblLoading, IsZedSales, PreLoadXMl, FI)
+                ' This runs only when the first call succeeded, so a failure of either call gives
+                ' False with its message in strout.
+                If IsExecuted Then IsExecuted = GetPartySalesVchBusyAll(CmpName, SelectFields, "3", ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank, lblLoading, IsZedSales, PreLoadXMl, FI)
             Catch ex As Exception
 
             End Try

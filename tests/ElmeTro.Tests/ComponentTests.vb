@@ -128,6 +128,19 @@ Public Class ComponentTests
     End Sub
 
     <Fact>
+    Public Sub GetSingleSalesVchAllGivesEachItemItsOwnGodown()
+        Dim first As Integer = Answer.IndexOf("<ALLINVENTORYENTRIES.LIST>")
+        Dim entry As String = Answer.Substring(first, Answer.IndexOf("</VOUCHER>") - first)
+        Dim batch As String = "<BATCHALLOCATIONS.LIST><GODOWNNAME>{0}</GODOWNNAME></BATCHALLOCATIONS.LIST><ACCOUNTINGALLOCATIONS.LIST>"
+        Dim twoItems As String = Answer.Replace(entry, entry.Replace("<ACCOUNTINGALLOCATIONS.LIST>", String.Format(batch, "Shop")) &
+                                                      entry.Replace("<ACCOUNTINGALLOCATIONS.LIST>", String.Format(batch, "Main Store")))
+        Dim dt As New DataTable()
+        Dim strout As String = ""
+        Assert.True(ElmeTro.ObjConMod.GetSingleSalesVchAll("Co", Fields, "Sales", "127.0.0.1:9000", "", dt, strout, "g-1", twoItems))
+        Assert.Equal("Shop,þ,Main Store,þ,", dt.Rows(0)("GODOWNNAME"))
+    End Sub
+
+    <Fact>
     Public Sub ConverToEncodeEscapesTheAmpersandAndKeepsDots()
         Assert.Equal("Sharma &amp; Sons Pvt. Ltd. 2.5mm", ElmeTro.ObjConMod.ConverToEncode("Sharma & Sons Pvt. Ltd. 2.5mm"))
     End Sub
