@@ -289,7 +289,7 @@ Partial Module ObjConMod
             Dim oProxy = New WebProxy(Url, True)
             Dim req = System.Net.WebRequest.Create(Url)
             oProxy.BypassProxyOnLocal = True
-            req.Proxy = oProxy
+            req.Proxy = WebRequest.DefaultWebProxy
 
             req.Method = "POST"
 
@@ -605,7 +605,7 @@ Partial Module ObjConMod
             Dim oProxy = New WebProxy(Url, True)
             Dim req = System.Net.WebRequest.Create(Url)
             oProxy.BypassProxyOnLocal = True
-            req.Proxy = oProxy
+            req.Proxy = WebRequest.DefaultWebProxy
 
             req.Method = "POST"
 

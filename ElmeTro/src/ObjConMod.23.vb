@@ -98,13 +98,16 @@ Partial Module ObjConMod
             accTally.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
             accTallyReader = accTally.ExecuteReader()
 
-            If accTallyReader.Read() Then
-                ' Only the first matching row is read. A NULL MapValue cannot convert to String,
-                ' so it lands in the catch and comes back as "", the same result as no row.
-                MapValue = accTallyReader.Item("MapValue")
-            End If
-
-            accTallyReader.Close()
+            Try
+                If accTallyReader.Read() Then
+                    ' Only the first matching row is read. A NULL MapValue cannot convert to String,
+                    ' so it lands in the catch and comes back as "", the same result as no row.
+                    MapValue = accTallyReader.Item("MapValue")
+                End If
+            Finally
+                accTallyReader.Close()
+                accTally.Dispose()
+            End Try
         Catch ex As Exception
             MapValue = ""
         End Try
@@ -400,7 +403,8 @@ Partial Module ObjConMod
             Dim MatchQtySt As String = "True"
 
             Try
-                If Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath) Is Nothing Then
+                Dim probeKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath)
+                If probeKey Is Nothing Then
                     regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\elmeTro", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
                     regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath, True)
 
@@ -411,6 +415,7 @@ Partial Module ObjConMod
                     regKey.SetValue(UserID & "chkMatchQty", "False")
                     regKey.Close()
                 Else
+                    probeKey.Close()
                     regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath, True)
                     Try
                         PVstatus = regKey.GetValue(UserID & "fpv")
@@ -453,6 +458,8 @@ Partial Module ObjConMod
                         regKey.SetValue(UserID & "BatchIMEI", "False")
                         regKey.SetValue(UserID & "chkZedPost", "False")
                         regKey.SetValue(UserID & "chkMatchQty", "False")
+                    Finally
+                        regKey.Close()
                     End Try
                 End If
             Catch ex As Exception

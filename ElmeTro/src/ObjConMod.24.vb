@@ -50,17 +50,7 @@ Partial Module ObjConMod
             GridExportToExcel = False
             MsgBox(ex.Message)
         Finally
-            If oExcel IsNot Nothing Then
-                Try
-                    oExcel.DisplayAlerts = False
-                    oExcel.Workbooks.Close()
-                    oExcel.Quit()
-                Catch
-                End Try
-            End If
-            ObjConMod.ReleaseObject(oSheet)
-            ObjConMod.ReleaseObject(oBook)
-            ObjConMod.ReleaseObject(oExcel)
+            QuitExcel(oExcel, oBook, oSheet)
         End Try
         Return GridExportToExcel
     End Function
@@ -88,6 +78,9 @@ Partial Module ObjConMod
     Public Function ExportToExcel(ByRef Lv As ListView, ByRef lblStatus As Label) As Boolean
         ExportToExcel = False
         Dim SaveFile1 As New SaveFileDialog
+        Dim oExcel As Excel.ApplicationClass = Nothing
+        Dim oBook As Excel.Workbook = Nothing
+        Dim oSheet As Excel.Worksheet = Nothing
 
         Try
             SaveFile1.Title = "Save Excel File"
@@ -99,9 +92,7 @@ Partial Module ObjConMod
             End If
 
             lblStatus.Text = "Exporting..."
-            Dim oExcel As New Excel.ApplicationClass
-            Dim oBook As Excel.Workbook
-            Dim oSheet As Excel.Worksheet
+            oExcel = New Excel.ApplicationClass
 
             oExcel.Workbooks.Add()
             oBook = oExcel.ActiveWorkbook
@@ -141,22 +132,33 @@ Partial Module ObjConMod
             oBook.SaveAs(SaveFile1.FileName, Missing.Value, Missing.Value, Missing.Value, Missing.Value, _
                          Missing.Value, Excel.XlSaveAsAccessMode.xlNoChange, Missing.Value, _
                          Missing.Value, Missing.Value, Missing.Value, Missing.Value)
-            oExcel.Workbooks.Close()
-            oExcel.Quit()
 
             ExportToExcel = True
             lblStatus.Text = "Exported to " & SaveFile1.FileName
-
-            ReleaseObject(oSheet)
-            ReleaseObject(oBook)
-            ReleaseObject(oExcel)
         Catch ex As Exception
             lblStatus.Text = "Export Failed."
             ExportToExcel = False
             MsgBox(ex.Message)
+        Finally
+            QuitExcel(oExcel, oBook, oSheet)
         End Try
         ExportToExcel = ExportToExcel
     End Function
+
+    ''' <summary>Closes Excel's workbooks without asking, quits it and releases its objects.</summary>
+    Private Sub QuitExcel(ByVal oExcel As Microsoft.Office.Interop.Excel.Application, ByVal oBook As Object, ByVal oSheet As Object)
+        If oExcel IsNot Nothing Then
+            Try
+                oExcel.DisplayAlerts = False
+                oExcel.Workbooks.Close()
+                oExcel.Quit()
+            Catch
+            End Try
+        End If
+        ReleaseObject(oSheet)
+        ReleaseObject(oBook)
+        ReleaseObject(oExcel)
+    End Sub
 
     Private Sub ReleaseObject(ByVal o As Object)
         Try
@@ -231,6 +233,7 @@ Partial Module ObjConMod
             End If
             dr.Close()
         Catch ex As Exception
+            If dr IsNot Nothing Then dr.Close()
             ItemName = ""
         End Try
         Return ItemName

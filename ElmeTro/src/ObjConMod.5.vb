@@ -25,12 +25,13 @@ Partial Module ObjConMod
             ' A caller-supplied FI is reused without reopening the database. Because FI is ByRef,
             ' a newly created one is handed back for later calls.
             If FI Is Nothing Then
-                FI = CreateObject("Busy2L" & x(1) & ".CFixedInterface")
+                Dim NewFI As Object = CreateObject("Busy2L" & x(1) & ".CFixedInterface")
                 If x(0).ToLower = "msaccess" Then
-                    FI.OpenDB(x(2), x(3), x(7))
+                    NewFI.OpenDB(x(2), x(3), x(7))
                 Else
-                    FI.OpenCSDB(x(2), x(4), x(5), x(6), x(7))
+                    NewFI.OpenCSDB(x(2), x(4), x(5), x(6), x(7))
                 End If
+                FI = NewFI
             End If
 
             Dim cmd As String

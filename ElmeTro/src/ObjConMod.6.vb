@@ -20,12 +20,13 @@ Partial Module ObjConMod
             Dim j As Integer = 0
             Dim qrt As Long = 0
             If FI Is Nothing Then
-                FI = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
+                Dim NewFI As Object = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
                 If Datatype.ToLower = "msaccess" Then
-                    FI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
+                    NewFI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
                 Else
-                    FI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
+                    NewFI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
                 End If
+                FI = NewFI
             End If
 
             If Datatype.ToLower <> "msaccess" Then
@@ -102,12 +103,13 @@ Nextline:
             Dim j As Integer = 0
             Dim qrt As Long = 0
             If FI Is Nothing Then
-                FI = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
+                Dim NewFI As Object = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
                 If Datatype.ToLower = "msaccess" Then
-                    FI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
+                    NewFI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
                 Else
-                    FI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
+                    NewFI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
                 End If
+                FI = NewFI
             End If
             qry = "Update " & TbName & Conditions
 
@@ -147,12 +149,13 @@ Nextline:
             Dim j As Integer = 0
             Dim qrt As Long = 0
             If FI Is Nothing Then
-                FI = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
+                Dim NewFI As Object = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
                 If Datatype.ToLower = "msaccess" Then
-                    FI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
+                    NewFI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
                 Else
-                    FI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
+                    NewFI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
                 End If
+                FI = NewFI
             End If
 
             Dim result As String = ""

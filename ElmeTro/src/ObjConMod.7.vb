@@ -86,6 +86,7 @@ Partial Module ObjConMod
             Try
             Catch ex1 As Exception
             End Try
+            FI = Nothing
             ExecuteVoucherXMLInBusy = False
             StrOut = "Please check Busy."
             Exit Function

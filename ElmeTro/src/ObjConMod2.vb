@@ -26,14 +26,15 @@ Partial Module ObjConMod
             ' FI is ByRef and is created and opened only when Nothing, so a caller can pass the
             ' same opened object back on later calls.
             If FI Is Nothing Then
-                FI = CreateObject("Busy2L" & param(1) & ".CFixedInterface")
+                Dim NewFI As Object = CreateObject("Busy2L" & param(1) & ".CFixedInterface")
                 ' Only "msaccess" (any case) opens a file database; every other value takes the
                 ' client-server path.
                 If param(0).ToLower = "msaccess" Then
-                    FI.OpenDB(param(2), param(3), param(7))
+                    NewFI.OpenDB(param(2), param(3), param(7))
                 Else
-                    FI.OpenCSDB(param(2), param(4), param(5), param(6), param(7))
+                    NewFI.OpenCSDB(param(2), param(4), param(5), param(6), param(7))
                 End If
+                FI = NewFI
             End If
 
             ' Only the first 8 characters are read, as yyyyMMdd. A shorter or non-date string
@@ -71,13 +72,17 @@ Partial Module ObjConMod
             Dim RsX As DAO.Recordset = FI.GetRecordset(SqlX)
             Dim VchList As String = ""
             ' MoveFirst is skipped on an empty recordset, where DAO would raise an error.
-            If RsX.RecordCount > 0 Then
-                RsX.MoveFirst()
-                Do While RsX.EOF = False
-                    VchList &= FI.GetVchXML(Trim(RsX.Fields("Vchcode").Value))
-                    RsX.MoveNext()
-                Loop
-            End If
+            Try
+                If RsX.RecordCount > 0 Then
+                    RsX.MoveFirst()
+                    Do While RsX.EOF = False
+                        VchList &= FI.GetVchXML(Trim(RsX.Fields("Vchcode").Value))
+                        RsX.MoveNext()
+                    Loop
+                End If
+            Finally
+                RsX.Close()
+            End Try
             Dim XmlStr As String = ""
             XmlStr = "<ENVELOP>" & VchList & "</ENVELOP>"
             RetStr = XmlStr

@@ -11,7 +11,7 @@ Public Class frmSetting
             Dim dt As New DataTable("dtSetting")
             Dim ErrMsg As String = ""
             txtLedgerID.Text = LedgerID.Text
-            If PullData(ConverToEncode(Me.Text), "Ledger", lblIpAdd.Text, "$Name,$Narration", "$Parent=" & Chr(34) & "Sundry Creditors" & Chr(34) & " or $Parent=" & Chr(34) & "Sundry Debtors" & Chr(34) & " and $Name=" & Chr(34) & lblCompanyName.Text & Chr(34) & "", dt, ErrMsg, "", "", lblPortNo.Text, "") = False Then
+            If PullData(ConverToEncode(Me.Text), "Ledger", lblIpAdd.Text, "$Name,$Narration", "($Parent=" & Chr(34) & "Sundry Creditors" & Chr(34) & " or $Parent=" & Chr(34) & "Sundry Debtors" & Chr(34) & ") and $Name=" & Chr(34) & lblCompanyName.Text & Chr(34) & "", dt, ErrMsg, "", "", lblPortNo.Text, "") = False Then
                 Exit Sub
             End If
             ' When no ledger matches, the list is left as it was and the settings panel is not
