@@ -63,7 +63,7 @@ Partial Public Class FrmBusy
 
             ' Only the message text is URL-encoded, so quotes and newlines typed by the user
             ' cannot break this hand-built JSON.
-            outMessage = "{""msgid"":""" & msgid & """,""from"":""" & CmbCompany.Text & """,""to"":""" & lblSendToParty.Tag & """,""vtype"":""message"",""message"":""" & UrlEncode(txtOutboxMessage.Text) & """,""fromuser"":""" & txtUserID.Text & """}"
+            outMessage = "{""msgid"":""" & msgid & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & lblSendToParty.Tag & """,""vtype"":""message"",""message"":""" & UrlEncode(txtOutboxMessage.Text) & """,""fromuser"":""" & txtUserID.Text & """}"
             ' Only non-numeric recipient tags get an encrypted payload. Numeric tags are sent as
             ' plain JSON.
             If Not IsNumeric(lblSendToParty.Tag) Then outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
@@ -100,7 +100,7 @@ Partial Public Class FrmBusy
             drRecv = ObjConMod.dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerID='" & ToParty.Replace("'", "''") & "'")
             If drRecv.Length = 0 Then Exit Sub
             JidRecv = ToParty & "@" & Srvr
-            urMessage = "{""msgid"":""" & msgid & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""socket""" & ",""subject"":""" & Remark & """" & "}"
+            urMessage = "{""msgid"":""" & msgid & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""socket""" & ",""subject"":""" & Remark & """" & "}"
             ' Unlike SendMessage, this payload is always encrypted.
             urMessage = ObjConMod.EncryptWithKey(urMessage, ShKey)
             If xmpp.Authenticated And IsInternetOn() Then

@@ -36,7 +36,7 @@ Partial Public Class FrmODBC
             JidRecv = ToParty & "@" & Srvr
             ' JSON is built by concatenation, so the values must not contain double quotes or
             ' backslashes. The vtype is upper-cased.
-            OutStr = "{""msgid"":""" & msgID & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""socket"",""subject"":""" & Remark & """}"
+            OutStr = "{""msgid"":""" & msgID & """,""from"":" & JsonText(CmbCompany.Text) & ",""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""socket"",""subject"":""" & Remark & """}"
             OutStr = ObjConMod.EncryptWithKey(OutStr, ShKey)
             ' Uses And, not AndAlso, so IsInternetOn is called even when not authenticated.
             If xmpp.Authenticated = True And ObjConMod.IsInternetOn() Then

@@ -25,7 +25,7 @@ Partial Public Class FrmODBC
             Dim i As Integer = 0
 
             If File.Exists(vuoucherInbox) Then
-                Dim filereader As StreamReader = New StreamReader(vuoucherInbox)
+                Using filereader As New StreamReader(vuoucherInbox)
 
                 Do While filereader.Peek() <> -1
 
@@ -59,7 +59,7 @@ Partial Public Class FrmODBC
 
                     End If
                 Loop
-                filereader.Close()
+                End Using
 
             End If
         Catch ex As Exception

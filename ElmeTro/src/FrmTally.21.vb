@@ -154,7 +154,7 @@ Partial Public Class FrmTally
             JidRecv = lblSendToParty.Tag & "@" & Srvr
             ' The message text is URL-encoded so quotes and line breaks cannot break the
             ' hand-built JSON.
-            outMessage = "{""msgid"":""" & MsgID & """,""from"":""" & CmbCompany.Text & """,""to"":""" & lblSendToParty.Tag & """,""vtype"":""" & "message" & """,""message"":""" & System.Web.HttpUtility.UrlEncode(txtOutboxMessage.Text) & """,""fromuser"":""" & txtUserID.Text & """}"
+            outMessage = "{""msgid"":""" & MsgID & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & lblSendToParty.Tag & """,""vtype"":""" & "message" & """,""message"":""" & System.Web.HttpUtility.UrlEncode(txtOutboxMessage.Text) & """,""fromuser"":""" & txtUserID.Text & """}"
             ' Numeric party ids receive plain JSON, and all others receive it encrypted with
             ' ShKey. SendMessageFromSocket encrypts in every case.
             If Not IsNumeric(lblSendToParty.Tag) Then
@@ -205,7 +205,7 @@ Partial Public Class FrmTally
             Dim DRS As DataRow() = dtRoaster.Select("CompanyID='" & Replace(txtUserID.Text, "'", "''") & "' and LedgerID='" & Replace(ToParty, "'", "''") & "'")
             If DRS.Length = 0 Then Exit Sub
             JidRecv = ToParty & "@" & Srvr
-            outMessage = "{""msgid"":""" & msgid & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""socket"",""subject"":""" & Remark & """}"
+            outMessage = "{""msgid"":""" & msgid & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""socket"",""subject"":""" & Remark & """}"
 
             outMessage = EncryptWithKey(outMessage, ShKey)
 

@@ -15,7 +15,7 @@ Partial Public Class FrmTally
             Dim FileName As String = LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
             Dim rCount As Integer = 0
             If System.IO.File.Exists(FileName) = True Then
-                Dim file As System.IO.StreamReader = New System.IO.StreamReader(FileName)
+                Using file As New System.IO.StreamReader(FileName)
                 ' Peek returns -1 only at end of stream, so every line, including the last, is
                 ' read.
                 While file.Peek <> -1
@@ -185,7 +185,7 @@ Partial Public Class FrmTally
 
                     End If
                 End While
-                file.Close()
+                End Using
             End If
 
         Catch ex As Exception

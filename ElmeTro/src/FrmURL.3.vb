@@ -21,7 +21,7 @@ Partial Public Class FrmURL
                 Exit Sub
             End If
             JidRecv = ToParty & "@" & Srvr
-            tempjson = "{""msgid"":""" & msgID & """,""from"":""" & CmbCompany.Text & """,""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""" & "socket" & """,""subject"":""" & Remark & """}"
+            tempjson = "{""msgid"":""" & msgID & """,""from"":" & Newtonsoft.Json.JsonConvert.ToString(CmbCompany.Text) & ",""to"":""" & ToParty & """,""vtype"":""" & vType.ToUpper & """,""message"":""" & MsgStr & """,""sendby"":""" & "socket" & """,""subject"":""" & Remark & """}"
 
             tempjson = ObjConMod.EncryptWithKey(tempjson, ShKey)
 

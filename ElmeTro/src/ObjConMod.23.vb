@@ -164,6 +164,7 @@ Partial Module ObjConMod
                     ' so this can be called from a non-UI thread. Any failure of the call is
                     ' ignored.
                     MainMDIForm.TvCompany.Invoke(UpdateTreeDelegate, tree, treemain(0))
+                    AdRoasterTreeView = True
                     Windows.Forms.Application.DoEvents()
                 Catch ex As Exception
 

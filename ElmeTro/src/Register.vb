@@ -346,6 +346,7 @@ Public Class Register
         If objMaster.emailaddresscheck(email) Then
             PictureBox2.Visible = True
         Else
+            PictureBox2.Visible = False
             TxtfEmail.BackColor = Color.Yellow
         End If
 

@@ -190,11 +190,11 @@ Public Class RsCompany
                                             End If
 
                                             Dim softPath As String = IIf(CmbSoftware.Text.ToLower = "busy", CmbDataType.Text & "þ" & cmbBusyVersion.Text & "þ" & txtBusyAppPath.Text & "þ" & txtBusyDataPath.Text & "þ" & txtServerIpBusy.Text & "þ" & txtServerUserBusy.Text & "þ" & txtServerPwdBusy.Text & "þ" & TxtName.SelectedValue, TxtIp.Text & ":" & txtPort.Text)
-                                            MainModule.jsonString = "{""reqtype"":""register"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""compname"":""" & TxtName.Text.Trim & """,""contactto"":""" & TxtContactTo.Text & """,""address"":""" & TxtAddress.Text & """,""emailid"":""" & TxtEmail.Text & """,""phoneno"":""" & TxtPhNo.Text & """,""mobileno"":""" & IIf(Val(TxtMobileNo.Text) > 0, cmbISDCode.Text & TxtMobileNo.Text, "") & """,""website"":""" & TxtWebsite.Text & """,""countrycode"":""" & CmbCountry.SelectedValue & """,""statecode"":""" & CmbState.SelectedValue & """,""citycode"":""" & CmbCity.SelectedValue & """,""tinno"":""" & TxtTinNo.Text & """,""panno"":""" & TxtPanNo.Text & """,""stno"":""" & TxtSTN.Text & """,""softtype"":""" & IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text) & """,""softpath"":""" & softPath.Replace("\", "\\") & """,""isshare"":""" & IIf(ChkShare.Checked, "Y", "N") & """,""imei"":""" & "" & """,""ipaddress"":""" & objMain.GetIPAddress & """,""macaddress"":""" & objMain.getMacAddress & """,""actvcode"":""" & txtActvCode.Text.ToLower & """,""software"":""" & IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text) & """,""dsn"":""" & IIf(pnlUrl.Visible = True, txtUrl.Text, txtDsnName.Text) & """,""dsnid"":""" & If(pnlUrl.Visible = True, cmbMethod.Text, txtDsnUID.Text) & """,""dsnpwd"":""" & txtDSNPwd.Text & """,""frmbooksdate"":""" & txtBooksFrom.Text & """}"
+                                            MainModule.jsonString = "{""reqtype"":""register"",""userid"":""" & JsonText(ObjConMod.GlobleEMail) & """,""passwd"":""" & JsonText(ObjConMod.GloblePass) & """,""compname"":""" & JsonText(TxtName.Text.Trim) & """,""contactto"":""" & JsonText(TxtContactTo.Text) & """,""address"":""" & JsonText(TxtAddress.Text) & """,""emailid"":""" & JsonText(TxtEmail.Text) & """,""phoneno"":""" & JsonText(TxtPhNo.Text) & """,""mobileno"":""" & IIf(Val(TxtMobileNo.Text) > 0, JsonText(cmbISDCode.Text & TxtMobileNo.Text), "") & """,""website"":""" & JsonText(TxtWebsite.Text) & """,""countrycode"":""" & CmbCountry.SelectedValue & """,""statecode"":""" & CmbState.SelectedValue & """,""citycode"":""" & CmbCity.SelectedValue & """,""tinno"":""" & JsonText(TxtTinNo.Text) & """,""panno"":""" & JsonText(TxtPanNo.Text) & """,""stno"":""" & JsonText(TxtSTN.Text) & """,""softtype"":""" & IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text) & """,""softpath"":""" & JsonText(softPath) & """,""isshare"":""" & IIf(ChkShare.Checked, "Y", "N") & """,""imei"":""" & "" & """,""ipaddress"":""" & objMain.GetIPAddress & """,""macaddress"":""" & objMain.getMacAddress & """,""actvcode"":""" & JsonText(txtActvCode.Text.ToLower) & """,""software"":""" & IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text) & """,""dsn"":""" & JsonText(If(pnlUrl.Visible = True, txtUrl.Text, txtDsnName.Text)) & """,""dsnid"":""" & JsonText(If(pnlUrl.Visible = True, cmbMethod.Text, txtDsnUID.Text)) & """,""dsnpwd"":""" & JsonText(txtDSNPwd.Text) & """,""frmbooksdate"":""" & JsonText(txtBooksFrom.Text) & """}"
                                             ' The request is encrypted, and the reply is decrypted
                                             ' with the same key before parsing. A send, decrypt or
-                                            ' parse failure falls into the empty Catch, so no
-                                            ' message is shown and the dialog stays open.
+                                            ' parse failure falls into the Catch, which shows it,
+                                            ' and the dialog stays open.
                                             MainModule.result_post = MainModule.objMaster.SendRequest(ObjConMod.EncryptWithKey(MainModule.jsonString, "YOUR_ENCRYPTION_KEY"))
                                             MainModule.readingJson = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(MainModule.result_post, "YOUR_ENCRYPTION_KEY"))
                                             ' ToString on a JSON string token keeps its quotes, so
@@ -247,8 +247,17 @@ Public Class RsCompany
                 TxtName.Focus()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Escapes a value for a JSON string literal built by hand, e.g. a"b becomes a\"b.
+    ''' </summary>
+    Private Function JsonText(ByVal s As String) As String
+        Dim q As String = Newtonsoft.Json.JsonConvert.ToString(If(s, ""))
+        Return q.Substring(1, q.Length - 2)
+    End Function
 
     Public Sub AdNewNodeCompany(ByVal UserID As String, ByVal CompanyName As String, ByVal UrlPort As String, ByRef tv As TreeView, ByRef FrmSource As Form)
         Try
@@ -519,6 +528,7 @@ Public Class RsCompany
         Try
             Dim odbcCon As New System.Data.Odbc.OdbcConnection(connectionString)
             odbcCon.Open()
+            odbcCon.Close()
             Button4.Text = "OK"
             pnlOdbc.Enabled = False
             BtnSubmit.Enabled = True
@@ -526,7 +536,7 @@ Public Class RsCompany
             MsgBox("Please check DSN.")
             TxtName.Focus()
             BtnSubmit.Enabled = False
-            Button1.Text = "Retry"
+            Button4.Text = "Retry"
         End Try
     End Sub
 
@@ -541,6 +551,7 @@ Public Class RsCompany
                 pnlConfig.Visible = True
                 pnlTally.Visible = True
                 pnlOdbc.Visible = False
+                pnlUrl.Visible = False
                 BtLoadCompany.Visible = True
                 BtLoadCompany.Enabled = True
                 ' Tally names must come from the loaded list, while ODBC and URL allow free text.
@@ -565,6 +576,7 @@ Public Class RsCompany
                 grpConfigure.Visible = False
                 pnlTally.Visible = False
                 pnlOdbc.Visible = True
+                pnlUrl.Visible = False
                 BtLoadCompany.Visible = False
                 BtLoadCompany.Enabled = False
                 TxtName.DropDownStyle = ComboBoxStyle.DropDown
