@@ -27,7 +27,7 @@ Partial Module ObjConMod
                         ' Every call fills the same dt, and RetResult stays True only if every
                         ' voucher type succeeds. The first failure ends the loop, so strout keeps
                         ' its message.
-                        RetResult = GetPartySalesVchAll(CmpName, SelectFields, dtVchType.Rows(i).Item(0).ToString(), ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank, lblLoading, IsZedSales, PreLoadXMl) And RetResult
+                        RetResult = GetPartySalesVchAll(CmpName, SelectFields, dtVchType.Rows(i).Item(0).ToString(), ServerIp, LedgerName, dt, strout, FrmDate, ToDate, UserID, dtBank, lblLoading, IsZedSales, PreLoadXMl)
                         If Not RetResult Then Exit For
                     Next
                 Else
