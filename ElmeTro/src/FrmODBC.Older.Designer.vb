@@ -1,82 +1,75 @@
-Imports System.Data.SqlClient
-Imports System.Data.SQLite
-Imports Microsoft.VisualBasic
-Imports System.Data.Odbc
-Imports System.Drawing.Graphics
-Imports System.Object
-
-
-Partial Public Class FrmODBC
+Partial Class FrmODBC
     Inherits System.Windows.Forms.Form
 
-#Region "Form Initialize Component"
-
-    <System.Diagnostics.DebuggerStepThrough()> _
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmODBC))
-        Me.Label3 = New System.Windows.Forms.Label
-        Me.txtPwd = New System.Windows.Forms.TextBox
-        Me.Label5 = New System.Windows.Forms.Label
-        Me.txtIpAdd = New System.Windows.Forms.TextBox
-        Me.pnlBorder = New System.Windows.Forms.Panel
-        Me.Panel2 = New System.Windows.Forms.Panel
-        Me.TabControl1 = New System.Windows.Forms.TabControl
-        Me.tbNotification = New System.Windows.Forms.TabPage
-        Me.LvNotification = New System.Windows.Forms.ListView
-        Me.tbSent = New System.Windows.Forms.TabPage
-        Me.LvVoucherOutbox = New System.Windows.Forms.ListView
-        Me.tbInbox = New System.Windows.Forms.TabPage
-        Me.LvVoucherInbox = New System.Windows.Forms.ListView
-        Me.tbMessage = New System.Windows.Forms.TabPage
-        Me.pnlInboxMessage = New System.Windows.Forms.Panel
-        Me.txtInboxMessage = New System.Windows.Forms.RichTextBox
-        Me.Panel5 = New System.Windows.Forms.Panel
-        Me.LinkLabel2 = New System.Windows.Forms.LinkLabel
-        Me.LinkLabel1 = New System.Windows.Forms.LinkLabel
-        Me.lblSendToParty = New System.Windows.Forms.Label
-        Me.pnlSendMessage = New System.Windows.Forms.Panel
-        Me.Panel4 = New System.Windows.Forms.Panel
-        Me.txtOutboxMessage = New System.Windows.Forms.RichTextBox
-        Me.Panel3 = New System.Windows.Forms.Panel
-        Me.Button8 = New System.Windows.Forms.Button
-        Me.btSendMessage = New System.Windows.Forms.Button
-        Me.pnlFriendList = New System.Windows.Forms.Panel
-        Me.LvFriendListMessage = New System.Windows.Forms.ListView
-        Me.Panel1 = New System.Windows.Forms.Panel
-        Me.GroupBox2 = New System.Windows.Forms.GroupBox
-        Me.Label8 = New System.Windows.Forms.Label
-        Me.btVerify = New System.Windows.Forms.Button
-        Me.txtAccID = New System.Windows.Forms.TextBox
-        Me.GroupBox1 = New System.Windows.Forms.GroupBox
-        Me.Label7 = New System.Windows.Forms.Label
-        Me.lblConnectionState = New System.Windows.Forms.Label
-        Me.lblCmpName = New System.Windows.Forms.Label
-        Me.cmbStatus = New System.Windows.Forms.ComboBox
-        Me.Label1 = New System.Windows.Forms.Label
-        Me.Button1 = New System.Windows.Forms.Button
-        Me.CmbCompany = New System.Windows.Forms.ComboBox
-        Me.txtPort = New System.Windows.Forms.TextBox
-        Me.Button5 = New System.Windows.Forms.Button
-        Me.GroupBox3 = New System.Windows.Forms.GroupBox
-        Me.txtUserID = New System.Windows.Forms.TextBox
-        Me.pnlFooter = New System.Windows.Forms.Panel
-        Me.Label15 = New System.Windows.Forms.Label
-        Me.lblPublicToken = New System.Windows.Forms.Label
-        Me.lblPwd = New System.Windows.Forms.Label
-        Me.lblUid = New System.Windows.Forms.Label
-        Me.lblDsnName = New System.Windows.Forms.Label
-        Me.Label4 = New System.Windows.Forms.Label
-        Me.Label11 = New System.Windows.Forms.Label
-        Me.Label2 = New System.Windows.Forms.Label
-        Me.LvVoucherDetailSalesInbox = New FlexCell.Grid
-        Me.pnlAlert = New System.Windows.Forms.Panel
-        Me.lblCompanyName = New System.Windows.Forms.TextBox
-        Me.Label14 = New System.Windows.Forms.Label
-        Me.Label13 = New System.Windows.Forms.Label
-        Me.Button11 = New System.Windows.Forms.Button
-        Me.Button10 = New System.Windows.Forms.Button
-        Me.Button9 = New System.Windows.Forms.Button
-        Me.lblAlertMessage = New System.Windows.Forms.Label
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.txtPwd = New System.Windows.Forms.TextBox()
+        Me.Label5 = New System.Windows.Forms.Label()
+        Me.txtIpAdd = New System.Windows.Forms.TextBox()
+        Me.pnlBorder = New System.Windows.Forms.Panel()
+        Me.Panel2 = New System.Windows.Forms.Panel()
+        Me.TabControl1 = New System.Windows.Forms.TabControl()
+        Me.tbNotification = New System.Windows.Forms.TabPage()
+        Me.LvNotification = New System.Windows.Forms.ListView()
+        Me.tbSent = New System.Windows.Forms.TabPage()
+        Me.LvVoucherOutbox = New System.Windows.Forms.ListView()
+        Me.tbInbox = New System.Windows.Forms.TabPage()
+        Me.LvVoucherInbox = New System.Windows.Forms.ListView()
+        Me.tbMessage = New System.Windows.Forms.TabPage()
+        Me.pnlInboxMessage = New System.Windows.Forms.Panel()
+        Me.txtInboxMessage = New System.Windows.Forms.RichTextBox()
+        Me.Panel5 = New System.Windows.Forms.Panel()
+        Me.LinkLabel2 = New System.Windows.Forms.LinkLabel()
+        Me.LinkLabel1 = New System.Windows.Forms.LinkLabel()
+        Me.lblSendToParty = New System.Windows.Forms.Label()
+        Me.pnlSendMessage = New System.Windows.Forms.Panel()
+        Me.Panel4 = New System.Windows.Forms.Panel()
+        Me.txtOutboxMessage = New System.Windows.Forms.RichTextBox()
+        Me.Panel3 = New System.Windows.Forms.Panel()
+        Me.Button8 = New System.Windows.Forms.Button()
+        Me.btSendMessage = New System.Windows.Forms.Button()
+        Me.pnlFriendList = New System.Windows.Forms.Panel()
+        Me.LvFriendListMessage = New System.Windows.Forms.ListView()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.Label8 = New System.Windows.Forms.Label()
+        Me.btVerify = New System.Windows.Forms.Button()
+        Me.txtAccID = New System.Windows.Forms.TextBox()
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.Label7 = New System.Windows.Forms.Label()
+        Me.lblConnectionState = New System.Windows.Forms.Label()
+        Me.lblCmpName = New System.Windows.Forms.Label()
+        Me.cmbStatus = New System.Windows.Forms.ComboBox()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.Button1 = New System.Windows.Forms.Button()
+        Me.CmbCompany = New System.Windows.Forms.ComboBox()
+        Me.txtPort = New System.Windows.Forms.TextBox()
+        Me.Button5 = New System.Windows.Forms.Button()
+        Me.GroupBox3 = New System.Windows.Forms.GroupBox()
+        Me.txtUserID = New System.Windows.Forms.TextBox()
+        Me.pnlFooter = New System.Windows.Forms.Panel()
+        Me.Label15 = New System.Windows.Forms.Label()
+        Me.lblPublicToken = New System.Windows.Forms.Label()
+        Me.lblPwd = New System.Windows.Forms.Label()
+        Me.lblUid = New System.Windows.Forms.Label()
+        Me.lblDsnName = New System.Windows.Forms.Label()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.Label11 = New System.Windows.Forms.Label()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.LvVoucherDetailSalesInbox = New FlexCell.Grid()
+        Me.pnlAlert = New System.Windows.Forms.Panel()
+        Me.lblCompanyName = New System.Windows.Forms.TextBox()
+        Me.Label14 = New System.Windows.Forms.Label()
+        Me.Label13 = New System.Windows.Forms.Label()
+        Me.Button11 = New System.Windows.Forms.Button()
+        Me.Button10 = New System.Windows.Forms.Button()
+        Me.Button9 = New System.Windows.Forms.Button()
+        Me.lblAlertMessage = New System.Windows.Forms.Label()
         Me.pnlBorder.SuspendLayout()
         Me.Panel2.SuspendLayout()
         Me.TabControl1.SuspendLayout()
@@ -620,7 +613,7 @@ Partial Public Class FrmODBC
         Me.Label15.Name = "Label15"
         Me.Label15.Size = New System.Drawing.Size(202, 12)
         Me.Label15.TabIndex = 63
-        Me.Label15.Text = "ElmeTro Version 4.1 - For ODBC"
+        Me.Label15.Text = "ElmeTro Version 1.5 - For ODBC"
         Me.Label15.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
         'lblPublicToken
@@ -703,7 +696,6 @@ Partial Public Class FrmODBC
         '
         Me.LvVoucherDetailSalesInbox.AutoRedraw = False
         Me.LvVoucherDetailSalesInbox.CheckedImage = CType(resources.GetObject("LvVoucherDetailSalesInbox.CheckedImage"), System.Drawing.Bitmap)
-        Me.LvVoucherDetailSalesInbox.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.LvVoucherDetailSalesInbox.Location = New System.Drawing.Point(8, 66)
         Me.LvVoucherDetailSalesInbox.MultiSelect = False
         Me.LvVoucherDetailSalesInbox.Name = "LvVoucherDetailSalesInbox"
@@ -743,8 +735,9 @@ Partial Public Class FrmODBC
         Me.Label14.Name = "Label14"
         Me.Label14.Size = New System.Drawing.Size(335, 52)
         Me.Label14.TabIndex = 5
-        Me.Label14.Text = "Please ensure that partyname should match exactly with " & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "ledgername in compan" & _
-            "y." & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Would you like to add ?"
+        Me.Label14.Text = "Please ensure that partyname should match exactly with " & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "ledgern" & _
+            "ame in company." & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Would yo" & _
+            "u like to add ?"
         '
         'Label13
         '
@@ -844,7 +837,5 @@ Partial Public Class FrmODBC
         Me.PerformLayout()
 
     End Sub
-
-#End Region
 
 End Class

@@ -1,4 +1,0 @@
-Partial Class FrmTally
-    Inherits System.Windows.Forms.Form
-
-End Class
