@@ -276,7 +276,7 @@ Partial Public Class FrmTally
         If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
-    Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+    Private Sub FrmTally_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked

@@ -23,7 +23,7 @@ Partial Public Class FrmTally
     ''' Holding Ctrl cancels the close, and CloseCurrentForm then does not run, so the chat
     ''' connection stays open while the window stays open.
     ''' </summary>
-    Private Sub FrmQuery_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FrmTally_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If My.Computer.Keyboard.CtrlKeyDown Then
             e.Cancel = True
         Else
@@ -36,7 +36,7 @@ Partial Public Class FrmTally
         xmpp.Close()
     End Sub
 
-    Private Sub FrmQuery_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FrmTally_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Try
             If e.KeyCode = Keys.Escape Then
                 ' The friend list takes the inbox panel's width before that panel is set to 0, so
@@ -85,7 +85,7 @@ Partial Public Class FrmTally
         End Try
     End Sub
 
-    Private Sub FrmQuery_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmTally_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Any exception ends the load at that point, and the steps after it, such as loading
         ' vouchers and BringToFront, are skipped; the error message is shown to the user.
         Try

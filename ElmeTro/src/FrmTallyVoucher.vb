@@ -370,7 +370,7 @@ p1:
 
     End Sub
 
-    Private Sub FrmTallyVoucher_MinimumSizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub FrmTallyVoucher_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         If WindowState = FormWindowState.Minimized Then
             ShowInTaskbar = False
             Me.Hide()
