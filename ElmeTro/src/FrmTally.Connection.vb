@@ -140,9 +140,9 @@ Partial Public Class FrmTally
                 Return ""
             End If
 
-            PhraseBuilder_Thread_CheckLd()
-            PhraseBuilder_Thread()
-            PhraseBuilder_Thread_xmpp()
+            StartPartyBalanceRefresh()
+            StartVoucherPolling()
+            StartXmppKeepAlive()
 
 
             If Button1.Text = "Connected" Then Return ""

@@ -145,7 +145,7 @@ Partial Public Class FrmTally
             Next
             LoadVoucher()
             LoadNotifications()
-            PhraseBuilder_Thread_LoadFrom()
+            StartConnectAndLoadCompany()
 
             ' The prefix test is case-insensitive because of ToUpper, so "trust01" matches as well
             ' as "TRUST01".

@@ -246,7 +246,7 @@ Partial Public Class FrmTally
             If Response.Trim(""""c).ToUpper = "OK" And ObjConMod.IsInternetOn() And xmpp.Authenticated Then
                 ' "subscribed" approves the partner's request to see our presence. The following
                 ' "subscribe" asks for theirs, so presence flows both ways. They go in a Presence
-                ' of their own: p is the one PhraseBuilder3 re-sends as our status.
+                ' of their own: p is the one KeepXmppConnectionAlive re-sends as our status.
                 Dim pSub As New Presence()
                 pSub.To = New Jid(LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & UseSrvr)  'CREATING A STATUS.
                 pSub.Type = PresenceType.subscribed

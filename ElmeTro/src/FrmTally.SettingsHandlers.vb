@@ -71,7 +71,7 @@ Partial Public Class FrmTally
 
     End Sub
     Private Sub Button7_Click_2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
-        PhraseBuilder_Thread_CheckLd()
+        StartPartyBalanceRefresh()
     End Sub
     Private Sub ListView1_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ListView1.KeyDown
         If e.KeyCode = Keys.E AndAlso e.Modifiers = Keys.Control Then

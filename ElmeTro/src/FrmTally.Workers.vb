@@ -44,7 +44,7 @@ Partial Public Class FrmTally
     ''' Keeps presence alive and reconnects while the window is open; StopThread is set once it is
     ''' closed, so the loop ends with its window.
     ''' </summary>
-    Public Sub PhraseBuilder3()
+    Public Sub KeepXmppConnectionAlive()
         Try
 
             Dim StopThread As Boolean = False
@@ -85,7 +85,7 @@ Partial Public Class FrmTally
 
     End Sub
 
-    Public Sub PhraseBuilder4()
+    Public Sub ConnectAndLoadCompany()
         Try
 
             Connect()
@@ -95,11 +95,11 @@ Partial Public Class FrmTally
         End Try
 
     End Sub
-    Public Sub PhraseBuilder_Thread_xmpp()
+    Public Sub StartXmppKeepAlive()
 
         Try
 
-            Dim thread As New System.Threading.Thread(AddressOf PhraseBuilder3)
+            Dim thread As New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
             thread.Priority = Threading.ThreadPriority.Lowest
 
             thread.Start()
@@ -108,11 +108,11 @@ Partial Public Class FrmTally
         End Try
     End Sub
 
-    Public Sub PhraseBuilder_Thread_LoadFrom()
+    Public Sub StartConnectAndLoadCompany()
 
         Try
 
-            Dim thread As New System.Threading.Thread(AddressOf PhraseBuilder4)
+            Dim thread As New System.Threading.Thread(AddressOf ConnectAndLoadCompany)
             thread.Priority = Threading.ThreadPriority.Lowest
             thread.Start()
         Catch ex As Exception
@@ -124,7 +124,7 @@ Partial Public Class FrmTally
     ''' Polls vouchers every 50 seconds; when not authenticated, Exit Try skips straight to the
     ''' delay, and after an exception the next pass comes after 10 seconds.
     ''' </summary>
-    Public Sub PhraseBuilder()
+    Public Sub PollVouchers()
         Dim StopThread As Boolean = False
         Do While StopThread = False
             Try
@@ -321,9 +321,9 @@ Partial Public Class FrmTally
         GetBalance = GetBalance
     End Function
 
-    Public Sub PhraseBuilder_Thread()
+    Public Sub StartVoucherPolling()
         Try
-            Dim thread As New System.Threading.Thread(AddressOf PhraseBuilder)
+            Dim thread As New System.Threading.Thread(AddressOf PollVouchers)
             thread.Priority = Threading.ThreadPriority.Lowest
 
             thread.Start()
@@ -335,7 +335,7 @@ Partial Public Class FrmTally
     ''' <summary>
     ''' Runs once, because StopThread is set at the end of the first pass.
     ''' </summary>
-    Public Sub PhraseBuilder1()
+    Public Sub RefreshPartyBalances()
         Dim StopThread As Boolean = False
         Dim result As Boolean = False
         Try
@@ -360,7 +360,7 @@ Partial Public Class FrmTally
         End Try
     End Sub
 
-    Public Sub PhraseBuilder2()
+    Public Sub ShowUpdatingWindow()
         Dim frm As frmProcess
         Try
             frm = New frmProcess
@@ -377,9 +377,9 @@ Partial Public Class FrmTally
         End Try
     End Sub
 
-    Public Sub PhraseBuilder_Thread_Update()
+    Public Sub StartUpdatingWindow()
         Try
-            Dim thread As New System.Threading.Thread(AddressOf PhraseBuilder2)
+            Dim thread As New System.Threading.Thread(AddressOf ShowUpdatingWindow)
             thread.Priority = Threading.ThreadPriority.Lowest
             thread.SetApartmentState(Threading.ApartmentState.STA)
             ' A background thread, so it does not keep the process alive after the main form
@@ -391,9 +391,9 @@ Partial Public Class FrmTally
         End Try
     End Sub
 
-    Public Sub PhraseBuilder_Thread_CheckLd()
+    Public Sub StartPartyBalanceRefresh()
         Try
-            Dim thread As New System.Threading.Thread(AddressOf PhraseBuilder1)
+            Dim thread As New System.Threading.Thread(AddressOf RefreshPartyBalances)
             thread.Priority = Threading.ThreadPriority.Lowest
             thread.IsBackground = True
             thread.Start()

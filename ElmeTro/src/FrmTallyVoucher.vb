@@ -28,7 +28,7 @@ Public Class FrmTallyVoucher
             Button1.Enabled = True
             xmpp.PresenceGrabber.Add(New Jid(txtToUser.Text + UseSrvr), New BareJidComparer(), AddressOf PresenceCallback, Nothing)
             xmpp.MesagageGrabber.Add(New Jid(txtToUser.Text + UseSrvr), New BareJidComparer(), AddressOf MessageCallBack, Nothing)
-            PhraseBuilder_Thread()
+            StartXmppKeepAlive()
         Else
 GoTo p1
 p0:
@@ -115,7 +115,7 @@ p1:
     End Function
 
 
-    Sub PhraseBuilder()
+    Sub KeepXmppConnectionAlive()
         Dim stopthread As Boolean = False
         Dim cli As System.Net.Sockets.TcpClient
         While stopthread = False
@@ -141,8 +141,8 @@ p1:
 
     End Sub
 
-    Sub PhraseBuilder_Thread()
-        Dim SendXMl As New System.Threading.ThreadStart(AddressOf PhraseBuilder)
+    Sub StartXmppKeepAlive()
+        Dim SendXMl As New System.Threading.ThreadStart(AddressOf KeepXmppConnectionAlive)
         Dim SendXML_Thread As New System.Threading.Thread(SendXMl)
         SendXML_Thread.Priority = System.Threading.ThreadPriority.Lowest
         SendXML_Thread.Start()
