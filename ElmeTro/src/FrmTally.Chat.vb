@@ -94,25 +94,25 @@ Partial Public Class FrmTally
     End Sub
 
     Private Sub LvFriendListMessage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LvFriendListMessage.Click
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
 
     End Sub
 
     Private Sub LvFriendListMessage_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LvFriendListMessage.DoubleClick
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
     Private Sub LvFriendListMessage_ItemSelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles LvFriendListMessage.ItemSelectionChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
     Private Sub LvFriendListMessage_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LvFriendListMessage.SelectedIndexChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     ''' <summary>
     ''' Shared by the click, double-click and selection events, so history may reload several times
     ''' for one click.
     ''' </summary>
-    Private Sub LvFriendList_SingleClick()
+    Private Sub OpenSelectedPartnerChat()
         Try
             If LvFriendListMessage.SelectedItems.Count > 0 Then
                 txtInboxMessage.Text = ""

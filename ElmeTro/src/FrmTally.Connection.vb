@@ -240,7 +240,7 @@ Partial Public Class FrmTally
                     ' A subscribe from a partner already in dtRoaster for this company is approved
                     ' at once. Any other subscribe is looked up on the web API and stored as a
                     ' notification for the user to act on.
-                    Dim dr() As DataRow = dtRoaster.Select("CompanyID='" & FilterLiteral(txtUserID.Text) & "' and LedgerID='" & FilterLiteral(pres.From.User) & "'")
+                    Dim dr() As DataRow = dtRoaster.Select("CompanyID='" & EscapeFilterValue(txtUserID.Text) & "' and LedgerID='" & EscapeFilterValue(pres.From.User) & "'")
                     If dr.Length > 0 Then
                         Dim pSub As New Presence()
                         pSub.To = New Jid(pres.From.Bare)
@@ -338,7 +338,7 @@ Partial Public Class FrmTally
                         Dim compname As String = dParsed.SelectToken("compname").ToString().Replace("""", "")
                         Dim ShowText As String = compname
 
-                        Dim dr() As DataRow = dtRoaster.Select("CompanyID='" & FilterLiteral(txtUserID.Text) & "' and LedgerID='" & FilterLiteral(pres.From.User) & "'")
+                        Dim dr() As DataRow = dtRoaster.Select("CompanyID='" & EscapeFilterValue(txtUserID.Text) & "' and LedgerID='" & EscapeFilterValue(pres.From.User) & "'")
                         ' Columns are filled by position: 0 partner user, 1 own user ID, 2 company
                         ' name, 3 software. A partner already present is not added twice.
                         If dr.Length = 0 Then
@@ -419,7 +419,7 @@ Partial Public Class FrmTally
     ''' Doubles single quotes so the value stays one string literal inside a DataTable.Select
     ''' expression. Nothing becomes an empty string.
     ''' </summary>
-    Private Shared Function FilterLiteral(ByVal value As String) As String
+    Private Shared Function EscapeFilterValue(ByVal value As String) As String
         Return If(value, "").Replace("'", "''")
     End Function
 #End Region

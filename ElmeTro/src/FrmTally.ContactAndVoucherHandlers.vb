@@ -68,13 +68,13 @@ Partial Public Class FrmTally
         Else
 
             ' The ID is lowercased before lookup. Digit-only mobile numbers are unaffected.
-            populateLV(txtAccID.Text.ToLower)
+            VerifyPartner(txtAccID.Text.ToLower)
 
 
         End If
     End Sub
 
-    Private Sub populateLV(ByVal accid As String)
+    Private Sub VerifyPartner(ByVal accid As String)
         Try
             If IsNumeric(accid) = True Then
                 ' IsNumeric accepts a leading sign, so "+919812345678" still counts as numeric.

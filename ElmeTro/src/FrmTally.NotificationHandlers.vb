@@ -224,7 +224,7 @@ Partial Public Class FrmTally
         NotificationClick()
     End Sub
 
-    Private Sub NameChange(ByVal StrStatus As String)
+    Private Sub SetSelectedNotificationName(ByVal StrStatus As String)
         System.Windows.Forms.Application.DoEvents()
         LvNotification.SelectedItems.Item(0).SubItems(1).Text = StrStatus
     End Sub
@@ -234,10 +234,10 @@ Partial Public Class FrmTally
             ' Renaming the list item first means SubItems(1) holds the edited name when the roster
             ' row, tree node and message are built below.
             If LvNotification.InvokeRequired Then
-                Dim d As New NameChange_Delegate(AddressOf NameChange)
+                Dim d As New SetSelectedNotificationName_Delegate(AddressOf SetSelectedNotificationName)
                 LvNotification.BeginInvoke(d, New Object() {lblCompanyName.Text})
             Else
-                NameChange(lblCompanyName.Text)
+                SetSelectedNotificationName(lblCompanyName.Text)
             End If
             jsonString = "{""reqtype"":""addfriend"",""userid"":""" & ObjConMod.GlobleEMail & """,""passwd"":""" & ObjConMod.GloblePass & """,""requestid"":""" & txtUserID.Text & """,""friendid"":""" & LvNotification.SelectedItems.Item(0).SubItems(5).Text.ToLower & """,""friendname"":""" & lblCompanyName.Text & """}"
             Dim strPacket As String = ObjConMod.GetWebData(ObjConMod.EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ObjConMod.ApiUrl)

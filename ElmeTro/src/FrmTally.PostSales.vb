@@ -275,10 +275,10 @@ Partial Public Class FrmTally
                         ' joined by "-".
                         vDate = vDate.Substring(6, 2) & "-" & MonthName(Val(vDate.Substring(4, 2)), False) & "-" & vDate.Substring(0, 4)
                         If LvVoucherOutbox.InvokeRequired Then
-                            Dim d As New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load)
+                            Dim d As New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem)
                             LvVoucherOutbox.BeginInvoke(d, New Object() {PartyGUID, lblPartyNameSales.Text, lblVoucherTypeSales.Text, lblVDateSales.Text, lblNetAmount.Text, "", "", "", "", "", "", "", vDate, OperationID})
                         Else
-                            LvVoucherOutbox_Load(PartyGUID, lblPartyNameSales.Text, lblVoucherTypeSales.Text, lblVDateSales.Text, lblNetAmount.Text, "", "", "", "", "", "", "", vDate, OperationID)
+                            ListViewVoucherOutboxAddItem(PartyGUID, lblPartyNameSales.Text, lblVoucherTypeSales.Text, lblVDateSales.Text, lblNetAmount.Text, "", "", "", "", "", "", "", vDate, OperationID)
                         End If
                         BtPostVoucherSales.Enabled = True
                     Else

@@ -120,10 +120,10 @@ Partial Public Class FrmTally
                     ' list still marshals to the right thread. BeginInvoke is asynchronous, but
                     ' its arguments are read here.
                     If LvVoucherDetail.InvokeRequired Then
-                        Dim d As New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load)
+                        Dim d As New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem)
                         LvVoucherDetailInbox.BeginInvoke(d, New Object() {GUIDSent, lblPartyName.Text, lblVoucherType.Text, lblVDate.Text, LvVoucherDetail.Items(0).SubItems(1).Text.ToString, dtCurrency.Rows(0)(0).ToString, LvVoucherDetail.Items(0).Text.ToString, IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text), LvVoucherDetail.Items(0).SubItems(3).Text.ToString, LvVoucherDetail.Items(0).SubItems(4).Text.ToString, LvVoucherDetail.Items(0).SubItems(5).Text.ToString, LvVoucherDetail.Items(0).SubItems(6).Text.ToString, dDate, upsync})
                     Else
-                        LvVoucherOutbox_Load(GUIDSent, lblPartyName.Text, lblVoucherType.Text, lblVDate.Text, LvVoucherDetail.Items(0).SubItems(1).Text.ToString, dtCurrency.Rows(0)(0).ToString, LvVoucherDetail.Items(0).Text.ToString, IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text), LvVoucherDetail.Items(0).SubItems(3).Text.ToString, LvVoucherDetail.Items(0).SubItems(4).Text.ToString, LvVoucherDetail.Items(0).SubItems(5).Text.ToString, LvVoucherDetail.Items(0).SubItems(6).Text.ToString, dDate, upsync)
+                        ListViewVoucherOutboxAddItem(GUIDSent, lblPartyName.Text, lblVoucherType.Text, lblVDate.Text, LvVoucherDetail.Items(0).SubItems(1).Text.ToString, dtCurrency.Rows(0)(0).ToString, LvVoucherDetail.Items(0).Text.ToString, IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text), LvVoucherDetail.Items(0).SubItems(3).Text.ToString, LvVoucherDetail.Items(0).SubItems(4).Text.ToString, LvVoucherDetail.Items(0).SubItems(5).Text.ToString, LvVoucherDetail.Items(0).SubItems(6).Text.ToString, dDate, upsync)
                     End If
                     BtPostVoucher.Enabled = True
                 End If

@@ -49,10 +49,10 @@ Partial Public Class FrmTally
                     Label2.Text = "Posted Successfully."
                     Try
                         If LvVoucherDetail.InvokeRequired Then
-                            Dim d As New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load)
+                            Dim d As New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem)
                             LvVoucherDetailInbox.BeginInvoke(d, New Object() {msgid, json.SelectToken("partyname").ToString.Replace("""", ""), json.SelectToken("vtype").ToString.Replace("""", ""), "Posted On " & Format(Date.Now, "dd-MMM-yyyy HH:mm:ss"), json.SelectToken("netamount").ToString.Replace("""", ""), "", "", json.SelectToken("vouchernumber").ToString.Replace("""", "") & "Posted On " & Format(Date.Now, "dd-MMM-yyyy HH:mm:ss") & " by API", "", "", "", "", "", localPost})
                         Else
-                            LvVoucherOutbox_Load(msgid, json.SelectToken("partyname").ToString.Replace("""", ""), json.SelectToken("vtype").ToString.Replace("""", ""), "Posted On " & Format(Date.Now, "dd-MMM-yyyy HH:mm:ss"), json.SelectToken("netamount").ToString.Replace("""", ""), "", "", json.SelectToken("vouchernumber").ToString.Replace("""", "") & "Posted On " & Format(Date.Now, "dd-MMM-yyyy HH:mm:ss") & " by API", "", "", "", "", "", localPost)
+                            ListViewVoucherOutboxAddItem(msgid, json.SelectToken("partyname").ToString.Replace("""", ""), json.SelectToken("vtype").ToString.Replace("""", ""), "Posted On " & Format(Date.Now, "dd-MMM-yyyy HH:mm:ss"), json.SelectToken("netamount").ToString.Replace("""", ""), "", "", json.SelectToken("vouchernumber").ToString.Replace("""", "") & "Posted On " & Format(Date.Now, "dd-MMM-yyyy HH:mm:ss") & " by API", "", "", "", "", "", localPost)
                         End If
                     Catch ex As Exception
                     End Try
