@@ -58,7 +58,7 @@ Partial Public Class FrmTally
         End Using
     End Sub
 
-    Private Sub Button22_Click(sender As System.Object, e As System.EventArgs) Handles BtnPurchaseExcel.Click
+    Private Sub BtnPurchaseExcel_Click(sender As System.Object, e As System.EventArgs) Handles BtnPurchaseExcel.Click
         PurchaseImportSub()
     End Sub
 

@@ -133,7 +133,7 @@ Partial Public Class FrmTally
             logWriter.Close()
         End Try
     End Function
-    Private Sub txtPost_Click(sender As Object, e As System.EventArgs) Handles txtPort.Click
+    Private Sub txtPort_Click(sender As Object, e As System.EventArgs) Handles txtPort.Click
         PostVoucher("Remote", "", 0)
     End Sub
 

@@ -510,7 +510,7 @@ Partial Public Class FrmTally
 
     End Sub
 #End Region
-    Private Sub Button24_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPaymentExcel.Click
+    Private Sub BtnPaymentExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPaymentExcel.Click
         PaymentImportSub()
     End Sub
 

@@ -28,7 +28,7 @@ Partial Public Class FrmTally
 
     Private Delegate Sub ListViewAddSalesRemark_Delegate(ColumnNo As String, REMARK As String)
 
-    Private Sub Button19_Click_1(sender As Object, e As EventArgs) Handles btSaleReport.Click
+    Private Sub btSaleReport_Click(sender As Object, e As EventArgs) Handles btSaleReport.Click
         Try
 
             With gvSaleReport

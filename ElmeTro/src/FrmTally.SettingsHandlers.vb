@@ -172,7 +172,7 @@ Partial Public Class FrmTally
         End Try
     End Sub
 
-    Private Sub Button19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLedgerDisplay.Click
+    Private Sub BtLedgerDisplay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLedgerDisplay.Click
         Try
             Dim accname As String = cmbLedgerName.Text.Trim
             ' Dates go out as yyyyMMdd, so 31/03/2024 becomes "20240331". A non-numeric port or
@@ -245,7 +245,7 @@ Partial Public Class FrmTally
         End If
     End Sub
 
-    Private Sub Button21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSalesExcel.Click
+    Private Sub BtnSalesExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSalesExcel.Click
         SalesImportSub()
     End Sub
 End Class

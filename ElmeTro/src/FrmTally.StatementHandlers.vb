@@ -177,7 +177,7 @@ Partial Public Class FrmTally
         UpdateLabelText("Load Complete")
 
     End Sub
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles ChkBatchIMEI.CheckedChanged
+    Private Sub ChkBatchIMEI_CheckedChanged(sender As Object, e As EventArgs) Handles ChkBatchIMEI.CheckedChanged
         ' The value name starts with the user ID, so each user keeps a separate batch setting on
         ' this machine.
         regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
@@ -190,7 +190,7 @@ Partial Public Class FrmTally
 
     End Sub
 
-    Private Sub Button20_Click(sender As Object, e As EventArgs) Handles BtSendStatement.Click
+    Private Sub BtSendStatement_Click(sender As Object, e As EventArgs) Handles BtSendStatement.Click
         Try
             Dim sVchNo As String = ""
 
@@ -354,7 +354,7 @@ Retry:
         End Try
     End Sub
 
-    Private Sub Button17_Click(sender As Object, e As EventArgs) Handles btExportPendingIMEi.Click
+    Private Sub btExportPendingIMEi_Click(sender As Object, e As EventArgs) Handles btExportPendingIMEi.Click
         Try
 ' Export repeats until it succeeds or the user picks Cancel.
 Retry:

@@ -5,7 +5,7 @@ Partial Public Class FrmTally
     Inherits System.Windows.Forms.Form
 
 #Region "Handling Events"
-    Private Sub Button24_Click_2(sender As System.Object, e As System.EventArgs) Handles BtZedZenbenor.Click
+    Private Sub BtZedZenbenor_Click(sender As System.Object, e As System.EventArgs) Handles BtZedZenbenor.Click
         ' Or evaluates all three checks; any one empty field blocks the login call.
         If txtZedSalesUerID.Text = "" Or txtZedSalesPWD.Text = "" Or txtZedSaleCode.Text = "" Then
             MsgBox("All fields are mandatory. Please fill.")
@@ -41,7 +41,7 @@ Partial Public Class FrmTally
         PnlZedSalesLogin.Visible = False
     End Sub
 
-    Private Sub Button24_Click_3(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btFetchVoucher.Click
+    Private Sub btFetchVoucher_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btFetchVoucher.Click
         ' IsManualFetch is true only for the duration of LoadInvoice, so code reached from it can
         ' tell a button press from other fetches.
         IsManualFetch = True
@@ -81,7 +81,7 @@ Partial Public Class FrmTally
     Private Sub Button26_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button26.Click
         PnlVoucherTypeUpdate.Visible = False
     End Sub
-    Private Sub Button25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btConfigVouchersZedSales.Click
+    Private Sub btConfigVouchersZedSales_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btConfigVouchersZedSales.Click
         LoadVoucherType()
         LoadVoucherTypeList()
         PnlVoucherTypeUpdate.Visible = True

@@ -143,7 +143,7 @@ Partial Public Class FrmTally
     End Sub
 
 
-    Private Sub Button25_Click_1(sender As Object, e As EventArgs) Handles btZedViewReport.Click
+    Private Sub btZedViewReport_Click(sender As Object, e As EventArgs) Handles btZedViewReport.Click
         Try
             Button31.Visible = True
             With gvZedItemDetail

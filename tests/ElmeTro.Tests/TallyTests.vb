@@ -138,10 +138,10 @@ Public Class TallyTests
             Try
                 frm.PnlZedSalesLogin.Tag = "http://127.0.0.1:" & port & "/api/User/"
                 frm.txtZedSalesUerID.Text = "zenbenor01" : frm.txtZedSalesPWD.Text = "wrong" : frm.txtZedSaleCode.Text = "RDS001"
-                Run(frm, "Button24_Click_2", frm.BtZedZenbenor, EventArgs.Empty)
+                Run(frm, "BtZedZenbenor_Click", frm.BtZedZenbenor, EventArgs.Empty)
                 Assert.NotEqual("Registered", CStr(frm.PicLogoZenbenor.Tag))
                 frm.txtZedSalesPWD.Text = "zen123"
-                Run(frm, "Button24_Click_2", frm.BtZedZenbenor, EventArgs.Empty)
+                Run(frm, "BtZedZenbenor_Click", frm.BtZedZenbenor, EventArgs.Empty)
                 Assert.Equal("Registered", CStr(frm.PicLogoZenbenor.Tag))
                 frm.txtImeiNosVerify.Text = "356000000000001"
                 Run(frm, "Button28_Click", frm.Button28, EventArgs.Empty)
