@@ -13,7 +13,7 @@ Public Class frmTallyShrink
             CompName = Me.Text
             ' Sync mode starts as NEW, which only fetches vouchers not yet stored.
             cmbSyncType.Text = "NEW"
-            TempCreateTable()
+            CreateVoucherSyncTable()
             LoadVoucherType()
         Catch ex As Exception
 
@@ -139,7 +139,7 @@ Public Class frmTallyShrink
         
     End Sub
 
-    Private Sub TempCreateTable()
+    Private Sub CreateVoucherSyncTable()
         ' The table is created only when sqlite_master has no VoucherSync entry, so existing rows
         ' survive a restart.
         Dim Scmd As New SQLiteCommand("SELECT name FROM sqlite_master WHERE type='table' AND name='VoucherSync'", SqlConn)
