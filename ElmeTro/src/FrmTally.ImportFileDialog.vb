@@ -47,7 +47,7 @@ Partial Public Class FrmTally
                 Using oda As New OleDbDataAdapter()
                     Dim dt As New DataTable()
                     ' Brackets keep sheet names with spaces or a trailing "$" valid in the query.
-                    cmd.CommandText = Convert.ToString("SELECT * From [") & TableName & "]"
+                    cmd.CommandText = "SELECT * From [" & TableName & "]"
                     cmd.Connection = conn
                     conn.Open()
                     oda.SelectCommand = cmd

@@ -20,12 +20,12 @@ Partial Public Class FrmTally
 
         Try
             If Msg.Body = Nothing Then
-                If CBool(Msg.ToString.Contains("<received xmlns=""urn:xmpp:receipts"" type=""displayed""")) Then
+                If Msg.ToString.Contains("<received xmlns=""urn:xmpp:receipts"" type=""displayed""") Then
                     Try
                         Dim xDom As New MSXML2.DOMDocument30Class()
                         xDom.async = False
                         xDom.loadXML(Msg.ToString())
-                        Dim sndrcpt As String = "<message from=""" & txtUserID.Text & (UseSrvr & """ to=""" & CStr(System.Security.SecurityElement.Escape(Msg.From.ToString) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(xDom.getElementsByTagName("message/received").item(0).attributes.item(2).text)) & """><received xmlns=""urn:xmpp:receipts""></received></message>")
+                        Dim sndrcpt As String = "<message from=""" & txtUserID.Text & (UseSrvr & """ to=""" & System.Security.SecurityElement.Escape(Msg.From.ToString) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(xDom.getElementsByTagName("message/received").item(0).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>")
                         xmpp.Send(sndrcpt)
                     Catch ex As Exception
 
@@ -34,7 +34,7 @@ Partial Public Class FrmTally
                 End If
             Else
                 Try
-                    Dim sndrcpt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & CStr(System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id))
+                    Dim sndrcpt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id)
                     xmpp.Send(sndrcpt & "'></received></message>")
                     If Not Msg.Id Is Nothing Then
                         If ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Msg.Id.Replace("'", "''") & "'") = False Then
@@ -57,12 +57,12 @@ Partial Public Class FrmTally
                 sndrNm = drNm(0).Item("LedgerName")
             End If
 
-            Dim MsgFrom As String = CStr(Msg.From.User)
+            Dim MsgFrom As String = Msg.From.User
             Dim VoucherCount As Integer = 0
             Dim SplitPrtMsg() As String = Nothing
             Dim MsgType As String = ""
             Dim MsgId As String = ""
-            Dim inMessage As String = CStr(Msg.Body)
+            Dim inMessage As String = Msg.Body
             If Not inMessage Is Nothing Then
 
                 If inMessage.Contains("MultipartMsg=") = True Then
@@ -71,7 +71,7 @@ Partial Public Class FrmTally
                     Dim HeadderStr() As String = MultipartSplt(1).Split("/")
                     Dim IntsertInbox As Integer = 0
                     Dim BoolInbox As Boolean = False
-                    BoolInbox = ObjConMod.CheckData(txtAccID.Text, "Inbox", " FromAccID='" & CStr(Msg.From.User).Replace("'", "''") & "' and ToAccID='" & txtAccID.Text & "' and Msg='" & MultipartSplt(0).Replace("'", "''") & "' and TotalPart='" & HeadderStr(1).Replace("'", "''") & "' and PartNo='" & HeadderStr(0).Replace("'", "''") & "'", IntsertInbox)
+                    BoolInbox = ObjConMod.CheckData(txtAccID.Text, "Inbox", " FromAccID='" & Msg.From.User.Replace("'", "''") & "' and ToAccID='" & txtAccID.Text & "' and Msg='" & MultipartSplt(0).Replace("'", "''") & "' and TotalPart='" & HeadderStr(1).Replace("'", "''") & "' and PartNo='" & HeadderStr(0).Replace("'", "''") & "'", IntsertInbox)
                     If IntsertInbox = 0 And BoolInbox = True Then
                         ObjConMod.ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & Msg.From.User.Replace("'", "''") & "','" & txtAccID.Text & "','" & MultipartSplt(0).Replace("'", "''") & "','" & HeadderStr(1).Replace("'", "''") & "','" & HeadderStr(0).Replace("'", "''") & "','" & HeadderStr(2).Replace("'", "''") & "')")
                     End If
@@ -97,45 +97,45 @@ Partial Public Class FrmTally
                 If Msg.Body.Substring(0, 3) = "***" Then
 
                     Dim jResult As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(Msg.Body.Replace("***{", "{"))
-                    MsgType = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString()
+                    MsgType = jResult.SelectToken("vtype").ToString()
                     MsgType = Replace(MsgType, """", "")
 
                     Dim imgUrl As String = ""
 
                     Try
-                        imgUrl = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("imgurlnew").ToString.Replace("\", "")
+                        imgUrl = jResult.SelectToken("imgurlnew").ToString.Replace("\", "")
                     Catch ex As Exception
                         Try
-                            imgUrl = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("imgurl").ToString.Replace("\", "")
+                            imgUrl = jResult.SelectToken("imgurl").ToString.Replace("\", "")
                         Catch ex2 As Exception
                             imgUrl = ""
                         End Try
                     End Try
 
-                    MsgId = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString()
+                    MsgId = jResult.SelectToken("msgid").ToString()
                     MsgId = Replace(MsgId, """", "")
                     Dim amount As Double = 0.0
-                    Dim StrArr() As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString.Replace("""", "").Split(",")
+                    Dim StrArr() As String = jResult.SelectToken("amount").ToString.Replace("""", "").Split(",")
                     For i As Integer = 0 To StrArr.Length - 1
                         amount = amount + Val(StrArr(i).Trim)
                     Next
                     Dim vouchernumber As String = ""
                     Try
-                        vouchernumber = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
+                        vouchernumber = jResult.SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
                     Catch ex As Exception
 
                     End Try
 
-                    Dim vdate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString.Replace("""", "")
+                    Dim vdate As String = jResult.SelectToken("vdate").ToString.Replace("""", "")
                     vdate = vdate.Substring(6, 2) & "-" & MonthName(Val(vdate.Substring(4, 2))) & "-" & vdate.Substring(0, 4)
                     If LvVoucherDetail.InvokeRequired Then
                         Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                        LvVoucherDetailSales.BeginInvoke(d, New Object() {CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, "Exp", CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), Format(amount, "0.00"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), "", "", CStr(Msg.From.User), "", "", "", imgUrl, vouchernumber})
+                        LvVoucherDetailSales.BeginInvoke(d, New Object() {jResult.SelectToken("msgid").ToString(), sndrNm, "Exp", jResult.SelectToken("vdate").ToString(), Format(amount, "0.00"), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), jResult.SelectToken("narration").ToString(), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, jResult.SelectToken("amount").ToString(), "", "", Msg.From.User, "", "", "", imgUrl, vouchernumber})
                     Else
-                        ListViewVoucherInboxAddItem(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, "Exp", CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), Format(amount, "0.00"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), "", "", CStr(Msg.From.User), "", "", "", imgUrl, vouchernumber)
+                        ListViewVoucherInboxAddItem(jResult.SelectToken("msgid").ToString(), sndrNm, "Exp", jResult.SelectToken("vdate").ToString(), Format(amount, "0.00"), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), jResult.SelectToken("narration").ToString(), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, jResult.SelectToken("amount").ToString(), "", "", Msg.From.User, "", "", "", imgUrl, vouchernumber)
                     End If
 
-                    Dim ComK As String = CStr(txtUserID.Text)
+                    Dim ComK As String = txtUserID.Text
                     ObjConMod.UpdateTreeViewDetail(Msg.To.User & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
                     ObjConMod.UpdateTreeViewDetail(Msg.To.User, Color.Blue, FontStyle.Bold)
                     JidRecv = Msg.From.Bare
@@ -145,7 +145,7 @@ Partial Public Class FrmTally
                     End If
 
                     Dim VoucherInboxPath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    Dim strVoucherInput As String = ObjConMod.EncryptWithKey(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), ShKey) & "," & ObjConMod.EncryptWithKey(Msg.Body.Replace("***{", "{"), ShKey)
+                    Dim strVoucherInput As String = ObjConMod.EncryptWithKey(jResult.SelectToken("msgid").ToString(), ShKey) & "," & ObjConMod.EncryptWithKey(Msg.Body.Replace("***{", "{"), ShKey)
                     If File.Exists(VoucherInboxPath) Then
                         Dim srMsg1 As New System.IO.StreamReader(VoucherInboxPath)
                         Dim blnRecordFound As Boolean = False
@@ -178,9 +178,9 @@ Partial Public Class FrmTally
                 Else
 
                     Dim jResult As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(Msg.Body, ShKey))
-                    MsgType = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString()
+                    MsgType = jResult.SelectToken("vtype").ToString()
                     MsgType = Replace(MsgType, """", "")
-                    MsgId = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString()
+                    MsgId = jResult.SelectToken("msgid").ToString()
                     MsgId = Replace(MsgId, """", "")
                     Dim lstBox As ListView = LvVoucherOutbox
 
@@ -201,9 +201,9 @@ Partial Public Class FrmTally
                         Thread_Process_Alert("New Statement request received from Company " & sndrNm & vbCrLf & "Kindly check notification.")
                         Dim sdate As String = Format(Date.Now, "yyyyMMdd")
                         sdate = sdate.Substring(6, 2) & "-" & MonthName(Val(sdate.Substring(4, 2))) & "-" & sdate.Substring(0, 4)
-                        Dim FromDate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("fromdate").ToString.Replace("""", "")
+                        Dim FromDate As String = jResult.SelectToken("fromdate").ToString.Replace("""", "")
                         FromDate = FromDate.Substring(6, 2) & "-" & MonthName(Val(FromDate.Substring(4, 2))) & "-" & FromDate.Substring(0, 4)
-                        Dim ToDate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("todate").ToString.Replace("""", "")
+                        Dim ToDate As String = jResult.SelectToken("todate").ToString.Replace("""", "")
                         ToDate = ToDate.Substring(6, 2) & "-" & MonthName(Val(ToDate.Substring(4, 2))) & "-" & ToDate.Substring(0, 4)
                         If LvNotification.InvokeRequired Then
                             Dim d As New ListViewNotification_Delegate(AddressOf ListViewNotification)
@@ -213,8 +213,8 @@ Partial Public Class FrmTally
                         End If
 
                         Dim notificationPath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "notification.txt"
-                        Dim nstring As String = MsgId & "ø" & "statementreqø" & Msg.From.User & "øStatement Requestø" & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("fromdate").ToString & "ø" & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("todate").ToString & "ø" & sndrNm & vbCrLf
-                        Dim nstring1 As String = MsgId & "ø" & "statementreqø" & Msg.From.User & "øStatement Requestø" & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("fromdate").ToString & "ø" & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("todate").ToString & "ø" & sndrNm
+                        Dim nstring As String = MsgId & "ø" & "statementreqø" & Msg.From.User & "øStatement Requestø" & jResult.SelectToken("fromdate").ToString & "ø" & jResult.SelectToken("todate").ToString & "ø" & sndrNm & vbCrLf
+                        Dim nstring1 As String = MsgId & "ø" & "statementreqø" & Msg.From.User & "øStatement Requestø" & jResult.SelectToken("fromdate").ToString & "ø" & jResult.SelectToken("todate").ToString & "ø" & sndrNm
                         If File.Exists(notificationPath) Then
                             Dim sr As New StreamReader(notificationPath)
                             Dim IsFound As Boolean = False
@@ -254,8 +254,8 @@ Partial Public Class FrmTally
                         Thread_Process_Alert("Statement request received from Company " & sndrNm & vbCrLf & "Kindly check notification.")
                         Dim sdate As String = Format(Date.Now, "yyyyMMdd")
                         sdate = sdate.Substring(6, 2) & "-" & MonthName(Val(sdate.Substring(4, 2))) & "-" & sdate.Substring(0, 4)
-                        Dim Sthtml As String = HttpUtility.UrlDecode(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("detail").ToString.Replace("""", ""))
-                        Dim period As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("period").ToString.Replace("""", "")
+                        Dim Sthtml As String = HttpUtility.UrlDecode(jResult.SelectToken("detail").ToString.Replace("""", ""))
+                        Dim period As String = jResult.SelectToken("period").ToString.Replace("""", "")
                         If LvNotification.InvokeRequired Then
                             Dim d As New ListViewNotification_Delegate(AddressOf ListViewNotification)
 
@@ -264,8 +264,8 @@ Partial Public Class FrmTally
                             ListViewNotification(MsgId, "Account Statement", period, sdate, sndrNm, Sthtml)
                         End If
                         Dim notificationPath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "notification.txt"
-                        Dim nstring As String = MsgId & "ø" & "statementø" & Msg.From.User & "øAccount Statementø" & period & "ø" & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("detail").ToString & "ø" & sndrNm & vbCrLf
-                        Dim nstring1 As String = MsgId & "ø" & "statementø" & Msg.From.User & "øAccount Statementø" & period & "ø" & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("detail").ToString & "ø" & sndrNm
+                        Dim nstring As String = MsgId & "ø" & "statementø" & Msg.From.User & "øAccount Statementø" & period & "ø" & jResult.SelectToken("detail").ToString & "ø" & sndrNm & vbCrLf
+                        Dim nstring1 As String = MsgId & "ø" & "statementø" & Msg.From.User & "øAccount Statementø" & period & "ø" & jResult.SelectToken("detail").ToString & "ø" & sndrNm
                         If File.Exists(notificationPath) Then
                             Dim sr As New StreamReader(notificationPath)
                             Dim IsFound As Boolean = False
@@ -303,7 +303,7 @@ Partial Public Class FrmTally
                     lstBox = Nothing
 
 
-                    If Not CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("fromuser").ToString.ToLower.Replace("""", "") = Msg.From.User.ToLower Then
+                    If Not jResult.SelectToken("fromuser").ToString.ToLower.Replace("""", "") = Msg.From.User.ToLower Then
                         Exit Function
                     End If
 
@@ -312,8 +312,8 @@ Partial Public Class FrmTally
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text & "#" & Msg.From.User, Color.DarkMagenta, FontStyle.Bold)
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.DarkMagenta, FontStyle.Bold)
                         Dim fpath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text & Msg.From.User) & "Message.txt"
-                        Dim outmsg As String = vbCrLf & vbCrLf & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString.Replace("""", "") & "ø" & sndrNm & " ->  " & Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("message").ToString.Replace("""", ""), "\n", vbCrLf)
-                        Dim comparestr As String = vbCrLf & vbCrLf & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString.Replace("""", "") & "ø" & sndrNm & " ->  " & Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("message").ToString.Replace("""", ""), "\n", vbCrLf)
+                        Dim outmsg As String = vbCrLf & vbCrLf & jResult.SelectToken("msgid").ToString.Replace("""", "") & "ø" & sndrNm & " ->  " & Replace(jResult.SelectToken("message").ToString.Replace("""", ""), "\n", vbCrLf)
+                        Dim comparestr As String = vbCrLf & vbCrLf & jResult.SelectToken("msgid").ToString.Replace("""", "") & "ø" & sndrNm & " ->  " & Replace(jResult.SelectToken("message").ToString.Replace("""", ""), "\n", vbCrLf)
                         If File.Exists(fpath) Then
                             Dim SrMessage As New System.IO.StreamReader(fpath)
 
@@ -322,7 +322,7 @@ Partial Public Class FrmTally
                             Do While SrMessage.Peek() <> -1
                                 Dim splitRecord() As String = SrMessage.ReadLine.Split("ø")
                                 If splitRecord.Length > 1 Then
-                                    If splitRecord(0) = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString.Replace("""", "") Then
+                                    If splitRecord(0) = jResult.SelectToken("msgid").ToString.Replace("""", "") Then
                                         blnRecordFound = True
                                         Exit Do
                                     Else
@@ -336,7 +336,7 @@ Partial Public Class FrmTally
                                 w.Write(outmsg)
                                 w.Close()
 
-                                txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & sndrNm & " ->  " & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("message").ToString.Replace("""", "").Replace("\n", vbCrLf)
+                                txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & sndrNm & " ->  " & jResult.SelectToken("message").ToString.Replace("""", "").Replace("\n", vbCrLf)
                                 Exit Function
                             End If
                             Exit Function
@@ -346,7 +346,7 @@ Partial Public Class FrmTally
                             w.Write(outmsg)
                             w.Close()
 
-                            txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & sndrNm & " ->  " & CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("message").ToString.Replace("""", "").Replace("\n", vbCrLf)
+                            txtInboxMessage.Text = txtInboxMessage.Text & vbCrLf & vbCrLf & sndrNm & " ->  " & jResult.SelectToken("message").ToString.Replace("""", "").Replace("\n", vbCrLf)
                             Exit Function
                         End If
                     End If
@@ -367,7 +367,7 @@ Partial Public Class FrmTally
                     End Try
 
                     If lstBox.Items.Count > 0 Then
-                        MsgId = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString()
+                        MsgId = jResult.SelectToken("msgid").ToString()
                         MsgId = Replace(MsgId, """", "")
                         Dim Item As ListViewItem = lstBox.FindItemWithText(MsgId, False, 0, False)
                         If Not Item Is Nothing Then
@@ -377,7 +377,7 @@ Partial Public Class FrmTally
                         End If
                     End If
                     Dim VoucherInboxPath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    Dim strVoucherInput As String = ObjConMod.EncryptWithKey(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), ShKey) & "," & Msg.Body
+                    Dim strVoucherInput As String = ObjConMod.EncryptWithKey(jResult.SelectToken("msgid").ToString(), ShKey) & "," & Msg.Body
                     If File.Exists(VoucherInboxPath) Then
                         Dim srMsg1 As New System.IO.StreamReader(VoucherInboxPath)
                         Dim blnRecordFound As Boolean = False
@@ -407,9 +407,9 @@ Partial Public Class FrmTally
                     Dim godownname As String = ""
                     Dim itemdesc As String = ""
                     Try
-                        batchName = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("batchname").ToString
-                        godownname = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("godownname").ToString
-                        itemdesc = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("itemdesc").ToString
+                        batchName = jResult.SelectToken("batchname").ToString
+                        godownname = jResult.SelectToken("godownname").ToString
+                        itemdesc = jResult.SelectToken("itemdesc").ToString
 
 
                     Catch ex As Exception
@@ -432,7 +432,7 @@ Partial Public Class FrmTally
 
                         Dim vouchernumber As String = ""
                         Try
-                            vouchernumber = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
+                            vouchernumber = jResult.SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
                         Catch ex As Exception
 
                         End Try
@@ -442,13 +442,13 @@ Partial Public Class FrmTally
                             End If
                         End If
 
-                        Dim vdate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString.Replace("""", "")
+                        Dim vdate As String = jResult.SelectToken("vdate").ToString.Replace("""", "")
                         vdate = vdate.Substring(6, 2) & "-" & MonthName(Val(vdate.Substring(4, 2))) & "-" & vdate.Substring(0, 4)
                         If LvVoucherDetail.InvokeRequired Then
                             Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                            LvVoucherDetailSales.BeginInvoke(d, New Object() {CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Payment", "Receipt"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), "Payment", "Receipt").ToUpper, "PAID", "RECEIVED"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, "", "", "", CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber})
+                            LvVoucherDetailSales.BeginInvoke(d, New Object() {jResult.SelectToken("msgid").ToString(), sndrNm, Replace(jResult.SelectToken("vtype").ToString(), "Payment", "Receipt"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("amount").ToString(), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString(), "Payment", "Receipt").ToUpper, "PAID", "RECEIVED"), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, "", "", "", Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber})
                         Else
-                            ListViewVoucherInboxAddItem(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Payment", "Receipt"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), "Payment", "Receipt").ToUpper, "PAID", "RECEIVED"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, "", "", "", CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber)
+                            ListViewVoucherInboxAddItem(jResult.SelectToken("msgid").ToString(), sndrNm, Replace(jResult.SelectToken("vtype").ToString(), "Payment", "Receipt"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("amount").ToString(), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString(), "Payment", "Receipt").ToUpper, "PAID", "RECEIVED"), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, "", "", "", Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber)
                         End If
 
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
@@ -479,17 +479,17 @@ Partial Public Class FrmTally
                         End If
                         Dim vouchernumber As String = ""
                         Try
-                            vouchernumber = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
+                            vouchernumber = jResult.SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
                         Catch ex As Exception
 
                         End Try
-                        Dim vdate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString.Replace("""", "")
+                        Dim vdate As String = jResult.SelectToken("vdate").ToString.Replace("""", "")
                         vdate = vdate.Substring(6, 2) & "-" & MonthName(Val(vdate.Substring(4, 2))) & "-" & vdate.Substring(0, 4)
                         If LvVoucherDetail.InvokeRequired Then
                             Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                            LvVoucherDetailSales.BeginInvoke(d, New Object() {CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, "Exp", CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, "", "", "", CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber})
+                            LvVoucherDetailSales.BeginInvoke(d, New Object() {jResult.SelectToken("msgid").ToString(), sndrNm, "Exp", jResult.SelectToken("vdate").ToString(), jResult.SelectToken("amount").ToString(), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), jResult.SelectToken("narration").ToString(), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, "", "", "", Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber})
                         Else
-                            ListViewVoucherInboxAddItem(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, "Exp", CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, "", "", "", CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber)
+                            ListViewVoucherInboxAddItem(jResult.SelectToken("msgid").ToString(), sndrNm, "Exp", jResult.SelectToken("vdate").ToString(), jResult.SelectToken("amount").ToString(), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), jResult.SelectToken("narration").ToString(), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, "", "", "", Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber)
                         End If
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Blue, FontStyle.Bold)
@@ -502,7 +502,7 @@ Partial Public Class FrmTally
                         Dim vApiKey4() As String
                         Dim vouchernumber As String = ""
                         Try
-                            vouchernumber = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
+                            vouchernumber = jResult.SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
                         Catch ex As Exception
 
                         End Try
@@ -523,13 +523,13 @@ Partial Public Class FrmTally
                                 Exit Function
                             End If
                         End If
-                        Dim vdate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString.Replace("""", "")
+                        Dim vdate As String = jResult.SelectToken("vdate").ToString.Replace("""", "")
                         vdate = vdate.Substring(6, 2) & "-" & MonthName(Val(vdate.Substring(4, 2))) & "-" & vdate.Substring(0, 4)
                         If LvVoucherDetail.InvokeRequired Then
                             Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                            LvVoucherDetailSales.BeginInvoke(d, New Object() {CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Receipt", "Payment"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), "Receipt", "Payment").ToUpper, "RECEIVED", "PAID"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, "", "", "", CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber})
+                            LvVoucherDetailSales.BeginInvoke(d, New Object() {jResult.SelectToken("msgid").ToString(), sndrNm, Replace(jResult.SelectToken("vtype").ToString(), "Receipt", "Payment"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("amount").ToString(), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString(), "Receipt", "Payment").ToUpper, "RECEIVED", "PAID"), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, "", "", "", Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber})
                         Else
-                            ListViewVoucherInboxAddItem(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), sndrNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Receipt", "Payment"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("amount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("currency").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("eledger").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), "Receipt", "Payment").ToUpper, "RECEIVED", "PAID"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("parent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("transby").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chno").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("chdate").ToString(), vdate, "", "", "", CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber)
+                            ListViewVoucherInboxAddItem(jResult.SelectToken("msgid").ToString(), sndrNm, Replace(jResult.SelectToken("vtype").ToString(), "Receipt", "Payment"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("amount").ToString(), jResult.SelectToken("currency").ToString(), jResult.SelectToken("eledger").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString(), "Receipt", "Payment").ToUpper, "RECEIVED", "PAID"), jResult.SelectToken("parent").ToString(), jResult.SelectToken("transby").ToString(), jResult.SelectToken("chno").ToString(), jResult.SelectToken("chdate").ToString(), vdate, "", "", "", Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber)
                         End If
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Blue, FontStyle.Bold)
@@ -564,22 +564,22 @@ Partial Public Class FrmTally
                                     Exit Function
                                 End If
                             Else
-                                partyNm = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("partyname").ToString
+                                partyNm = jResult.SelectToken("partyname").ToString
                             End If
                         End If
                         Dim vouchernumber As String = ""
                         Try
-                            vouchernumber = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
+                            vouchernumber = jResult.SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
                         Catch ex As Exception
 
                         End Try
-                        Dim vdate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString.Replace("""", "")
+                        Dim vdate As String = jResult.SelectToken("vdate").ToString.Replace("""", "")
                         vdate = vdate.Substring(6, 2) & "-" & MonthName(Val(vdate.Substring(4, 2))) & "-" & vdate.Substring(0, 4)
                         If LvVoucherInbox.InvokeRequired Then
                             Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                            LvVoucherInbox.BeginInvoke(d, New Object() {CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), partyNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Sales", "Purchase"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("netamount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("item").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("qty").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), "Sales", "Purchase").ToUpper, "SOLD", "PURCHASED"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("unit").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("rate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxname").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxamount").ToString(), vdate, CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxrate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxparent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("itemamount").ToString(), CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber})
+                            LvVoucherInbox.BeginInvoke(d, New Object() {jResult.SelectToken("msgid").ToString(), partyNm, Replace(jResult.SelectToken("vtype").ToString(), "Sales", "Purchase"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("netamount").ToString(), jResult.SelectToken("item").ToString(), jResult.SelectToken("qty").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString(), "Sales", "Purchase").ToUpper, "SOLD", "PURCHASED"), jResult.SelectToken("unit").ToString(), jResult.SelectToken("rate").ToString(), jResult.SelectToken("taxname").ToString(), jResult.SelectToken("taxamount").ToString(), vdate, jResult.SelectToken("taxrate").ToString(), jResult.SelectToken("taxparent").ToString(), jResult.SelectToken("itemamount").ToString(), Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber})
                         Else
-                            ListViewVoucherInboxAddItem(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), partyNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Sales", "Purchase"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("netamount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("item").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("qty").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString(), "Sales", "Purchase").ToUpper, "SOLD", "PURCHASED"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("unit").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("rate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxname").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxamount").ToString(), vdate, CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxrate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxparent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("itemamount").ToString(), CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber)
+                            ListViewVoucherInboxAddItem(jResult.SelectToken("msgid").ToString(), partyNm, Replace(jResult.SelectToken("vtype").ToString(), "Sales", "Purchase"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("netamount").ToString(), jResult.SelectToken("item").ToString(), jResult.SelectToken("qty").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString(), "Sales", "Purchase").ToUpper, "SOLD", "PURCHASED"), jResult.SelectToken("unit").ToString(), jResult.SelectToken("rate").ToString(), jResult.SelectToken("taxname").ToString(), jResult.SelectToken("taxamount").ToString(), vdate, jResult.SelectToken("taxrate").ToString(), jResult.SelectToken("taxparent").ToString(), jResult.SelectToken("itemamount").ToString(), Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber)
                         End If
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Blue, FontStyle.Bold)
@@ -591,7 +591,7 @@ Partial Public Class FrmTally
                     ElseIf MsgType = "Purchase" Then
                         Dim vouchernumber As String = ""
                         Try
-                            vouchernumber = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
+                            vouchernumber = jResult.SelectToken("vouchernumber").ToString.Replace("""", "").Replace("\\", "\")
                         Catch ex As Exception
 
                         End Try
@@ -610,17 +610,17 @@ Partial Public Class FrmTally
                                     Exit Function
                                 End If
                             Else
-                                partyNm = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("partyname").ToString
+                                partyNm = jResult.SelectToken("partyname").ToString
                             End If
                         End If
 
-                        Dim vdate As String = CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString.Replace("""", "")
+                        Dim vdate As String = jResult.SelectToken("vdate").ToString.Replace("""", "")
                         vdate = vdate.Substring(6, 2) & "-" & MonthName(Val(vdate.Substring(4, 2))) & "-" & vdate.Substring(0, 4)
                         If LvVoucherInbox.InvokeRequired Then
                             Dim d As New ListViewVoucherInboxAddItem_Delegate(AddressOf ListViewVoucherInboxAddItem)
-                            LvVoucherInbox.BeginInvoke(d, New Object() {CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), partyNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Purchase", "Sales"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("netamount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("item").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("qty").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString, "Purchase", "Sales").ToUpper, "PURCHASED", "SOLD"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("unit").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("rate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxname").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxamount").ToString(), vdate, CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxrate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxparent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("itemamount").ToString(), CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber})
+                            LvVoucherInbox.BeginInvoke(d, New Object() {jResult.SelectToken("msgid").ToString(), partyNm, Replace(jResult.SelectToken("vtype").ToString(), "Purchase", "Sales"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("netamount").ToString(), jResult.SelectToken("item").ToString(), jResult.SelectToken("qty").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString, "Purchase", "Sales").ToUpper, "PURCHASED", "SOLD"), jResult.SelectToken("unit").ToString(), jResult.SelectToken("rate").ToString(), jResult.SelectToken("taxname").ToString(), jResult.SelectToken("taxamount").ToString(), vdate, jResult.SelectToken("taxrate").ToString(), jResult.SelectToken("taxparent").ToString(), jResult.SelectToken("itemamount").ToString(), Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber})
                         Else
-                            ListViewVoucherInboxAddItem(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("msgid").ToString(), partyNm, Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vtype").ToString(), "Purchase", "Sales"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("vdate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("netamount").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("item").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("qty").ToString(), Replace(Replace(CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("narration").ToString, "Purchase", "Sales").ToUpper, "PURCHASED", "SOLD"), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("unit").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("rate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxname").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxamount").ToString(), vdate, CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxrate").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("taxparent").ToString(), CType(jResult, Newtonsoft.Json.Linq.JObject).SelectToken("itemamount").ToString(), CStr(Msg.From.User), batchName, godownname, itemdesc, "", vouchernumber)
+                            ListViewVoucherInboxAddItem(jResult.SelectToken("msgid").ToString(), partyNm, Replace(jResult.SelectToken("vtype").ToString(), "Purchase", "Sales"), jResult.SelectToken("vdate").ToString(), jResult.SelectToken("netamount").ToString(), jResult.SelectToken("item").ToString(), jResult.SelectToken("qty").ToString(), Replace(Replace(jResult.SelectToken("narration").ToString, "Purchase", "Sales").ToUpper, "PURCHASED", "SOLD"), jResult.SelectToken("unit").ToString(), jResult.SelectToken("rate").ToString(), jResult.SelectToken("taxname").ToString(), jResult.SelectToken("taxamount").ToString(), vdate, jResult.SelectToken("taxrate").ToString(), jResult.SelectToken("taxparent").ToString(), jResult.SelectToken("itemamount").ToString(), Msg.From.User, batchName, godownname, itemdesc, "", vouchernumber)
                         End If
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
                         ObjConMod.UpdateTreeViewDetail(txtUserID.Text, Color.Blue, FontStyle.Bold)

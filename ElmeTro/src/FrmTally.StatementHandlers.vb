@@ -258,7 +258,7 @@ Partial Public Class FrmTally
                             If Line.Trim <> "" Then
                                 Dim sMsgGet As String = DecryptWithKey(Line, ShKey)
                                 Dim arrMsgNew() As String = sMsgGet.Split("ø")
-                                If arrMsgNew(0).ToString.ToLower.Replace("""", "") <> CStr(LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "")) Then
+                                If arrMsgNew(0).ToString.ToLower.Replace("""", "") <> LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "") Then
                                     AllFileContant = AllFileContant & vbNewLine & Line
                                 End If
                             End If
