@@ -93,8 +93,7 @@ p1:
             Dim request As System.Net.WebRequest = System.Net.WebRequest.Create _
                 ("http://localhost:9000")
             request.Method = "POST"
-            Dim postData As String = xmlstring
-            Dim byteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(postData)
+            Dim byteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(xmlstring)
             request.ContentType = "application/x-www-form-urlencoded"
             request.ContentLength = byteArray.Length
             Dim dataStream As System.IO.Stream = request.GetRequestStream()
@@ -142,8 +141,7 @@ p1:
     End Sub
 
     Sub StartXmppKeepAlive()
-        Dim SendXMl As New System.Threading.ThreadStart(AddressOf KeepXmppConnectionAlive)
-        Dim SendXML_Thread As New System.Threading.Thread(SendXMl)
+        Dim SendXML_Thread As New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
         SendXML_Thread.Priority = System.Threading.ThreadPriority.Lowest
         SendXML_Thread.Start()
     End Sub
