@@ -30,11 +30,11 @@ Partial Public Class FrmTally
             If VchType = "Remote" Then
                 Dim VDateSales As String
                 Dim PartyGUID As String
-                Dim SendMessageSalesurce As String
+                Dim PartyMobileMessage As String
                 Dim JidSend As String
                 Dim outmessageSales As String
                 Dim ZedSaleMessage As String
-                SendMessageSalesurce = ""
+                PartyMobileMessage = ""
                 JidSend = ""
                 BtPostVoucherSales.Enabled = True
                 ' CDate parses with the current culture. A text that cannot be parsed throws and
@@ -207,7 +207,7 @@ Partial Public Class FrmTally
                                     ' The number goes through Val, and a positive Double never
                                     ' prints with "+", so "+" is always prepended.
                                     JidSend = IIf(Not MobileNo.ToString.StartsWith("+"), "+", "") & Val(objDR(0)("MobileNo").ToString) & "@" & Srvr
-                                    SendMessageSalesurce = "{""msgid"":""" & PartyGUID & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & strPartyledger & """,""vtype"":""message"",""message"":""" & HttpUtility.UrlEncode(ObjConMod.GetSalesMessage(CmbCompany.Text, txtIpAdd.Text, txtPort.Text, lblPartyNameSales.Text.Replace("&&", "&"), VoucherNumber, lblVDateSales.Text, "", "", "", "", "", "", "", "", "", "", "", lblItemOutbox.Text, lblRateOutbox.Text, lblBatchNameSalesOutbox.Text, lblQtyOutbox.Text, lblUnitOutbox.Text, lblItemAmountSalesOutbox.Text, lblTaxNameOutBox.Text, lblTaxRateOutbox.Text, lblTaxAmountOutbox.Text, lblNetAmount.Text)) & """,""balance"":""" & """,""fromuser"":""" & txtUserID.Text & """,""vouchernumber"":""" & VoucherNumber & """}"
+                                    PartyMobileMessage = "{""msgid"":""" & PartyGUID & """,""from"":""" & JsonText(CmbCompany.Text) & """,""to"":""" & strPartyledger & """,""vtype"":""message"",""message"":""" & HttpUtility.UrlEncode(ObjConMod.GetSalesMessage(CmbCompany.Text, txtIpAdd.Text, txtPort.Text, lblPartyNameSales.Text.Replace("&&", "&"), VoucherNumber, lblVDateSales.Text, "", "", "", "", "", "", "", "", "", "", "", lblItemOutbox.Text, lblRateOutbox.Text, lblBatchNameSalesOutbox.Text, lblQtyOutbox.Text, lblUnitOutbox.Text, lblItemAmountSalesOutbox.Text, lblTaxNameOutBox.Text, lblTaxRateOutbox.Text, lblTaxAmountOutbox.Text, lblNetAmount.Text)) & """,""balance"":""" & """,""fromuser"":""" & txtUserID.Text & """,""vouchernumber"":""" & VoucherNumber & """}"
                                 End If
                             End If
                         Else
@@ -231,8 +231,8 @@ Partial Public Class FrmTally
                             ObjConMod.SendXmppMessage(outMessage, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidRecv), "Notification")
                             ' The second message goes out only when it was built and is at most
                             ' 8000 characters long.
-                            If Not SendMessageSalesurce = "" And SendMessageSalesurce.Length <= 8000 Then
-                                ObjConMod.SendXmppMessage(SendMessageSalesurce, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidSend), "Notification")
+                            If Not PartyMobileMessage = "" And PartyMobileMessage.Length <= 8000 Then
+                                ObjConMod.SendXmppMessage(PartyMobileMessage, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidSend), "Notification")
                                 ObjConMod.SendNotification(lblCmpName.Text.Substring(0, IIf(lblCmpName.Text.Length > 10, 10, lblCmpName.Text.Length)) & "... Posted " & lblVoucherTypeSales.Text & " Voucher.", txtUserID.Text, JidTo.User, txtPwd.Text)
                             End If
                             If chkAskSales.Checked Then

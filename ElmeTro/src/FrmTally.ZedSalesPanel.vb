@@ -63,10 +63,10 @@ Partial Public Class FrmTally
                 ' fails.
                 ObjConMod.SetMappedItems(lblPartyNameSales.Text, txtZedSaleToCode.Text, txtUserID.Text, "ZedSaleCode")
                 Try
-                    Dim JsonDataToEdge As JObject = JObject.Parse(ObjConMod.GetZedSalePartyNameJson(AuthKey, ZedAccountID, txtZedSaleToCode.Text, PnlZedSalesLogin.Tag))
+                    Dim PartyNameJson As JObject = JObject.Parse(ObjConMod.GetZedSalePartyNameJson(AuthKey, ZedAccountID, txtZedSaleToCode.Text, PnlZedSalesLogin.Tag))
                     ' Only the first RDSList entry is used, with quote characters removed. An
                     ' empty list or malformed JSON lands in the catch and blanks the label.
-                    lblZedSalePartyName.Text = JsonDataToEdge.SelectToken("RDSList")(0).SelectToken("rdsname").ToString.Replace("""", "")
+                    lblZedSalePartyName.Text = PartyNameJson.SelectToken("RDSList")(0).SelectToken("rdsname").ToString.Replace("""", "")
                     lblZedSalePartyName.Visible = True
                 Catch ex As Exception
                     lblZedSalePartyName.Text = ""

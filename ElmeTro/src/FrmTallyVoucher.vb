@@ -141,9 +141,9 @@ p1:
     End Sub
 
     Sub StartXmppKeepAlive()
-        Dim SendXML_Thread As New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
-        SendXML_Thread.Priority = System.Threading.ThreadPriority.Lowest
-        SendXML_Thread.Start()
+        Dim workerThread As New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
+        workerThread.Priority = System.Threading.ThreadPriority.Lowest
+        workerThread.Start()
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim xmlstring = ""
