@@ -293,7 +293,7 @@ Partial Public Class FrmODBC
         If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
-    Private Sub FrmQuery_ResizeEnd(sender As System.Object, e As EventArgs) Handles Me.ResizeEnd
+    Private Sub FrmODBC_ResizeEnd(sender As System.Object, e As EventArgs) Handles Me.ResizeEnd
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(sender As System.Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked

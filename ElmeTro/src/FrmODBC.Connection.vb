@@ -70,7 +70,7 @@ Partial Public Class FrmODBC
     End Sub
 #End Region
 #Region "FrmLoad"
-    Private Sub FrmQuery_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmODBC_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Label15.Text = "ElmeTro Version " & ObjConMod.AccVersion & " - For ODBC Users"
             ' XMPP event handlers below set control properties directly from library threads; this

@@ -19,20 +19,20 @@ Imports RTS
 Partial Public Class FrmODBC
     Inherits System.Windows.Forms.Form
 
-    Private Sub FrmTally_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub FrmODBC_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Activated fires each time the form regains focus, so the window is raised again on
         ' every activation, not only the first.
         BringWindowToTop(Me.Handle)
     End Sub
 
-    Private Sub FrmTally_Click(sender As Object, e As EventArgs) Handles Me.Click
+    Private Sub FrmODBC_Click(sender As Object, e As EventArgs) Handles Me.Click
         ' Form.Click fires only for clicks on the form's own surface; clicks on child controls
         ' do not hide the splash.
         Splash.Visible = False
     End Sub
 
     'Close Form
-    Private Sub FrmQuery_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FrmODBC_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Reads the live keyboard state rather than the close reason, so holding Ctrl at the
         ' moment of closing is what cancels the close.
         If My.Computer.Keyboard.CtrlKeyDown = True Then
@@ -45,7 +45,7 @@ Partial Public Class FrmODBC
     End Sub
 
     'Handle Form Actions
-    Private Sub FrmQuery_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub FrmODBC_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' Any exception here, such as SelectedTab being Nothing, is discarded, so a key press
         ' never raises an error to the user.
         Try

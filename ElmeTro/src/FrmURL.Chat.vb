@@ -281,7 +281,7 @@ Partial Public Class FrmURL
         End If
     End Sub
 
-    Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
+    Private Sub FrmURL_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
 
     End Sub
 

@@ -53,7 +53,7 @@ Partial Public Class FrmURL
 
 
 
-    Private Sub FrmQuery_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmURL_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         Try
             Label15.Text = "ElmeTro Version " & AccVersion & " - For URL/HTTP Post Users"
             Control.CheckForIllegalCrossThreadCalls = False

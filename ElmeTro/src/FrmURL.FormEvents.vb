@@ -7,11 +7,11 @@ Imports Microsoft.Office.Interop
 Partial Public Class FrmURL
     Inherits System.Windows.Forms.Form
 
-    Private Sub FrmTally_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub FrmURL_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         ' This runs on every activation, so the window is raised each time it gains focus.
         BringWindowToTop(Me.Handle)
     End Sub
-    Private Sub FrmTally_Click(sender As Object, e As System.EventArgs) Handles Me.Click
+    Private Sub FrmURL_Click(sender As Object, e As System.EventArgs) Handles Me.Click
         ' Any click on the form's own surface hides the splash window.
         Splash.Visible = False
     End Sub
@@ -20,14 +20,14 @@ Partial Public Class FrmURL
     ''' Holding Ctrl cancels the close, so the form survives hidden instead of being disposed.
     ''' Without Ctrl the close goes ahead after the same steps.
     ''' </summary>
-    Private Sub FrmQuery_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FrmURL_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If My.Computer.Keyboard.CtrlKeyDown = True Then e.Cancel = True
         ' These run on every close attempt, cancelled or not, so the XMPP connection is closed
         ' even when the window is kept.
         xmpp.Close() : Me.Hide()
     End Sub
 
-    Private Sub FrmQuery_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub FrmURL_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         Try
             'Close chat panel using Escape
             If e.KeyCode = Keys.Escape Then
