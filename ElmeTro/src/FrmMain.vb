@@ -19,7 +19,7 @@ Public Class FrmMain
     Dim stThraed As String = "N"
     Dim i As Integer
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The contact list, presence and message callbacks and the keep-alive thread all write to
         ' controls from threads other than the UI thread, so this check is switched off.
         CheckForIllegalCrossThreadCalls = False
@@ -293,7 +293,7 @@ Public Class FrmMain
 
     End Sub
 
-    Private Sub Form_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub FrmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         stThraed = "Y"
         ' Threads made with New Thread are foreground threads. A secondary window ends its own
         ' keep-alive loop through the stop flag. Ending the process from the main window also

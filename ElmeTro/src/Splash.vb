@@ -3,7 +3,7 @@ Imports System.Threading
 Public NotInheritable Class Splash
     Dim splashForm As Splash
 
-    Public Sub SplashScreen1_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Public Sub Splash_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 
         ' The count includes this process, so more than one means another copy is running under
         ' the same name.

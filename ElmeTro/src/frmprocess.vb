@@ -39,7 +39,7 @@ Public Class frmProcess
 
     End Sub
 
-    Private Sub frmTmr_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub frmProcess_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         BringWindowToTop(Me.Handle)
     End Sub
 
