@@ -568,7 +568,7 @@ ts:
     ''' Wired to the tree's Click event; only the right button opens the context menu, and the menu
     ''' acts on TvCompany.SelectedNode.
     ''' </summary>
-    Public Shared Sub MenuAddToFavorites_MouseDown(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles TvCompany.Click
+    Public Shared Sub TvCompany_Click(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles TvCompany.Click
         Try
             If e.Button = Windows.Forms.MouseButtons.Right Then
                 Dim Fc As FormCollection

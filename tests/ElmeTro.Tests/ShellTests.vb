@@ -110,7 +110,7 @@ Public Class ShellTests
         MainMDIForm.TvCompany.ExpandAll()
         MainMDIForm.TvCompany.SelectedNode = MainMDIForm.TvCompany.Nodes(0)
         Dim at As Drawing.Point = party.Bounds.Location + New Drawing.Size(2, 2)
-        MainMDIForm.MenuAddToFavorites_MouseDown(MainMDIForm.TvCompany, New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+        MainMDIForm.TvCompany_Click(MainMDIForm.TvCompany, New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
         MainMDIForm.TreeViewMenu.Close()
         Assert.Same(party, MainMDIForm.TvCompany.SelectedNode)
         MainMDIForm.TvCompany.SelectedNode = MainMDIForm.TvCompany.Nodes("-1").Nodes(odbc)
