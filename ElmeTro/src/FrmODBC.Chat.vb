@@ -172,7 +172,7 @@ Partial Public Class FrmODBC
     End Sub
 
 
-    Private Sub Button7_Click(sender As System.Object, e As EventArgs) Handles btSendMessage.Click
+    Private Sub btSendMessage_Click(sender As System.Object, e As EventArgs) Handles btSendMessage.Click
         SendMessage()
     End Sub
 

@@ -172,7 +172,7 @@ Partial Public Class FrmURL
     ''' Send Message To Perty
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSendMessage.Click
+    Private Sub btSendMessage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSendMessage.Click
         SendMessage()
     End Sub
 

@@ -308,10 +308,10 @@ Public Class RsCompany
         End Try
     End Sub
     ''' <summary>
-    ''' Handles txtPort, despite its name. Only Backspace (8) and the digits '0' to '9' (48 to 57)
-    ''' are let through as typed keys, which CInt in Button1_Click relies on.
+    ''' Only Backspace (8) and the digits '0' to '9' (48 to 57) are let through as typed keys,
+    ''' which CInt in Button1_Click relies on.
     ''' </summary>
-    Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtPort.KeyPress
+    Private Sub txtPort_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtPort.KeyPress
         If Asc(e.KeyChar) <> 8 Then
             If Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57 Then
                 e.Handled = True
@@ -595,7 +595,7 @@ Public Class RsCompany
     ''' <summary>
     ''' Handles txtBooksFrom, with the same digit and Backspace filter as the port box.
     ''' </summary>
-    Private Sub TextBox1_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtBooksFrom.KeyPress
+    Private Sub txtBooksFrom_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtBooksFrom.KeyPress
         If Asc(e.KeyChar) <> 8 Then
             If Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57 Then
                 e.Handled = True
@@ -653,10 +653,9 @@ Public Class RsCompany
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this handles BtLoadCompany.Click. The Cancel button Button7 is handled by
-    ''' Button7_Click_1.
+    ''' Fills the company list. The Cancel button Button7 is handled by Button7_Click_1.
     ''' </summary>
-    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLoadCompany.Click
+    Private Sub BtLoadCompany_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLoadCompany.Click
         'Fill company
         FillCompany()
     End Sub
