@@ -10,7 +10,7 @@ Partial Public Class FrmODBC
 #Region "Global Variable declaration"
 
 #End Region
-#Region "Send Socket From Phrase Builder"
+#Region "Send Socket Message"
     Public Sub SendMessageFromSocket(ByVal FromParty As String, ByVal ToParty As String, ByVal MsgStr As String, ByRef Bool As Boolean, ByVal vType As String, ByVal Remark As String, ByVal msgID As String)
         Dim RoasterRows As DataRow()
         Dim OutStr As String = ""
@@ -112,7 +112,7 @@ Partial Public Class FrmODBC
                 ObjConMod.AdRoasterTreeView(dr("LedgerID"), dr("LedgerName"), txtUserID.Text)
             Next
             LoadVoucher()
-            PhraseBuilder_Thread_LoadFrom()
+            StartConnectOnLoad()
             Me.BringToFront()
 
         Catch ex As Exception
@@ -171,8 +171,8 @@ Partial Public Class FrmODBC
             End If
             ' The worker threads start before the caption and credential checks below; Connect
             ' always returns "".
-            PhraseBuilder_Thread()
-            PhraseBuilder_Thread_xmpp()
+            StartIdleLoop()
+            StartXmppKeepAlive()
             If Button1.Text = "Connected" Then
                 Return ""
             End If

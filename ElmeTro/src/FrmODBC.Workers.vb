@@ -108,7 +108,7 @@ Partial Public Class FrmODBC
         End Try
     End Sub
 
-    Sub PhraseBuilder3()
+    Sub KeepXmppConnectionAlive()
         Try
             Dim OK As Boolean = False
             While OK = False
@@ -136,7 +136,7 @@ Partial Public Class FrmODBC
         End Try
     End Sub
 
-    Sub PhraseBuilder4()
+    Sub ConnectOnLoad()
         Try
             Connect()
         Catch ex As Exception
@@ -145,10 +145,10 @@ Partial Public Class FrmODBC
     End Sub
 
 
-    Sub PhraseBuilder_Thread_xmpp()
+    Sub StartXmppKeepAlive()
 
         Try
-            Dim Thr1 As New Thread(AddressOf PhraseBuilder3)
+            Dim Thr1 As New Thread(AddressOf KeepXmppConnectionAlive)
             Thr1.IsBackground = True
             Thr1.Priority = ThreadPriority.Lowest
             Thr1.Start()
@@ -158,10 +158,10 @@ Partial Public Class FrmODBC
 
     End Sub
 
-    Sub PhraseBuilder_Thread_LoadFrom()
+    Sub StartConnectOnLoad()
 
         Try
-            Dim Thr1 As New Thread(AddressOf PhraseBuilder4)
+            Dim Thr1 As New Thread(AddressOf ConnectOnLoad)
             Thr1.IsBackground = True
             Thr1.Priority = ThreadPriority.Lowest
             Thr1.Start()
@@ -171,7 +171,7 @@ Partial Public Class FrmODBC
 
     End Sub
 
-    Sub PhraseBuilder()
+    Sub IdleLoop()
 
         Dim OK As Boolean = False
 
@@ -194,10 +194,10 @@ Line1:
     End Sub
 
 
-    Sub PhraseBuilder_Thread()
+    Sub StartIdleLoop()
 
         Try
-            Dim Thr1 As New Thread(AddressOf PhraseBuilder)
+            Dim Thr1 As New Thread(AddressOf IdleLoop)
             Thr1.IsBackground = True
 
             Thr1.Priority = ThreadPriority.Lowest
@@ -208,7 +208,7 @@ Line1:
 
     End Sub
 
-    Sub PhraseBuilder2()
+    Sub ShowUpdatingWindow()
         Try
             Dim pg As frmProcess = New frmProcess()
             pg.Name = "frm1"
@@ -222,10 +222,10 @@ Line1:
     End Sub
 
 
-    Sub PhraseBuilder_Thread_Update()
+    Sub StartUpdatingWindow()
 
         Try
-            Dim Thr1 As New Thread(AddressOf PhraseBuilder2)
+            Dim Thr1 As New Thread(AddressOf ShowUpdatingWindow)
 
             Thr1.Priority = ThreadPriority.Lowest
             Thr1.IsBackground = True

@@ -91,7 +91,7 @@ Partial Public Class FrmURL
                 ObjConMod.AdRoasterTreeView(dr(I)("LedgerID"), dr(I)("LedgerName"), txtUserID.Text)
             Next
             LoadVoucher()
-            Call PhraseBuilder_Thread_LoadFrom()
+            Call StartConnectOnLoad()
 
             Me.BringToFront()
 
@@ -142,8 +142,8 @@ Partial Public Class FrmURL
                 Label2.Text = "Please select company. Check tally open or not."
                 Return ""
             End If
-            Call PhraseBuilder_Thread()
-            Call PhraseBuilder_Thread_xmpp()
+            Call StartIdleLoop()
+            Call StartXmppKeepAlive()
             If Button1.Text = "Connected" Then Return ""
             If txtUserID.Text = "" Or txtPwd.Text = "" Then
                 Label2.Text = "Please Enter UserID and Password" & txtUserID.Text

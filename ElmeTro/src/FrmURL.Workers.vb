@@ -117,7 +117,7 @@ Partial Public Class FrmURL
         End Try
     End Sub
 
-    Sub PhraseBuilder3()
+    Sub KeepXmppConnectionAlive()
         Dim flagExitloop As Boolean = False
         Try
             ' flagExitloop is set once the window is closed, so the loop ends with its window. It
@@ -144,31 +144,31 @@ Partial Public Class FrmURL
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder4()
+    Sub ConnectOnLoad()
         Try
             Connect()
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder_Thread_xmpp()
+    Sub StartXmppKeepAlive()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder3)
+            Dim point_in_space_thread As New Threading.Thread(AddressOf KeepXmppConnectionAlive)
             point_in_space_thread.IsBackground = True
             point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
             point_in_space_thread.Start()
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder_Thread_LoadFrom()
+    Sub StartConnectOnLoad()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder4)
+            Dim point_in_space_thread As New Threading.Thread(AddressOf ConnectOnLoad)
             point_in_space_thread.IsBackground = True
             point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
             point_in_space_thread.Start()
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder()
+    Sub IdleLoop()
         Dim flagExitloop As Boolean = False
         Do Until flagExitloop
             Try
@@ -185,9 +185,9 @@ Partial Public Class FrmURL
         Loop
     End Sub
 
-    Sub PhraseBuilder_Thread()
+    Sub StartIdleLoop()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder)
+            Dim point_in_space_thread As New Threading.Thread(AddressOf IdleLoop)
             point_in_space_thread.IsBackground = True
             point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
             point_in_space_thread.Start()
@@ -195,7 +195,7 @@ Partial Public Class FrmURL
         End Try
     End Sub
 
-    Sub PhraseBuilder2()
+    Sub ShowUpdatingWindow()
         Try
             Dim f1 As New frmProcess
             f1.Name = "frm1"
@@ -209,9 +209,9 @@ Partial Public Class FrmURL
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder_Thread_Update()
+    Sub StartUpdatingWindow()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder2)
+            Dim point_in_space_thread As New Threading.Thread(AddressOf ShowUpdatingWindow)
             point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
             point_in_space_thread.IsBackground = True
             point_in_space_thread.Start()
