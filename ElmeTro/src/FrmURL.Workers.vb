@@ -152,19 +152,19 @@ Partial Public Class FrmURL
     End Sub
     Sub StartXmppKeepAlive()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf KeepXmppConnectionAlive)
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf KeepXmppConnectionAlive)
+            workerThread.IsBackground = True
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
     Sub StartConnectOnLoad()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf ConnectOnLoad)
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf ConnectOnLoad)
+            workerThread.IsBackground = True
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
@@ -187,10 +187,10 @@ Partial Public Class FrmURL
 
     Sub StartIdleLoop()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf IdleLoop)
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf IdleLoop)
+            workerThread.IsBackground = True
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
@@ -211,10 +211,10 @@ Partial Public Class FrmURL
     End Sub
     Sub StartUpdatingWindow()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf ShowUpdatingWindow)
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf ShowUpdatingWindow)
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.IsBackground = True
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
