@@ -29,10 +29,10 @@ Partial Public Class FrmODBC
 
 
     Private Sub btVerify_Click(sender As System.Object, e As EventArgs) Handles btVerify.Click
-        Call populateLV(txtAccID.Text.ToLower)
+        Call VerifyPartner(txtAccID.Text.ToLower)
     End Sub
 
-    Private Sub populateLV(ByVal accid As String)
+    Private Sub VerifyPartner(ByVal accid As String)
 
 
         Try
@@ -129,25 +129,25 @@ Partial Public Class FrmODBC
     End Sub
 
     Private Sub LvFriendListMessage_Click(sender As System.Object, e As EventArgs) Handles LvFriendListMessage.Click
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_DoubleClick(sender As System.Object, e As EventArgs) Handles LvFriendListMessage.DoubleClick
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_ItemSelectionChanged(sender As System.Object, e As ListViewItemSelectionChangedEventArgs) Handles LvFriendListMessage.ItemSelectionChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_SelectedIndexChanged(sender As System.Object, e As EventArgs) Handles LvFriendListMessage.SelectedIndexChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
     ''' <summary>
     ''' Click, double-click, selection and index events all land here, so it can run several times
     ''' per click. Clearing the inbox first keeps LoadMessage from stacking history.
     ''' </summary>
-    Private Sub LvFriendList_SingleClick()
+    Private Sub OpenSelectedPartnerChat()
         Try
             If LvFriendListMessage.SelectedItems.Count > 0 Then
                 txtInboxMessage.Text = ""
@@ -297,7 +297,7 @@ Partial Public Class FrmODBC
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(sender As System.Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
-        ' This reverses the width swap in LvFriendList_SingleClick and shows the friend list
+        ' This reverses the width swap in OpenSelectedPartnerChat and shows the friend list
         ' again.
         pnlFriendList.Width = pnlInboxMessage.Width
         pnlInboxMessage.Width = 0
@@ -329,16 +329,16 @@ Partial Public Class FrmODBC
         End If
     End Sub
 
-    Private Delegate Sub NameChange_Delegate(ByVal StrStatus As String)
+    Private Delegate Sub SetSelectedNotificationName_Delegate(ByVal StrStatus As String)
     Private Sub Button9_Click(sender As Object, e As EventArgs) Handles Button9.Click
         Try
             If LvNotification.InvokeRequired Then
-                Dim d As New NameChange_Delegate(AddressOf NameChange)
+                Dim d As New SetSelectedNotificationName_Delegate(AddressOf SetSelectedNotificationName)
                 ' BeginInvoke does not wait, so on that path the rename can happen after the
                 ' request below is sent.
                 LvNotification.BeginInvoke(d, New Object() {lblCompanyName.Text})
             Else
-                NameChange(lblCompanyName.Text)
+                SetSelectedNotificationName(lblCompanyName.Text)
             End If
 
             ' The partner ID comes from column 5 of the selected notification, lowercased the same
@@ -489,7 +489,7 @@ Partial Public Class FrmODBC
         pnlAlert.Visible = False
     End Sub
 
-    Private Sub NameChange(ByVal StrStatus As String)
+    Private Sub SetSelectedNotificationName(ByVal StrStatus As String)
         ' Pending UI messages are processed before the selected item's name is overwritten.
         Application.DoEvents()
         LvNotification.SelectedItems(0).SubItems(1).Text = StrStatus
@@ -537,7 +537,7 @@ Partial Public Class FrmODBC
     Private Delegate Sub ListViewVoucherInboxAddItem_Delegate(ByVal TransactionID As String, ByVal NAMEOFACCOUNT As String, ByVal SUBJECT As String, ByVal QUERY As String)
 
     Private Delegate Sub LvFriendListLoad_Delegate(ByVal LedgerID As String, ByVal LedgerName As String, ByVal Presence As String)
-    Private Delegate Sub LvVoucherOutbox_Delegate(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String,
+    Private Delegate Sub ListViewVoucherOutboxAddItem_Delegate(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String,
                                                   ByVal fld6 As String, ByVal fld7 As String, ByVal fld8 As String, ByVal fld9 As String, ByVal fld10 As String,
                                                   ByVal fld11 As String, ByVal fld12 As String, ByVal fld13 As String, ByVal fld14 As Integer)
 

@@ -43,9 +43,9 @@ Partial Public Class FrmODBC
                 ObjConMod.SendXmppMessage(OutStr, xmpp, New Jid(txtUserID.Text + UseSrvr), New Jid(JidRecv), "Notification")
                 Bool = True
                 If LvVoucherOutbox.InvokeRequired Then
-                    LvVoucherOutbox.BeginInvoke(New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load), New Object() {msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
+                    LvVoucherOutbox.BeginInvoke(New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem), New Object() {msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
                 Else
-                    LvVoucherOutbox_Load(msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
+                    ListViewVoucherOutboxAddItem(msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
                 End If
                 Dim LogFileFullPath As String
                 ' The log is appended per sender and receiver pair at

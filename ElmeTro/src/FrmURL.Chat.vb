@@ -19,8 +19,8 @@ Partial Public Class FrmURL
     Private Delegate Sub ListViewSalesDetailInboxAddItem_Delegate(ByVal Item As String, ByVal Qty As String, ByVal Unit As String, ByVal Rate As String, ByVal TaxName As String, ByVal TaxRate As String, ByVal TaxAmount As String, ByRef lblNetAmount As System.Windows.Forms.Label)
     Private Delegate Sub ListViewVoucherInboxAddItem_Delegate(ByVal TransactionID As String, ByVal NAMEOFACCOUNT As String, ByVal SUBJECT As String, ByVal QUERY As String)
     Private Delegate Sub LvFriendListLoad_Delegate(ByVal LedgerID As String, ByVal LedgerName As String, ByVal Presence As String)
-    Private Delegate Sub LvVoucherOutbox_Delegate(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String, ByVal fld6 As String, ByVal fld7 As String, ByVal fld8 As String, ByVal fld9 As String, ByVal fld10 As String, ByVal fld11 As String, ByVal fld12 As String, ByVal fld13 As String, ByVal fld14 As Integer)
-    Private Delegate Sub NameChange_Delegate(ByVal StrStatus As String)
+    Private Delegate Sub ListViewVoucherOutboxAddItem_Delegate(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String, ByVal fld6 As String, ByVal fld7 As String, ByVal fld8 As String, ByVal fld9 As String, ByVal fld10 As String, ByVal fld11 As String, ByVal fld12 As String, ByVal fld13 As String, ByVal fld14 As Integer)
+    Private Delegate Sub SetSelectedNotificationName_Delegate(ByVal StrStatus As String)
     Private Delegate Sub del()
 
     ''' <summary>
@@ -28,7 +28,7 @@ Partial Public Class FrmURL
     ''' </summary>
     ''' <param name="accid"></param>
     ''' <remarks></remarks>
-    Private Sub populateLV(ByVal accid As String)
+    Private Sub VerifyPartner(ByVal accid As String)
         Dim myRows As DataRow()
         Dim i As Integer
         Try
@@ -120,26 +120,26 @@ Partial Public Class FrmURL
     ''' there ignores the events fired on deselection.
     ''' </summary>
     Private Sub LvFriendListMessage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LvFriendListMessage.Click
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LvFriendListMessage.DoubleClick
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_ItemSelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles LvFriendListMessage.ItemSelectionChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LvFriendListMessage.SelectedIndexChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     ''' <summary>
     ''' List Bind Message 
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub LvFriendList_SingleClick()
+    Private Sub OpenSelectedPartnerChat()
         Try
             If LvFriendListMessage.SelectedItems.Count > 0 AndAlso pnlFriendList.Width > 0 Then
                 txtInboxMessage.Text = ""
@@ -341,10 +341,10 @@ Partial Public Class FrmURL
     Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
         Try
             If LvNotification.InvokeRequired Then
-                Dim d As New NameChange_Delegate(AddressOf NameChange)
+                Dim d As New SetSelectedNotificationName_Delegate(AddressOf SetSelectedNotificationName)
                 LvNotification.BeginInvoke(d, New Object() {lblCompanyName.Text})
             Else
-                NameChange(lblCompanyName.Text)
+                SetSelectedNotificationName(lblCompanyName.Text)
             End If
 
             Dim jsonString As String = "{""reqtype"":""addfriend"",""userid"":" & JsonConvert.ToString(GlobleEMail) & ",""passwd"":" & JsonConvert.ToString(GloblePass) & ",""requestid"":" & JsonConvert.ToString(txtUserID.Text) & ",""friendid"":" & JsonConvert.ToString(LvNotification.SelectedItems(0).SubItems(5).Text.ToLower) & ",""friendname"":" & JsonConvert.ToString(lblCompanyName.Text) & "}"
@@ -480,7 +480,7 @@ Partial Public Class FrmURL
         pnlAlert.Visible = False
     End Sub
 
-    Private Sub NameChange(ByVal StrStatus As String)
+    Private Sub SetSelectedNotificationName(ByVal StrStatus As String)
         Application.DoEvents()
         ' Requires a selected notification, since SelectedItems(0) throws otherwise.
         LvNotification.SelectedItems(0).SubItems(1).Text = StrStatus

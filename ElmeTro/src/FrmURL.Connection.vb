@@ -29,9 +29,9 @@ Partial Public Class FrmURL
                 ObjConMod.SendXmppMessage(tempjson, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidRecv), "Notification")
                 Bool = True
                 If LvVoucherOutbox.InvokeRequired Then
-                    LvVoucherOutbox.BeginInvoke(New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load), New Object() {msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
+                    LvVoucherOutbox.BeginInvoke(New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem), New Object() {msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
                 Else
-                    LvVoucherOutbox_Load(msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
+                    ListViewVoucherOutboxAddItem(msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
                 End If
                 Dim path As String = ObjConMod.LocalFolder & "\" & txtUserID.Text & ToParty & "httpMessage.txt"
 
