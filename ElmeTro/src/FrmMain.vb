@@ -197,7 +197,7 @@ Public Class FrmMain
             Me.Button2.Enabled = True
             Me.Button3.Enabled = True
             Me.Height = 354
-            PhraseBuilder_Thread()
+            StartXmppKeepAlive()
             conn = True
         Catch ex As Exception
             conn = False
@@ -228,7 +228,7 @@ Public Class FrmMain
     ''' Resends the shared presence p every 500 ms, so changes made by the Available, Unavailable
     ''' and typing handlers reach contacts on the next pass.
     ''' </summary>
-    Public Sub PhraseBuilder()
+    Public Sub KeepXmppConnectionAlive()
 
         Dim Quiting As Boolean = False
         While Quiting = False
@@ -254,9 +254,9 @@ Public Class FrmMain
         End While
 
     End Sub
-    Public Sub PhraseBuilder_Thread()
+    Public Sub StartXmppKeepAlive()
         Dim clock As System.Threading.Thread
-        clock = New System.Threading.Thread(AddressOf PhraseBuilder)
+        clock = New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
         clock.Priority = Threading.ThreadPriority.Lowest
         clock.Start()
     End Sub
