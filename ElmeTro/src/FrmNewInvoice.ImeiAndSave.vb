@@ -65,7 +65,7 @@ Partial Public Class FrmNewInvoice
 
         End Try
     End Sub
-    Public Sub PhraseBuilder_Thread_IMEI(ByVal RowNo As Integer)
+    Public Sub QueueImeiCheck(ByVal RowNo As Integer)
         Try
             ' This path queues CheckImeiValue on the UI thread, since it reads the grids,
             ' deletes rows and shows dialogs.
