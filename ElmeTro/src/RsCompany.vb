@@ -395,7 +395,7 @@ Public Class RsCompany
                 If System.IO.File.Exists(sourcePath) Then
                     ' Eight slots, 0 to 7. Slot 7 stays Nothing, which VB compares equal to "", so
                     ' it is skipped below and every written entry ends with CR LF. Slot 0 must
-                    ' stay "User TDL=Yes" because DefineArray never clears it.
+                    ' stay "User TDL=Yes" because BlankEntriesAlreadyInFile never clears it.
                     Dim ArrayReplace(7) As String
                     ArrayReplace(0) = "User TDL=Yes"
                     ArrayReplace(1) = "tdl=" & Me.txtFilePath.Text & "\filtered-vouchers.txt"
@@ -406,7 +406,7 @@ Public Class RsCompany
                     ArrayReplace(6) = "tdl=" & Me.txtFilePath.Text & "\ElmeTroAllBatch.txt"
                     ' Clears each tdl entry already present in tally.ini, so the rewrite does not
                     ' add it a second time.
-                    DefineArray(ArrayReplace, sourcePath)
+                    BlankEntriesAlreadyInFile(ArrayReplace, sourcePath)
                     'open the streams to read the file by line.
                     Dim readStream As New IO.StreamReader(sourcePath)
                     Dim WriteString As String = ""
@@ -486,7 +486,7 @@ Public Class RsCompany
     ''' in FileName. Spaces are removed on both sides before the case-sensitive compare, so "tdl =
     ''' X:\Tally\partyvch.txt" matches "tdl=X:\Tally\partyvch.txt". Index 0 is never touched.
     ''' </summary>
-    Private Sub DefineArray(ByRef List() As String, ByVal FileName As String)
+    Private Sub BlankEntriesAlreadyInFile(ByRef List() As String, ByVal FileName As String)
         Dim str As New System.IO.StreamReader(FileName)
         Dim xu As Integer = 0
 

@@ -15,10 +15,10 @@ Public NotInheritable Class Splash
         Control.CheckForIllegalCrossThreadCalls = False
         Me.ShowInTaskbar = False
         Me.Visible = True
-        Call spthread()
+        Call CheckInternetAndStart()
     End Sub
 
-    Public Sub spthread()
+    Public Sub CheckInternetAndStart()
 
         ' This runs inside the Load handler, so Main starts only after the five-second wait.
         If IsInternetOn() = False Then

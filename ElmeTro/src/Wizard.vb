@@ -27,7 +27,7 @@ Public Class Wizard
                 TDL(3) = "TDL=" & TextBox1.Text & "\VchHavingSpecificGuid.txt"
                 TDL(4) = "TDL=" & TextBox1.Text & "\VchOfSpecificLedgerAll.txt"
                 ' Blanks entries already in the file, so a rerun adds no duplicate lines.
-                DefineArray(TDL, iniFile)
+                BlankEntriesAlreadyInFile(TDL, iniFile)
 
                 Dim reader As StreamReader = New StreamReader(iniFile)
                 Dim tmp As String = ""
@@ -87,7 +87,7 @@ Public Class Wizard
     ''' <summary>
     ''' Skips index 0 and matches whole lines exactly, case included.
     ''' </summary>
-    Private Sub DefineArray(ByRef List() As String, ByVal FileName As String)
+    Private Sub BlankEntriesAlreadyInFile(ByRef List() As String, ByVal FileName As String)
         Dim reader As StreamReader = New StreamReader(FileName)
         Dim i As Integer = 0
         Do While reader.Peek <> -1

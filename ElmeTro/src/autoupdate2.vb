@@ -3,12 +3,12 @@ Imports System.Threading
 Public Class autoupdate2
 
 #Region "Delegate"
-    Private Delegate Sub SplashChange_Delegate(ByVal StrStatus As String)
+    Private Delegate Sub ShowUpdateStatus_Delegate(ByVal StrStatus As String)
     Private Delegate Sub VersionChange_Delegate(ByVal StrStatus As String)
 #End Region
 
 #Region "Sub Functions"
-    Private Sub SplashChange(ByVal StrStatus As String)
+    Private Sub ShowUpdateStatus(ByVal StrStatus As String)
         Application.DoEvents()
         Me.lblUpdateStatus.Text = StrStatus
         Thread.Sleep(200)
@@ -57,10 +57,10 @@ Public Class autoupdate2
                             Call Thread_Update()
                         Catch ex As Exception
                             If Me.lblUpdateStatus.InvokeRequired Then
-                                Dim txt_delegate As New SplashChange_Delegate(AddressOf SplashChange)
+                                Dim txt_delegate As New ShowUpdateStatus_Delegate(AddressOf ShowUpdateStatus)
                                 Me.lblUpdateStatus.BeginInvoke(txt_delegate, "Unable to download file. Please Check Internet or Give Read/Write Permission.")
                             Else
-                                SplashChange("Unable to download file. Please Check Internet or Give Read/Write Permission.")
+                                ShowUpdateStatus("Unable to download file. Please Check Internet or Give Read/Write Permission.")
                             End If
                             Environment.Exit(-1)
                         End Try
@@ -124,27 +124,27 @@ Public Class autoupdate2
         Try
             For J = 0 To UpdateFiles.Length - 1
                 If lblUpdateStatus.InvokeRequired Then
-                    Dim txt_delegate As New SplashChange_Delegate(AddressOf SplashChange)
+                    Dim txt_delegate As New ShowUpdateStatus_Delegate(AddressOf ShowUpdateStatus)
                     lblUpdateStatus.BeginInvoke(txt_delegate, "Downloading " & J + 1 & " of " & UpdateFiles.Length)
                 Else
-                    SplashChange("Downloading " & J + 1 & " of " & UpdateFiles.Length)
+                    ShowUpdateStatus("Downloading " & J + 1 & " of " & UpdateFiles.Length)
                 End If
                 Thread.Sleep(2000)
                 wClientObj.DownloadFile(url_path & UpdateFiles(J), ObjConMod.LocalFolder & "\" & UpdateFiles(J))
             Next
 
             If lblUpdateStatus.InvokeRequired Then
-                Dim txt_delegate As New SplashChange_Delegate(AddressOf SplashChange)
+                Dim txt_delegate As New ShowUpdateStatus_Delegate(AddressOf ShowUpdateStatus)
                 lblUpdateStatus.BeginInvoke(txt_delegate, "Copying...")
             Else
-                SplashChange("Copying...")
+                ShowUpdateStatus("Copying...")
             End If
             Thread.Sleep(2000)
             If lblUpdateStatus.InvokeRequired Then
-                Dim txt_delegate As New SplashChange_Delegate(AddressOf SplashChange)
+                Dim txt_delegate As New ShowUpdateStatus_Delegate(AddressOf ShowUpdateStatus)
                 lblUpdateStatus.BeginInvoke(txt_delegate, "Update Complete. Thanks for update.")
             Else
-                SplashChange("Update Complete. Thanks for update.")
+                ShowUpdateStatus("Update Complete. Thanks for update.")
             End If
             Thread.Sleep(3000)
 
