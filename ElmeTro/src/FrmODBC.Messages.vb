@@ -99,14 +99,14 @@ Partial Public Class FrmODBC
     Private Function ManageMessage(ByRef Sender As Object, ByRef Msg As Message) As Boolean
         Try
             If Msg.Body = Nothing Then
-                If CType(Msg, System.Object).ToString.Contains("<received xmlns=""urn:xmpp:receipts"" type=""displayed""") Then
+                If Msg.ToString.Contains("<received xmlns=""urn:xmpp:receipts"" type=""displayed""") Then
                     Try
                         Dim oDomDoc As MSXML2.DOMDocument30
                         oDomDoc = New MSXML2.DOMDocument30Class
                         oDomDoc.async = False
                         oDomDoc.resolveExternals = False
-                        oDomDoc.loadXML(CType(Msg, System.Object).ToString)
-                        Dim strreceipt As String = "<message from=""" & txtUserID.Text & UseSrvr & """ to=""" & System.Security.SecurityElement.Escape(CType(Msg, System.Object).From.ToString()) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(CType(oDomDoc.getElementsByTagName("message/received").item(0), IXMLDOMElement).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
+                        oDomDoc.loadXML(Msg.ToString)
+                        Dim strreceipt As String = "<message from=""" & txtUserID.Text & UseSrvr & """ to=""" & System.Security.SecurityElement.Escape(Msg.From.ToString()) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(CType(oDomDoc.getElementsByTagName("message/received").item(0), IXMLDOMElement).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
                         xmpp.Send(strreceipt)
                     Catch ex As Exception
 
@@ -114,17 +114,17 @@ Partial Public Class FrmODBC
                     Exit Function
                 End If
             Else
-                Dim strreceipt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & System.Security.SecurityElement.Escape(CType(Msg, System.Object).From.ToString()) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(CType(Msg, System.Object).Id) & "'></received></message>"
+                Dim strreceipt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString()) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id) & "'></received></message>"
                 xmpp.Send(strreceipt)
-                If CType(Msg, System.Object).Id Is Nothing Then ' an acknowledgement carries no Id: no repeat check
-                ElseIf Not ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Replace(CType(Msg, System.Object).Id, "'", "''") & "'") Then
-                    ObjConMod.ExecuteNonQuery("Insert into [" & txtUserID.Text & "](msgid,transid) values('" & Replace(CType(Msg, System.Object).Id, "'", "''") & "','" & Replace(CType(Msg, System.Object).Id, "'", "''") & "')")
+                If Msg.Id Is Nothing Then ' an acknowledgement carries no Id: no repeat check
+                ElseIf Not ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Replace(Msg.Id, "'", "''") & "'") Then
+                    ObjConMod.ExecuteNonQuery("Insert into [" & txtUserID.Text & "](msgid,transid) values('" & Replace(Msg.Id, "'", "''") & "','" & Replace(Msg.Id, "'", "''") & "')")
                 Else
                     Exit Function
                 End If
             End If
             If Not Msg.Body Is Nothing Then
-                Dim Comp As String = CType(Msg, System.Object).From.User
+                Dim Comp As String = Msg.From.User
                 Dim vcount As Integer = 0
                 Dim mpart As String() = Nothing
 
@@ -136,9 +136,9 @@ Partial Public Class FrmODBC
                     Dim partno = res(1).Split("/")
                     Dim incount = 0
                     Dim chkstatus As Boolean = False
-                    chkstatus = ObjConMod.CheckData(txtAccID.Text, "Inbox", " FromAccID='" & CType(Msg, System.Object).From.User & "' and ToAccID='" & txtAccID.Text & "' and Msg='" & Replace(res(0), "'", "''") & "' and TotalPart='" & Replace(partno(1), "'", "''") & "' and PartNo='" & Replace(partno(0), "'", "''") & "'", incount)
+                    chkstatus = ObjConMod.CheckData(txtAccID.Text, "Inbox", " FromAccID='" & Msg.From.User & "' and ToAccID='" & txtAccID.Text & "' and Msg='" & Replace(res(0), "'", "''") & "' and TotalPart='" & Replace(partno(1), "'", "''") & "' and PartNo='" & Replace(partno(0), "'", "''") & "'", incount)
                     If (incount = 0 And chkstatus) Then
-                        ObjConMod.ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & CType(Msg, System.Object).From.User & "','" & txtAccID.Text & "','" & Replace(res(0), "'", "''") & "','" & Replace(partno(1), "'", "''") & "','" & Replace(partno(0), "'", "''") & "','" & Replace(partno(2), "'", "''") & "')")
+                        ObjConMod.ExecuteNonQuery("Insert Into Inbox(FromAccID,ToAccID,Msg,TotalPart,PartNo,MsgID) Values('" & Msg.From.User & "','" & txtAccID.Text & "','" & Replace(res(0), "'", "''") & "','" & Replace(partno(1), "'", "''") & "','" & Replace(partno(0), "'", "''") & "','" & Replace(partno(2), "'", "''") & "')")
                     End If
                     chkstatus = ObjConMod.CheckData(txtAccID.Text, "Inbox", " MsgID='" & Replace(partno(2), "'", "''") & "'", incount)
                     If incount = CInt(partno(1)) Then
@@ -163,7 +163,7 @@ Partial Public Class FrmODBC
                     json = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(Msg.Body, ShKey))
                 End If
                 Dim VType As String = json.SelectToken("vtype").ToString
-                Dim drConn As DataRow() = ObjConMod.dtRoaster.Select("CompanyID='" & CType(Msg, System.Object).To.User & "' and LedgerID='" & CType(Msg, System.Object).From.User & "'")
+                Dim drConn As DataRow() = ObjConMod.dtRoaster.Select("CompanyID='" & Msg.To.User & "' and LedgerID='" & Msg.From.User & "'")
                 Dim partyname As String = ""
                 partyname = Replace(partyname, """", "", 1, -1, CompareMethod.Binary)
                 If drConn.Length = 0 Then Exit Function
@@ -173,9 +173,9 @@ Partial Public Class FrmODBC
                 MsgID = json.SelectToken("msgid").ToString
                 MsgID = Replace(MsgID, """", "", 1, -1, CompareMethod.Binary)
                 If VType.ToUpper = "MESSAGE" Then
-                    ObjConMod.UpdateTreeViewDetail(CType(Msg, System.Object).To.User & "#" & CType(Msg, System.Object).From.User, Color.DarkMagenta, FontStyle.Bold)
-                    ObjConMod.UpdateTreeViewDetail(CType(Msg, System.Object).To.User, Color.DarkMagenta, FontStyle.Bold)
-                    Dim filepath As String = ObjConMod.LocalFolder & "\" & CType(Msg, System.Object).To.User & CType(Msg, System.Object).From.User & "Message.txt"
+                    ObjConMod.UpdateTreeViewDetail(Msg.To.User & "#" & Msg.From.User, Color.DarkMagenta, FontStyle.Bold)
+                    ObjConMod.UpdateTreeViewDetail(Msg.To.User, Color.DarkMagenta, FontStyle.Bold)
+                    Dim filepath As String = ObjConMod.LocalFolder & "\" & Msg.To.User & Msg.From.User & "Message.txt"
                     Dim filestr As String = vbCrLf & vbCrLf & json.SelectToken("msgid").ToString.Replace("""", "") & "ø" & partyname & " ->  " & Replace(json.SelectToken("message").ToString.Replace("""", ""), "\n", vbCrLf, 1, -1, CompareMethod.Binary)
                     Dim fileContent = vbCrLf & vbCrLf & json.SelectToken("msgid").ToString.Replace("""", "") & "ø" & partyname & " ->  " & Replace(json.SelectToken("message").ToString.Replace("""", ""), "\n", vbCrLf, 1, -1, CompareMethod.Binary)
                     If File.Exists(filepath) Then
@@ -289,9 +289,9 @@ Partial Public Class FrmODBC
                             End If
                         End If
                     End If
-                    ObjConMod.UpdateTreeViewDetail(CType(Msg, System.Object).To.User & "#" & CType(Msg, System.Object).From.User, Color.Blue, FontStyle.Bold)
-                    ObjConMod.UpdateTreeViewDetail(CType(Msg, System.Object).To.User, Color.Blue, FontStyle.Bold)
-                    JidRecv = CType(Msg, System.Object).From.Bare
+                    ObjConMod.UpdateTreeViewDetail(Msg.To.User & "#" & Msg.From.User, Color.Blue, FontStyle.Bold)
+                    ObjConMod.UpdateTreeViewDetail(Msg.To.User, Color.Blue, FontStyle.Bold)
+                    JidRecv = Msg.From.Bare
                     outMessage = "{""msgid"":""" & MsgID & """,""vtype"":""DELVACK""}"
                     outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
                     If xmpp.Authenticated Then

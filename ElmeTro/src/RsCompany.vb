@@ -23,7 +23,7 @@ Public Class RsCompany
     End Sub
 
     Private Sub RsCompany_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        If e.KeyChar = CChar(ChrW(Keys.Enter)) Then
+        If e.KeyChar = ChrW(Keys.Enter) Then
             SendKeys.Send(vbTab)
         End If
     End Sub
