@@ -286,9 +286,7 @@ namespace RTSlinkDLL
         // Output:		returns 0 for success, and an error value on failure
         public long Send(string pstrXMLRequest)
         {
-            long lngResult;
-            lngResult = this.Send(pstrXMLRequest, "http://127.0.0.1:9000");
-            return lngResult;
+            return this.Send(pstrXMLRequest, "http://127.0.0.1:9000");
         }
 
         // Function:    RTSlink.CompleteURI
@@ -328,8 +326,6 @@ namespace RTSlinkDLL
         {
             // Build a Tally SQlRequest using the supplied parameters and send it via HTTP POST
 
-            long lngResult = 0;
-
             // build request envelope
             string strXMLPart2 = "</SQLREQUEST><STATICVARIABLES><SVEXPORTFORMAT>$$SysName:";
             const string strXMLPart3 = "</SVEXPORTFORMAT></STATICVARIABLES></REQUESTDESC><REQUESTDATA/></EXPORTDATA></BODY></ENVELOPE>";
@@ -343,9 +339,7 @@ namespace RTSlinkDLL
 
             // do the POST
             string strCompleteURI = this.CompleteURI(pstrURI);
-            lngResult = this.Send(strXMLRequest, strCompleteURI);
-
-            return lngResult;
+            return this.Send(strXMLRequest, strCompleteURI);
         }
 
         // Function:	RTSlink.SQLRequest
@@ -355,9 +349,7 @@ namespace RTSlinkDLL
         // Output:		above
         public long SQLRequest(string pstrSQLRequest, string pstrURI)
         {
-            long lngResult;
-            lngResult = this.SQLRequest(pstrSQLRequest, pstrURI, "XML");
-            return lngResult;
+            return this.SQLRequest(pstrSQLRequest, pstrURI, "XML");
         }
 
         // Function:	RTSlink.SQLRequest
@@ -367,9 +359,7 @@ namespace RTSlinkDLL
         // Output:		above
         public long SQLRequest(string pstrSQLRequest)
         {
-            long lngResult;
-            lngResult = this.SQLRequest(pstrSQLRequest, "http://127.0.0.1:9000", "XML");
-            return lngResult;
+            return this.SQLRequest(pstrSQLRequest, "http://127.0.0.1:9000", "XML");
         }
     }
 
