@@ -13,8 +13,7 @@ Public Class Register
 
     Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
         TextBox1.BackColor = Color.White
-        Dim email As String = TextBox1.Text
-        If objMaster.emailaddresscheck(email) Then
+        If objMaster.emailaddresscheck(TextBox1.Text) Then
             PictureBox1.Visible = True
         Else
             PictureBox1.Visible = False
@@ -342,8 +341,7 @@ Public Class Register
 
     Private Sub TxtfEmail_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtfEmail.TextChanged
         TxtfEmail.BackColor = Color.White
-        Dim email As String = TxtfEmail.Text
-        If objMaster.emailaddresscheck(email) Then
+        If objMaster.emailaddresscheck(TxtfEmail.Text) Then
             PictureBox2.Visible = True
         Else
             PictureBox2.Visible = False
@@ -354,8 +352,7 @@ Public Class Register
 
     Private Sub TxtUserName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtUserName.TextChanged
         TxtUserName.BackColor = Color.White
-        Dim email As String = TxtUserName.Text
-        If objMaster.emailaddresscheck(email) Then
+        If objMaster.emailaddresscheck(TxtUserName.Text) Then
             PictureBox3.Visible = True
         Else
             PictureBox3.Visible = False

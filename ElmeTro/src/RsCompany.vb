@@ -512,9 +512,8 @@ Public Class RsCompany
 
     Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         If CheckBox1.Checked = True Then
-            Dim result As MsgBoxResult = MsgBox("Are you sure,you want to skip this step?", MsgBoxStyle.YesNo, _Company)
             ' Answering No leaves the box checked and the configuration panel shown.
-            If result = MsgBoxResult.Yes Then
+            If MsgBox("Are you sure,you want to skip this step?", MsgBoxStyle.YesNo, _Company) = MsgBoxResult.Yes Then
                 grpConfigure.Visible = False
                 pnlConfig.Visible = False
                 Button1.Enabled = True
@@ -543,8 +542,7 @@ Public Class RsCompany
     Private Sub CmbSoftware_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmbSoftware.SelectedIndexChanged
         ' Asked on every selection change. Answering No keeps the new selection but leaves the
         ' panels as they were.
-        Dim _msgbox As MsgBoxResult = MsgBox("Are you sure?", MsgBoxStyle.YesNo, "ElmeTro")
-        If _msgbox = MsgBoxResult.Yes Then
+        If MsgBox("Are you sure?", MsgBoxStyle.YesNo, "ElmeTro") = MsgBoxResult.Yes Then
             If CmbSoftware.Text = "" Then
                 MsgBox("Please select accounting software.", , "ElmeTro")
             ElseIf CmbSoftware.Text = "Tally Solutions" Then

@@ -27,10 +27,7 @@ Public Class frmChangePassword
             ' JsonConvert.ToString quotes and escapes each value, so quotes or backslashes in a
             ' password keep the JSON valid.
             jsonString = "{""reqtype"":""changepasswd"",""email"":" + Newtonsoft.Json.JsonConvert.ToString(GlobleEMail) + ",""passwd"":" + Newtonsoft.Json.JsonConvert.ToString(GloblePass) + ",""newpasswd"":" + Newtonsoft.Json.JsonConvert.ToString(TxtNewPassword.Text) + "}"
-            Dim result_post As String
-            result_post = GetWebData(EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ApiUrl)
-
-            Dim readingJson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(result_post, "YOUR_ENCRYPTION_KEY"))
+            Dim readingJson As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(GetWebData(EncryptWithKey(jsonString, "YOUR_ENCRYPTION_KEY"), ApiUrl), "YOUR_ENCRYPTION_KEY"))
             Dim ChkMsg As String = readingJson.SelectToken("response").ToString
             ' Token ToString keeps the JSON quotes, so the match is against "OK" in quotes;
             ' ToUpper also accepts "ok".
