@@ -76,12 +76,10 @@ Partial Public Class FrmURL
                     Exit Sub
                 End If
 
-                Dim strcondition As MsgBoxResult = MsgBox("ElmeTro Partner Name : " & responseJSON.SelectToken("compname").ToString.Replace("""", "") & "." & vbCrLf & " Do you want to send connection request?", MsgBoxStyle.YesNo)
-                If strcondition = MsgBoxResult.Yes Then
+                If MsgBox("ElmeTro Partner Name : " & responseJSON.SelectToken("compname").ToString.Replace("""", "") & "." & vbCrLf & " Do you want to send connection request?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     ' The input is cleared only when AddContact returns True, so a failed add
                     ' leaves the ID in place for another try.
-                    Dim blnAdded As Boolean = AddContact(accid, responseJSON.SelectToken("compname").ToString.Replace("""", ""))
-                    If blnAdded = True Then
+                    If AddContact(accid, responseJSON.SelectToken("compname").ToString.Replace("""", "")) = True Then
                         txtAccID.Text = ""
                     End If
                 Else
