@@ -255,10 +255,10 @@ Public Class FrmMain
 
     End Sub
     Public Sub StartXmppKeepAlive()
-        Dim clock As System.Threading.Thread
-        clock = New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
-        clock.Priority = Threading.ThreadPriority.Lowest
-        clock.Start()
+        Dim workerThread As System.Threading.Thread
+        workerThread = New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
+        workerThread.Priority = Threading.ThreadPriority.Lowest
+        workerThread.Start()
     End Sub
 
     Private Sub txtInMessage_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtInMessage.TextChanged

@@ -76,9 +76,9 @@ Partial Public Class FrmNewInvoice
     End Sub
     Public Sub Loading_Thred()
         Try
-            Dim buildPhrase As New Thread(AddressOf UpdateLoadingLabel)
-            buildPhrase.Priority = ThreadPriority.Lowest
-            buildPhrase.Start()
+            Dim workerThread As New Thread(AddressOf UpdateLoadingLabel)
+            workerThread.Priority = ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
 
         End Try
