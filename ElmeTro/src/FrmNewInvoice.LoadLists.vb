@@ -75,7 +75,7 @@ Partial Public Class FrmNewInvoice
             End If
         End If
     End Sub
-    Private Sub NewInvoice_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmNewInvoice_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Try
             sqlCon.Open()
             pnlLoading.Visible = True

@@ -22,7 +22,7 @@ Public Class autoupdate2
 #End Region
 
 #Region "Laod Event"
-    Private Sub autoupdate_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub autoupdate2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Me.lblVersion.Text = "Current Version : " & ObjConMod.AccVersion
             Me.lblVersion.Tag = ObjConMod.VersionCode
