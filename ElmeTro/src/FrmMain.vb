@@ -19,7 +19,7 @@ Public Class FrmMain
     Dim stThraed As String = "N"
     Dim i As Integer
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The contact list, presence and message callbacks and the keep-alive thread all write to
         ' controls from threads other than the UI thread, so this check is switched off.
         CheckForIllegalCrossThreadCalls = False
@@ -197,7 +197,7 @@ Public Class FrmMain
             Me.Button2.Enabled = True
             Me.Button3.Enabled = True
             Me.Height = 354
-            PhraseBuilder_Thread()
+            StartXmppKeepAlive()
             conn = True
         Catch ex As Exception
             conn = False
@@ -228,7 +228,7 @@ Public Class FrmMain
     ''' Resends the shared presence p every 500 ms, so changes made by the Available, Unavailable
     ''' and typing handlers reach contacts on the next pass.
     ''' </summary>
-    Public Sub PhraseBuilder()
+    Public Sub KeepXmppConnectionAlive()
 
         Dim Quiting As Boolean = False
         While Quiting = False
@@ -254,11 +254,11 @@ Public Class FrmMain
         End While
 
     End Sub
-    Public Sub PhraseBuilder_Thread()
-        Dim clock As System.Threading.Thread
-        clock = New System.Threading.Thread(AddressOf PhraseBuilder)
-        clock.Priority = Threading.ThreadPriority.Lowest
-        clock.Start()
+    Public Sub StartXmppKeepAlive()
+        Dim workerThread As System.Threading.Thread
+        workerThread = New System.Threading.Thread(AddressOf KeepXmppConnectionAlive)
+        workerThread.Priority = Threading.ThreadPriority.Lowest
+        workerThread.Start()
     End Sub
 
     Private Sub txtInMessage_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtInMessage.TextChanged
@@ -293,7 +293,7 @@ Public Class FrmMain
 
     End Sub
 
-    Private Sub Form_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub FrmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         stThraed = "Y"
         ' Threads made with New Thread are foreground threads. A secondary window ends its own
         ' keep-alive loop through the stop flag. Ending the process from the main window also

@@ -65,7 +65,7 @@ Partial Public Class FrmNewInvoice
 
         End Try
     End Sub
-    Public Sub PhraseBuilder_Thread_IMEI(ByVal RowNo As Integer)
+    Public Sub QueueImeiCheck(ByVal RowNo As Integer)
         Try
             ' This path queues CheckImeiValue on the UI thread, since it reads the grids,
             ' deletes rows and shows dialogs.
@@ -76,9 +76,9 @@ Partial Public Class FrmNewInvoice
     End Sub
     Public Sub Loading_Thred()
         Try
-            Dim buildPhrase As New Thread(AddressOf UpdateLoadingLabel)
-            buildPhrase.Priority = ThreadPriority.Lowest
-            buildPhrase.Start()
+            Dim workerThread As New Thread(AddressOf UpdateLoadingLabel)
+            workerThread.Priority = ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
 
         End Try

@@ -10,7 +10,7 @@ Partial Public Class FrmODBC
 #Region "Global Variable declaration"
 
 #End Region
-#Region "Send Socket From Phrase Builder"
+#Region "Send Socket Message"
     Public Sub SendMessageFromSocket(ByVal FromParty As String, ByVal ToParty As String, ByVal MsgStr As String, ByRef Bool As Boolean, ByVal vType As String, ByVal Remark As String, ByVal msgID As String)
         Dim RoasterRows As DataRow()
         Dim OutStr As String = ""
@@ -43,9 +43,9 @@ Partial Public Class FrmODBC
                 ObjConMod.SendXmppMessage(OutStr, xmpp, New Jid(txtUserID.Text + UseSrvr), New Jid(JidRecv), "Notification")
                 Bool = True
                 If LvVoucherOutbox.InvokeRequired Then
-                    LvVoucherOutbox.BeginInvoke(New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load), New Object() {msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
+                    LvVoucherOutbox.BeginInvoke(New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem), New Object() {msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
                 Else
-                    LvVoucherOutbox_Load(msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
+                    ListViewVoucherOutboxAddItem(msgID, RoasterRows(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
                 End If
                 Dim LogFileFullPath As String
                 ' The log is appended per sender and receiver pair at
@@ -70,7 +70,7 @@ Partial Public Class FrmODBC
     End Sub
 #End Region
 #Region "FrmLoad"
-    Private Sub FrmQuery_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmODBC_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Label15.Text = "ElmeTro Version " & ObjConMod.AccVersion & " - For ODBC Users"
             ' XMPP event handlers below set control properties directly from library threads; this
@@ -112,7 +112,7 @@ Partial Public Class FrmODBC
                 ObjConMod.AdRoasterTreeView(dr("LedgerID"), dr("LedgerName"), txtUserID.Text)
             Next
             LoadVoucher()
-            PhraseBuilder_Thread_LoadFrom()
+            StartConnectOnLoad()
             Me.BringToFront()
 
         Catch ex As Exception
@@ -171,8 +171,8 @@ Partial Public Class FrmODBC
             End If
             ' The worker threads start before the caption and credential checks below; Connect
             ' always returns "".
-            PhraseBuilder_Thread()
-            PhraseBuilder_Thread_xmpp()
+            StartIdleLoop()
+            StartXmppKeepAlive()
             If Button1.Text = "Connected" Then
                 Return ""
             End If

@@ -29,9 +29,9 @@ Partial Public Class FrmURL
                 ObjConMod.SendXmppMessage(tempjson, xmpp, New Jid(txtUserID.Text & UseSrvr), New Jid(JidRecv), "Notification")
                 Bool = True
                 If LvVoucherOutbox.InvokeRequired Then
-                    LvVoucherOutbox.BeginInvoke(New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load), New Object() {msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
+                    LvVoucherOutbox.BeginInvoke(New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem), New Object() {msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2})
                 Else
-                    LvVoucherOutbox_Load(msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
+                    ListViewVoucherOutboxAddItem(msgID, dr(0)("LedgerName"), vType.ToUpper, Format(Date.Now, "dd-MM-yyyy"), "", "", "", Remark, "", "", "", "", Format(Date.Now, "dd-MM-yyyy"), 2)
                 End If
                 Dim path As String = ObjConMod.LocalFolder & "\" & txtUserID.Text & ToParty & "httpMessage.txt"
 
@@ -53,7 +53,7 @@ Partial Public Class FrmURL
 
 
 
-    Private Sub FrmQuery_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmURL_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         Try
             Label15.Text = "ElmeTro Version " & AccVersion & " - For URL/HTTP Post Users"
             Control.CheckForIllegalCrossThreadCalls = False
@@ -91,7 +91,7 @@ Partial Public Class FrmURL
                 ObjConMod.AdRoasterTreeView(dr(I)("LedgerID"), dr(I)("LedgerName"), txtUserID.Text)
             Next
             LoadVoucher()
-            Call PhraseBuilder_Thread_LoadFrom()
+            Call StartConnectOnLoad()
 
             Me.BringToFront()
 
@@ -142,8 +142,8 @@ Partial Public Class FrmURL
                 Label2.Text = "Please select company. Check tally open or not."
                 Return ""
             End If
-            Call PhraseBuilder_Thread()
-            Call PhraseBuilder_Thread_xmpp()
+            Call StartIdleLoop()
+            Call StartXmppKeepAlive()
             If Button1.Text = "Connected" Then Return ""
             If txtUserID.Text = "" Or txtPwd.Text = "" Then
                 Label2.Text = "Please Enter UserID and Password" & txtUserID.Text

@@ -117,7 +117,7 @@ Partial Public Class FrmURL
         End Try
     End Sub
 
-    Sub PhraseBuilder3()
+    Sub KeepXmppConnectionAlive()
         Dim flagExitloop As Boolean = False
         Try
             ' flagExitloop is set once the window is closed, so the loop ends with its window. It
@@ -144,31 +144,31 @@ Partial Public Class FrmURL
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder4()
+    Sub ConnectOnLoad()
         Try
             Connect()
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder_Thread_xmpp()
+    Sub StartXmppKeepAlive()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder3)
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf KeepXmppConnectionAlive)
+            workerThread.IsBackground = True
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder_Thread_LoadFrom()
+    Sub StartConnectOnLoad()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder4)
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf ConnectOnLoad)
+            workerThread.IsBackground = True
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder()
+    Sub IdleLoop()
         Dim flagExitloop As Boolean = False
         Do Until flagExitloop
             Try
@@ -185,17 +185,17 @@ Partial Public Class FrmURL
         Loop
     End Sub
 
-    Sub PhraseBuilder_Thread()
+    Sub StartIdleLoop()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder)
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf IdleLoop)
+            workerThread.IsBackground = True
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
 
-    Sub PhraseBuilder2()
+    Sub ShowUpdatingWindow()
         Try
             Dim f1 As New frmProcess
             f1.Name = "frm1"
@@ -209,12 +209,12 @@ Partial Public Class FrmURL
         Catch ex As Exception
         End Try
     End Sub
-    Sub PhraseBuilder_Thread_Update()
+    Sub StartUpdatingWindow()
         Try
-            Dim point_in_space_thread As New Threading.Thread(AddressOf PhraseBuilder2)
-            point_in_space_thread.Priority = Threading.ThreadPriority.Lowest
-            point_in_space_thread.IsBackground = True
-            point_in_space_thread.Start()
+            Dim workerThread As New Threading.Thread(AddressOf ShowUpdatingWindow)
+            workerThread.Priority = Threading.ThreadPriority.Lowest
+            workerThread.IsBackground = True
+            workerThread.Start()
         Catch ex As Exception
         End Try
     End Sub
@@ -297,7 +297,7 @@ Partial Public Class FrmURL
         Return ReturnValue
     End Function
 
-    Private Sub LvVoucherOutbox_Load(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String, ByVal fld6 As String, ByVal fld7 As String, ByVal fld8 As String, ByVal fld9 As String, ByVal fld10 As String, ByVal fld11 As String, ByVal fld12 As String, ByVal fld13 As String, ByVal fld14 As Integer)
+    Private Sub ListViewVoucherOutboxAddItem(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String, ByVal fld6 As String, ByVal fld7 As String, ByVal fld8 As String, ByVal fld9 As String, ByVal fld10 As String, ByVal fld11 As String, ByVal fld12 As String, ByVal fld13 As String, ByVal fld14 As Integer)
 
         With LvVoucherOutbox
             Dim ColumnWidth As Integer
@@ -505,7 +505,7 @@ Partial Public Class FrmURL
     End Function
 
     Private Sub btVerify_Click(sender As Object, e As EventArgs) Handles btVerify.Click
-        populateLV(txtAccID.Text.ToLower)
+        VerifyPartner(txtAccID.Text.ToLower)
     End Sub
 
 End Class

@@ -23,7 +23,7 @@ Public Class RsCompany
     End Sub
 
     Private Sub RsCompany_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        If e.KeyChar = CChar(ChrW(Keys.Enter)) Then
+        If e.KeyChar = ChrW(Keys.Enter) Then
             SendKeys.Send(vbTab)
         End If
     End Sub
@@ -308,10 +308,10 @@ Public Class RsCompany
         End Try
     End Sub
     ''' <summary>
-    ''' Handles txtPort, despite its name. Only Backspace (8) and the digits '0' to '9' (48 to 57)
-    ''' are let through as typed keys, which CInt in Button1_Click relies on.
+    ''' Only Backspace (8) and the digits '0' to '9' (48 to 57) are let through as typed keys,
+    ''' which CInt in Button1_Click relies on.
     ''' </summary>
-    Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtPort.KeyPress
+    Private Sub txtPort_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtPort.KeyPress
         If Asc(e.KeyChar) <> 8 Then
             If Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57 Then
                 e.Handled = True
@@ -395,7 +395,7 @@ Public Class RsCompany
                 If System.IO.File.Exists(sourcePath) Then
                     ' Eight slots, 0 to 7. Slot 7 stays Nothing, which VB compares equal to "", so
                     ' it is skipped below and every written entry ends with CR LF. Slot 0 must
-                    ' stay "User TDL=Yes" because DefineArray never clears it.
+                    ' stay "User TDL=Yes" because BlankEntriesAlreadyInFile never clears it.
                     Dim ArrayReplace(7) As String
                     ArrayReplace(0) = "User TDL=Yes"
                     ArrayReplace(1) = "tdl=" & Me.txtFilePath.Text & "\filtered-vouchers.txt"
@@ -406,7 +406,7 @@ Public Class RsCompany
                     ArrayReplace(6) = "tdl=" & Me.txtFilePath.Text & "\ElmeTroAllBatch.txt"
                     ' Clears each tdl entry already present in tally.ini, so the rewrite does not
                     ' add it a second time.
-                    DefineArray(ArrayReplace, sourcePath)
+                    BlankEntriesAlreadyInFile(ArrayReplace, sourcePath)
                     'open the streams to read the file by line.
                     Dim readStream As New IO.StreamReader(sourcePath)
                     Dim WriteString As String = ""
@@ -486,7 +486,7 @@ Public Class RsCompany
     ''' in FileName. Spaces are removed on both sides before the case-sensitive compare, so "tdl =
     ''' X:\Tally\partyvch.txt" matches "tdl=X:\Tally\partyvch.txt". Index 0 is never touched.
     ''' </summary>
-    Private Sub DefineArray(ByRef List() As String, ByVal FileName As String)
+    Private Sub BlankEntriesAlreadyInFile(ByRef List() As String, ByVal FileName As String)
         Dim str As New System.IO.StreamReader(FileName)
         Dim xu As Integer = 0
 
@@ -512,9 +512,8 @@ Public Class RsCompany
 
     Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         If CheckBox1.Checked = True Then
-            Dim result As MsgBoxResult = MsgBox("Are you sure,you want to skip this step?", MsgBoxStyle.YesNo, _Company)
             ' Answering No leaves the box checked and the configuration panel shown.
-            If result = MsgBoxResult.Yes Then
+            If MsgBox("Are you sure,you want to skip this step?", MsgBoxStyle.YesNo, _Company) = MsgBoxResult.Yes Then
                 grpConfigure.Visible = False
                 pnlConfig.Visible = False
                 Button1.Enabled = True
@@ -543,8 +542,7 @@ Public Class RsCompany
     Private Sub CmbSoftware_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmbSoftware.SelectedIndexChanged
         ' Asked on every selection change. Answering No keeps the new selection but leaves the
         ' panels as they were.
-        Dim _msgbox As MsgBoxResult = MsgBox("Are you sure?", MsgBoxStyle.YesNo, "ElmeTro")
-        If _msgbox = MsgBoxResult.Yes Then
+        If MsgBox("Are you sure?", MsgBoxStyle.YesNo, "ElmeTro") = MsgBoxResult.Yes Then
             If CmbSoftware.Text = "" Then
                 MsgBox("Please select accounting software.", , "ElmeTro")
             ElseIf CmbSoftware.Text = "Tally Solutions" Then
@@ -595,7 +593,7 @@ Public Class RsCompany
     ''' <summary>
     ''' Handles txtBooksFrom, with the same digit and Backspace filter as the port box.
     ''' </summary>
-    Private Sub TextBox1_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtBooksFrom.KeyPress
+    Private Sub txtBooksFrom_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtBooksFrom.KeyPress
         If Asc(e.KeyChar) <> 8 Then
             If Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57 Then
                 e.Handled = True
@@ -653,10 +651,9 @@ Public Class RsCompany
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this handles BtLoadCompany.Click. The Cancel button Button7 is handled by
-    ''' Button7_Click_1.
+    ''' Fills the company list. The Cancel button Button7 is handled by Button7_Click_1.
     ''' </summary>
-    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLoadCompany.Click
+    Private Sub BtLoadCompany_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLoadCompany.Click
         'Fill company
         FillCompany()
     End Sub
