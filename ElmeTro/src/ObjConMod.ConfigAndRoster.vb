@@ -332,7 +332,7 @@ Partial Module ObjConMod
     ''' chosen by Software, and a message table. Every error is swallowed, so the caller gets no
     ''' failure signal.
     ''' </summary>
-    Public Sub PhraseBuilder_Thread_xmpp(ByVal UserID As String, ByVal CompanyName As String, ByVal UrlPort As String, ByRef tv As TreeView, ByRef FrmSource As Form, ByVal IsSplash As Boolean, ByVal MaxCompany As String, ByVal AllowPaymentVoucher As String, ByVal AllowSalesInvoice As String, ByVal Software As String, ByVal dsn As String, ByVal dsnid As String, ByVal dsnpwd As String, ByVal BooksFrmDate As String, ByVal PostFromDate As String, ByVal Passw As String, Optional ByVal ExcelImport As String = "N", Optional ByVal InvoiceAddEdit As String = "N", Optional ByVal ServerUrl As String = "", Optional ByVal CompMobileNo As String = "")
+    Public Sub AddOnlineCompany(ByVal UserID As String, ByVal CompanyName As String, ByVal UrlPort As String, ByRef tv As TreeView, ByRef FrmSource As Form, ByVal IsSplash As Boolean, ByVal MaxCompany As String, ByVal AllowPaymentVoucher As String, ByVal AllowSalesInvoice As String, ByVal Software As String, ByVal dsn As String, ByVal dsnid As String, ByVal dsnpwd As String, ByVal BooksFrmDate As String, ByVal PostFromDate As String, ByVal Passw As String, Optional ByVal ExcelImport As String = "N", Optional ByVal InvoiceAddEdit As String = "N", Optional ByVal ServerUrl As String = "", Optional ByVal CompMobileNo As String = "")
         Dim drnew As DataRow
         Dim UrlPort1() As String
         Dim TvNode As TreeNode

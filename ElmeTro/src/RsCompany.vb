@@ -209,7 +209,7 @@ Public Class RsCompany
                                                 ' current month as yyyyMMdd. Software, DSN/URL and
                                                 ' user/method follow the same URL mapping as the
                                                 ' request.
-                                                ObjConMod.PhraseBuilder_Thread_xmpp(_reqNo, _compName, _UrlPort, MainMDIForm.TvCompany, Me, False, 5, "Y", "Y", IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text), IIf(pnlUrl.Visible = True, txtUrl.Text, txtDsnName.Text), IIf(pnlUrl.Visible = True, cmbMethod.Text, txtDsnUID.Text), txtDSNPwd.Text, txtBooksFrom.Text, Format(Date.Now, "yyyyMM") + "01", _Password, "N", "N", "", "")
+                                                ObjConMod.AddOnlineCompany(_reqNo, _compName, _UrlPort, MainMDIForm.TvCompany, Me, False, 5, "Y", "Y", IIf(CmbSoftware.Text = "URL / HTTP Post", "URL", CmbSoftware.Text), IIf(pnlUrl.Visible = True, txtUrl.Text, txtDsnName.Text), IIf(pnlUrl.Visible = True, cmbMethod.Text, txtDsnUID.Text), txtDSNPwd.Text, txtBooksFrom.Text, Format(Date.Now, "yyyyMM") + "01", _Password, "N", "N", "", "")
                                                 Me.Close()
 
                                             Else

@@ -188,7 +188,7 @@ Public Class Api
     End Function
 
     ''' <summary>
-    ''' The fields PhraseBuilder_Thread_xmpp takes, per company. MainMDIForm doubles every backslash of this
+    ''' The fields AddOnlineCompany takes, per company. MainMDIForm doubles every backslash of this
     ''' reply before parsing, so a '"' (sent as \") would break it; the program strips quotes from every value
     ''' anyway, so they are left out.
     ''' </summary>

@@ -52,7 +52,7 @@ Public Class OdbcUrlFixture
         OdbcUrlTests.WaitFor(Function() Odbc.xmpp.Authenticated AndAlso Url.xmpp.Authenticated, 30)
     End Sub
 
-    ''' <summary>Fills the window as ObjConMod.PhraseBuilder_Thread_xmpp does (user, password, company, DSN or URL) and shows it.</summary>
+    ''' <summary>Fills the window as ObjConMod.AddOnlineCompany does (user, password, company, DSN or URL) and shows it.</summary>
     Friend Shared Sub Open(ByVal f As Form, ByVal c As Control(), ByVal id As String, ByVal kind As String, ByVal dsn As String, ByVal uid As String, ByVal pwd As String)
         Dim psi As New ProcessStartInfo("prosodyctl", "--config " & OdbcUrlTests.RepoFile("stubs/prosody/prosody.cfg.lua") & " register " & id & " localhost pw" & id)
         psi.UseShellExecute = False
