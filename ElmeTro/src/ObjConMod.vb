@@ -29,7 +29,7 @@ Partial Module ObjConMod
     Public UpdateTreeDelegate As UpdateTree
 
 
-    Public Function GetAllProcess(ByVal ProcessName As String)
+    Public Function IsProcessRunning(ByVal ProcessName As String)
         Dim mChk = False
         Try
             Dim mProcs As Process() = Process.GetProcesses()

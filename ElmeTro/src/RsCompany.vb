@@ -384,7 +384,7 @@ Public Class RsCompany
         Try
             ' tally.ini and the add-on files are rewritten below, so nothing is done while a tally
             ' process is running.
-            If ObjConMod.GetAllProcess("tally") = True Then
+            If ObjConMod.IsProcessRunning("tally") = True Then
                 MsgBox("Tally is Running. Please close tally first.")
                 Exit Sub
             End If
