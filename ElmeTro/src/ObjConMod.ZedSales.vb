@@ -278,7 +278,7 @@ Partial Module ObjConMod
         Return result
     End Function
 
-    Public Sub FillDt(ByRef dt As DataTable, ByRef Lv As ListView)
+    Public Sub FillListView(ByRef dt As DataTable, ByRef Lv As ListView)
         Try
             Lv.Items.Clear()
             Lv.Columns.Clear()
