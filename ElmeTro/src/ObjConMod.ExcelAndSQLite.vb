@@ -4,7 +4,7 @@ Imports agsXMPP
 Partial Module ObjConMod
 
     Public Delegate Function UpdateTree(ByVal nodeName As Object, CurrentNode As TreeNode) As TreeNode
-    Public Function GridExportToExcel(ByRef Lv As FlexCell.Grid, ByRef lblStatus As Label) As Boolean
+    Public Function GridExportToExcel(ByRef Gv As FlexCell.Grid, ByRef lblStatus As Label) As Boolean
         Dim result As DialogResult
         Dim oDlg As New SaveFileDialog
         Dim i As Integer
@@ -32,9 +32,9 @@ Partial Module ObjConMod
             intCount = 0
 
             Try
-                For i = 0 To Lv.Rows - 1
-                    For j = 0 To Lv.Cols - 1
-                        oSheet.Cells(i + 1, j + 1) = Lv.Cell(i, j).Text
+                For i = 0 To Gv.Rows - 1
+                    For j = 0 To Gv.Cols - 1
+                        oSheet.Cells(i + 1, j + 1) = Gv.Cell(i, j).Text
                     Next
                 Next
             Catch ex As Exception
