@@ -46,16 +46,16 @@ Partial Module ObjConMod
             Dim Item_DiscountSlab_Array() As String
             Dim QtyArray() As String
             Dim m As Integer = 0
-            Dim SemuDownCreationXML As String = ""
+            Dim ImportXml As String = ""
             Dim RtsResponse As String
-            Dim RecParams10 As String = ""
-            Dim Tallyprime As Boolean = False
+            Dim ErrMsg As String = ""
+            Dim IsPosted As Boolean = False
             Dim Mydocument As New RTSlinkDLL.RTSlink()
 
             Mydocument.Init("YOUR-RTSLINK-KEY")
             ' Every message in this envelope is imported into CmpName. The envelope is closed
             ' after the voucher.
-            SemuDownCreationXML = "<ENVELOPE>" + _
+            ImportXml = "<ENVELOPE>" + _
             NewLine + NewLine + _
             "<HEADER>" + NewLine + _
             "<TALLYREQUEST>Import Data</TALLYREQUEST>" + _
@@ -97,7 +97,7 @@ Partial Module ObjConMod
                     ' matches neither $Name nor OriginalName.
                     If IsExist(CmpName, "Unit", "$Name", unitArray(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
                         If IsExist(CmpName, "Unit", "OriginalName", unitArray(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                            SemuDownCreationXML = SemuDownCreationXML + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + " <UNIT NAME=""" + EscapeTallyText(unitArray(m)) + """ ACTION=""CREATE"">" + NewLine + "  <NAME>" + EscapeTallyText(unitArray(m)) + "</NAME>" + NewLine + "  <ISSIMPLEUNIT>Yes</ISSIMPLEUNIT>" + NewLine + "  <FORPAYROLL>No</FORPAYROLL>" + NewLine + " </UNIT>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
+                            ImportXml = ImportXml + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + " <UNIT NAME=""" + EscapeTallyText(unitArray(m)) + """ ACTION=""CREATE"">" + NewLine + "  <NAME>" + EscapeTallyText(unitArray(m)) + "</NAME>" + NewLine + "  <ISSIMPLEUNIT>Yes</ISSIMPLEUNIT>" + NewLine + "  <FORPAYROLL>No</FORPAYROLL>" + NewLine + " </UNIT>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                         End If
                     End If
                 End If
@@ -131,7 +131,7 @@ Partial Module ObjConMod
                     End Try
 
                     If Array.IndexOf(StockItem, StockItem(m)) = m AndAlso IsExist(CmpName, "StockItem", "$Name", StockItem(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                        SemuDownCreationXML = SemuDownCreationXML & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" &
+                        ImportXml = ImportXml & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" &
                                         NewLine & "<STOCKITEM NAME=""" & EscapeTallyText(StockItem(m)) & """ ACTION=""Create"">" & NewLine &
                                         "<NAME.LIST>" & NewLine & "<NAME>" & EscapeTallyText(StockItem(m)) & "</NAME>" & NewLine & "</NAME.LIST>" & NewLine &
                                          If(Part_No <> "", "<MAILINGNAME.LIST TYPE=""String""><MAILINGNAME>" & EscapeTallyText(Part_No_array(m)) & "</MAILINGNAME></MAILINGNAME.LIST>", "") &
@@ -142,7 +142,7 @@ Partial Module ObjConMod
                         ' The opening value is written with a leading minus. OpeningBal is read
                         ' unguarded, so it needs an entry for every item that gets created.
                         If Val(OpeningBalArray(m)) <> 0 Then
-                            SemuDownCreationXML = SemuDownCreationXML + "<OPENINGBALANCE> " + EscapeTallyText(OpeningBalArray(m)) + " " + EscapeTallyText(unitArray(m)) + "</OPENINGBALANCE>" +
+                            ImportXml = ImportXml + "<OPENINGBALANCE> " + EscapeTallyText(OpeningBalArray(m)) + " " + EscapeTallyText(unitArray(m)) + "</OPENINGBALANCE>" +
                                 "<OPENINGVALUE>" + "-" + EscapeTallyText(OpeningValArray(m)) + "</OPENINGVALUE>" +
                                "<OPENINGRATE>" + EscapeTallyText(OpeningRateArray(m)) + "</OPENINGRATE>"
                         End If
@@ -152,62 +152,62 @@ Partial Module ObjConMod
                         ' entry for each new item.
                         If HSN_Code <> "" Or GSTN_No <> "" Then
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTAPPLICABLE>&#4; Applicable</GSTAPPLICABLE>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTDETAILS.LIST>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<APPLICABLEFROM>20170701</APPLICABLEFROM>" + NewLine
+                            ImportXml = ImportXml + "<GSTAPPLICABLE>&#4; Applicable</GSTAPPLICABLE>" + NewLine
+                            ImportXml = ImportXml + "<GSTDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<APPLICABLEFROM>20170701</APPLICABLEFROM>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<CALCULATIONTYPE>On Value</CALCULATIONTYPE>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<HSNCODE>" + EscapeTallyText(HSN_Code_array(m)) + "</HSNCODE>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<HSN>" + EscapeTallyText(HSN_Desc_array(m)) + "</HSN>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<HSNMASTERNAME/>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<TAXABILITY>Taxable</TAXABILITY>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<ISREVERSECHARGEAPPLICABLE>No</ISREVERSECHARGEAPPLICABLE>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<ISNONGSTGOODS>No</ISNONGSTGOODS>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTINELIGIBLEITC>No</GSTINELIGIBLEITC>" + NewLine
+                            ImportXml = ImportXml + "<CALCULATIONTYPE>On Value</CALCULATIONTYPE>" + NewLine
+                            ImportXml = ImportXml + "<HSNCODE>" + EscapeTallyText(HSN_Code_array(m)) + "</HSNCODE>" + NewLine
+                            ImportXml = ImportXml + "<HSN>" + EscapeTallyText(HSN_Desc_array(m)) + "</HSN>" + NewLine
+                            ImportXml = ImportXml + "<HSNMASTERNAME/>" + NewLine
+                            ImportXml = ImportXml + "<TAXABILITY>Taxable</TAXABILITY>" + NewLine
+                            ImportXml = ImportXml + "<ISREVERSECHARGEAPPLICABLE>No</ISREVERSECHARGEAPPLICABLE>" + NewLine
+                            ImportXml = ImportXml + "<ISNONGSTGOODS>No</ISNONGSTGOODS>" + NewLine
+                            ImportXml = ImportXml + "<GSTINELIGIBLEITC>No</GSTINELIGIBLEITC>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<STATEWISEDETAILS.LIST>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<STATENAME>&#4; Any</STATENAME>" + NewLine
+                            ImportXml = ImportXml + "<STATEWISEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<STATENAME>&#4; Any</STATENAME>" + NewLine
 
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<RATEDETAILS.LIST>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
+                            ImportXml = ImportXml + "<RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEDUTYHEAD>Central Tax</GSTRATEDUTYHEAD>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
                             ' Central Tax and State Tax each get half of the item's slab, and
                             ' Integrated Tax gets the whole slab. A slab of 18 gives 9, 9 and 18.
                             ' Val reads a blank or non-numeric slab as 0.
-                            SemuDownCreationXML = SemuDownCreationXML & "<GSTRATE> " & Val(IGST_ItemSlabArray(m)) / 2 & "</GSTRATE>" & NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "</RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml & "<GSTRATE> " & Val(IGST_ItemSlabArray(m)) / 2 & "</GSTRATE>" & NewLine
+                            ImportXml = ImportXml + "</RATEDETAILS.LIST>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<RATEDETAILS.LIST>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML & "<GSTRATE> " & Val(IGST_ItemSlabArray(m)) / 2 & "</GSTRATE>" & NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "</RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEDUTYHEAD>State Tax</GSTRATEDUTYHEAD>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
+                            ImportXml = ImportXml & "<GSTRATE> " & Val(IGST_ItemSlabArray(m)) / 2 & "</GSTRATE>" & NewLine
+                            ImportXml = ImportXml + "</RATEDETAILS.LIST>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<RATEDETAILS.LIST>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML & "<GSTRATE> " & Val(IGST_ItemSlabArray(m)) & "</GSTRATE>" & NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "</RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEDUTYHEAD>Integrated Tax</GSTRATEDUTYHEAD>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
+                            ImportXml = ImportXml & "<GSTRATE> " & Val(IGST_ItemSlabArray(m)) & "</GSTRATE>" & NewLine
+                            ImportXml = ImportXml + "</RATEDETAILS.LIST>" + NewLine
 
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<RATEDETAILS.LIST>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>" + NewLine
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
+                            ImportXml = ImportXml + "<RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEDUTYHEAD>Cess</GSTRATEDUTYHEAD>" + NewLine
+                            ImportXml = ImportXml + "<GSTRATEVALUATIONTYPE>Based on Value</GSTRATEVALUATIONTYPE>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "</RATEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "</RATEDETAILS.LIST>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<GSTSLABRATES.LIST></GSTSLABRATES.LIST>" + NewLine
+                            ImportXml = ImportXml + "<GSTSLABRATES.LIST></GSTSLABRATES.LIST>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "</STATEWISEDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "</STATEWISEDETAILS.LIST>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "<TEMPGSTDETAILSLABRATES.LIST></TEMPGSTDETAILSLABRATES.LIST>" + NewLine
+                            ImportXml = ImportXml + "<TEMPGSTDETAILSLABRATES.LIST></TEMPGSTDETAILSLABRATES.LIST>" + NewLine
 
-                            SemuDownCreationXML = SemuDownCreationXML + "</GSTDETAILS.LIST>" + NewLine
+                            ImportXml = ImportXml + "</GSTDETAILS.LIST>" + NewLine
 
                         End If
 
-                        SemuDownCreationXML = SemuDownCreationXML + " </STOCKITEM>" +
+                        ImportXml = ImportXml + " </STOCKITEM>" +
                                     NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                     End If
                 Else
@@ -217,18 +217,18 @@ Partial Module ObjConMod
             ' A new party is created under Sundry Debtors. Bill-wise tracking is on only when
             ' BillRefNo is given.
             If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                SemuDownCreationXML = SemuDownCreationXML & "<!-- Create Ledger named ""Party"" if it does not exist -->" & NewLine & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & NewLine & "<LEDGER NAME=""" & EscapeTallyText(PartyName) & """ ACTION=""Create"">" & NewLine & "<NAME.LIST>" & NewLine & "<NAME>" & EscapeTallyText(PartyName) & "</NAME>" & NewLine & "</NAME.LIST>" & NewLine & "<PARENT>Sundry Debtors</PARENT>" & NewLine & "<Address>" & EscapeTallyText(Address1) & ", " & EscapeTallyText(Address2) & "</Address>" & NewLine & "<StateName>" & EscapeTallyText(StateName) & "</StateName>" & NewLine & "<VATTINNumber>" & EscapeTallyText(TinNo) & "</VATTINNumber>" & NewLine & "<ISBILLWISEON>" & IIf((BillRefNo = ""), "NO", "YES") & "</ISBILLWISEON>" & NewLine & "<PINCode>" & EscapeTallyText(PinCode) & "</PINCode>" & NewLine
-                SemuDownCreationXML = SemuDownCreationXML + "<GSTREGISTRATIONTYPE>" + EscapeTallyText(GSTREGISTRATIONTYPE) + "</GSTREGISTRATIONTYPE>" + NewLine
+                ImportXml = ImportXml & "<!-- Create Ledger named ""Party"" if it does not exist -->" & NewLine & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & NewLine & "<LEDGER NAME=""" & EscapeTallyText(PartyName) & """ ACTION=""Create"">" & NewLine & "<NAME.LIST>" & NewLine & "<NAME>" & EscapeTallyText(PartyName) & "</NAME>" & NewLine & "</NAME.LIST>" & NewLine & "<PARENT>Sundry Debtors</PARENT>" & NewLine & "<Address>" & EscapeTallyText(Address1) & ", " & EscapeTallyText(Address2) & "</Address>" & NewLine & "<StateName>" & EscapeTallyText(StateName) & "</StateName>" & NewLine & "<VATTINNumber>" & EscapeTallyText(TinNo) & "</VATTINNumber>" & NewLine & "<ISBILLWISEON>" & IIf((BillRefNo = ""), "NO", "YES") & "</ISBILLWISEON>" & NewLine & "<PINCode>" & EscapeTallyText(PinCode) & "</PINCode>" & NewLine
+                ImportXml = ImportXml + "<GSTREGISTRATIONTYPE>" + EscapeTallyText(GSTREGISTRATIONTYPE) + "</GSTREGISTRATIONTYPE>" + NewLine
                 ' GSTIN, country, state and GST applicability are written only when GSTN_No is
                 ' given.
                 If GSTN_No <> "" Then
-                    SemuDownCreationXML = SemuDownCreationXML + "<PARTYGSTIN>" + EscapeTallyText(GSTN_No) + "</PARTYGSTIN>" + NewLine
-                    SemuDownCreationXML = SemuDownCreationXML + "<COUNTRYOFRESIDENCE>" + EscapeTallyText(GSTCountryName) + "</COUNTRYOFRESIDENCE>" + NewLine
-                    SemuDownCreationXML = SemuDownCreationXML + "<LEDSTATENAME>" + EscapeTallyText(GSTStateName) + "</LEDSTATENAME>" + NewLine
-                    SemuDownCreationXML = SemuDownCreationXML + "<ISGSTAPPLICABLE>YES</ISGSTAPPLICABLE>" + NewLine
+                    ImportXml = ImportXml + "<PARTYGSTIN>" + EscapeTallyText(GSTN_No) + "</PARTYGSTIN>" + NewLine
+                    ImportXml = ImportXml + "<COUNTRYOFRESIDENCE>" + EscapeTallyText(GSTCountryName) + "</COUNTRYOFRESIDENCE>" + NewLine
+                    ImportXml = ImportXml + "<LEDSTATENAME>" + EscapeTallyText(GSTStateName) + "</LEDSTATENAME>" + NewLine
+                    ImportXml = ImportXml + "<ISGSTAPPLICABLE>YES</ISGSTAPPLICABLE>" + NewLine
 
                 End If
-                SemuDownCreationXML = SemuDownCreationXML + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
+                ImportXml = ImportXml + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
             End If
 
             ' SalesLedgerMulti counts as blank when it holds only commas and spaces. In that case
@@ -238,14 +238,14 @@ Partial Module ObjConMod
                 SalesLedger = SalesLedger.Split(",")(0)
                 If SalesLedger <> "" Then
                     If IsExist(CmpName, "Ledger", "$Name", SalesLedger.Split(",")(0), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                        SemuDownCreationXML = SemuDownCreationXML + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedger) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedger.Split(",")(0)) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
+                        ImportXml = ImportXml + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedger) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedger.Split(",")(0)) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                     End If
                 End If
             Else
                 For m = 0 To SalesLedgerMultiArray.Length - 1
                     If SalesLedgerMultiArray(m).ToString.Trim <> "" Then
                         If IsExist(CmpName, "Ledger", "$Name", SalesLedgerMultiArray(m).ToString(), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                            SemuDownCreationXML = SemuDownCreationXML + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
+                            ImportXml = ImportXml + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                         End If
                     End If
                 Next
@@ -255,7 +255,7 @@ Partial Module ObjConMod
             ' RoundOff is non-zero.
             If RoundOff <> 0.0 Then
                 If IsExist(CmpName, "Ledger", "$Name", "Round Off", ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                    SemuDownCreationXML = SemuDownCreationXML + "<!-- Create Round Off named ""Round Off"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""Round Off"" ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>Round Off</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Indirect Expenses</PARENT>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
+                    ImportXml = ImportXml + "<!-- Create Round Off named ""Round Off"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""Round Off"" ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>Round Off</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Indirect Expenses</PARENT>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                 End If
             End If
 
@@ -279,15 +279,15 @@ Partial Module ObjConMod
                     Dim Major_Parent As String = "Duties &amp; Taxes"
 
                     If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                        SemuDownCreationXML = SemuDownCreationXML + "<!-- Create Ledger named ""VAT Output @4%"" -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>" + Major_Parent + "</PARENT>" + NewLine
+                        ImportXml = ImportXml + "<!-- Create Ledger named ""VAT Output @4%"" -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>" + Major_Parent + "</PARENT>" + NewLine
                         ' The comparison is with the entity form, so the caller must pass the
                         ' parent as "Duties &amp; Taxes", and only the first parent is checked.
                         ' Names containing IGST get their own rate. All other names get half of
                         ' their own rate (the first one when TaxRate is shorter), so 18 gives 9.
                         If TaxParentArray(0) = "Duties &amp; Taxes" Then
-                            SemuDownCreationXML = SemuDownCreationXML & "<RATEOFTAXCALCULATION>" & If(TaxNameArray(m).ToUpper().Contains("IGST"), EscapeTallyText(TaxRateArray(m)), CStr(Val(TaxRateArray(If(m < TaxRateArray.Length, m, 0))) / 2)) & "</RATEOFTAXCALCULATION>" & NewLine
+                            ImportXml = ImportXml & "<RATEOFTAXCALCULATION>" & If(TaxNameArray(m).ToUpper().Contains("IGST"), EscapeTallyText(TaxRateArray(m)), CStr(Val(TaxRateArray(If(m < TaxRateArray.Length, m, 0))) / 2)) & "</RATEOFTAXCALCULATION>" & NewLine
                         End If
-                        SemuDownCreationXML = SemuDownCreationXML + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
+                        ImportXml = ImportXml + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                     End If
                 Else
                     Exit For
@@ -303,14 +303,14 @@ Partial Module ObjConMod
             End If
 
             ' The same GUID is sent as both REMOTEID and GUID.
-            SemuDownCreationXML = SemuDownCreationXML + "<!-- Create Sales Voucher -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<VOUCHER REMOTEID=""" + EscapeTallyText(GUID) + """ VCHTYPE=""" + EscapeTallyText(VchType) + """ ACTION=""Create"">" + NewLine
+            ImportXml = ImportXml + "<!-- Create Sales Voucher -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<VOUCHER REMOTEID=""" + EscapeTallyText(GUID) + """ VCHTYPE=""" + EscapeTallyText(VchType) + """ ACTION=""Create"">" + NewLine
             ' The buyer block is written only when Buyer_Name is set, and the consignee address
             ' and GSTIN only when Address1 is also set. A blank VoucherNumber is sent as "0". The
             ' party line is written as -(|NetAmount| + RoundOff): NetAmount 1000 with RoundOff 0.4
             ' gives -1000.4, and with -0.4 gives -999.6. The Round Off entry below carries the
             ' same RoundOff on the other side, so NetAmount itself is expected to be the item
             ' amounts plus the tax amounts.
-            SemuDownCreationXML = SemuDownCreationXML & IIf(Buyer_Name <> "", "<ADDRESS.LIST TYPE=""String""><ADDRESS>" & EscapeTallyText(Buyer_Address) & "</ADDRESS>" & "<ADDRESS>" & EscapeTallyText(Buyer_Address1) & "</ADDRESS></ADDRESS.LIST>" & IIf(Address1 <> "", "<BASICBUYERADDRESS.LIST TYPE=""String""><BASICBUYERADDRESS>" & EscapeTallyText(Address1) & "</BASICBUYERADDRESS>" & "<BASICBUYERADDRESS>" & EscapeTallyText(Address2) & "</BASICBUYERADDRESS></BASICBUYERADDRESS.LIST>" & "<CONSIGNEEGSTIN>" & EscapeTallyText(GSTN_No) & "</CONSIGNEEGSTIN>", "") & "<PARTYGSTIN>" & EscapeTallyText(Buyer_GstRegNo) & "</PARTYGSTIN>" & "<PARTYNAME>" & EscapeTallyText(Buyer_Name) & "</PARTYNAME>" & "<GSTREGISTRATIONTYPE>" & EscapeTallyText(Buyer_GstRegType) & "</GSTREGISTRATIONTYPE>" & "<PLACEOFSUPPLY>" & EscapeTallyText(Buyer_SupplyState) & "</PLACEOFSUPPLY>" & "<STATENAME>" & EscapeTallyText(Buyer_SupplyState) & "</STATENAME>" & "<CONSIGNEESTATENAME>" & EscapeTallyText(StateName) & "</CONSIGNEESTATENAME>" & "<COUNTRYOFRESIDENCE>" & EscapeTallyText(Buyer_Counrty) & "</COUNTRYOFRESIDENCE>", "") &
+            ImportXml = ImportXml & IIf(Buyer_Name <> "", "<ADDRESS.LIST TYPE=""String""><ADDRESS>" & EscapeTallyText(Buyer_Address) & "</ADDRESS>" & "<ADDRESS>" & EscapeTallyText(Buyer_Address1) & "</ADDRESS></ADDRESS.LIST>" & IIf(Address1 <> "", "<BASICBUYERADDRESS.LIST TYPE=""String""><BASICBUYERADDRESS>" & EscapeTallyText(Address1) & "</BASICBUYERADDRESS>" & "<BASICBUYERADDRESS>" & EscapeTallyText(Address2) & "</BASICBUYERADDRESS></BASICBUYERADDRESS.LIST>" & "<CONSIGNEEGSTIN>" & EscapeTallyText(GSTN_No) & "</CONSIGNEEGSTIN>", "") & "<PARTYGSTIN>" & EscapeTallyText(Buyer_GstRegNo) & "</PARTYGSTIN>" & "<PARTYNAME>" & EscapeTallyText(Buyer_Name) & "</PARTYNAME>" & "<GSTREGISTRATIONTYPE>" & EscapeTallyText(Buyer_GstRegType) & "</GSTREGISTRATIONTYPE>" & "<PLACEOFSUPPLY>" & EscapeTallyText(Buyer_SupplyState) & "</PLACEOFSUPPLY>" & "<STATENAME>" & EscapeTallyText(Buyer_SupplyState) & "</STATENAME>" & "<CONSIGNEESTATENAME>" & EscapeTallyText(StateName) & "</CONSIGNEESTATENAME>" & "<COUNTRYOFRESIDENCE>" & EscapeTallyText(Buyer_Counrty) & "</COUNTRYOFRESIDENCE>", "") &
             "<ISOPTIONAL>No</ISOPTIONAL>" & NewLine & "<USEFORGAINLOSS>No</USEFORGAINLOSS>" & NewLine & "<USEFORCOMPOUND>No</USEFORCOMPOUND>" & NewLine & "<VOUCHERTYPENAME>" & EscapeTallyText(VchType) & "</VOUCHERTYPENAME>" & NewLine & "<DATE>" & EscapeTallyText(vDate) & "</DATE>" & NewLine & "<REFERENCEDATE>" & EscapeTallyText(vDate) & "</REFERENCEDATE>" & NewLine & "<EFFECTIVEDATE>" & EscapeTallyText(vDate) & "</EFFECTIVEDATE>" & NewLine & "<VOUCHERNUMBER>" & _
             IIf(VoucherNumber.Trim = "", "0", EscapeTallyText(Trim(VoucherNumber))) & "</VOUCHERNUMBER>" & NewLine & "<ISCANCELLED>No</ISCANCELLED>" & NewLine & "<USETRACKINGNUMBER>No</USETRACKINGNUMBER>" & NewLine & "<ISPOSTDATED>No</ISPOSTDATED>" & NewLine & "<ISINVOICE>Yes</ISINVOICE>" & NewLine & "<DIFFACTUALQTY>No</DIFFACTUALQTY>" & NewLine & "<ASPAYSLIP>No</ASPAYSLIP>" & NewLine & "<GUID>" & EscapeTallyText(GUID) & "</GUID>" & NewLine & "<REFERENCE>" & IIf(Narration.Contains("ÿ"), EscapeTallyText(Narration.Split("ÿ")(1)), "") & "" & "</REFERENCE>" & NewLine & "<PARTYLEDGERNAME>" & EscapeTallyText(PartyName) & "</PARTYLEDGERNAME>" & NewLine & "<BASICBASEPARTYNAME>" & EscapeTallyText(PartyName) & "</BASICBASEPARTYNAME>" & NewLine & "<BASICBUYERNAME>" & EscapeTallyText(PartyName) & "</BASICBUYERNAME>" &
             NewLine & "<MAILINGNAME>" & EscapeTallyText(PartyName) & "</MAILINGNAME>" & NewLine &
@@ -337,15 +337,15 @@ Partial Module ObjConMod
                     If BillRefTypeArray(k) <> "" Then
                         ' When BillRefAmount is blank, each allocation gets the full party amount,
                         ' such as -1000.4 in the example above.
-                        SemuDownCreationXML = SemuDownCreationXML & "<BILLALLOCATIONS.LIST>" &
+                        ImportXml = ImportXml & "<BILLALLOCATIONS.LIST>" &
                 "    <NAME>" & EscapeTallyText(BillRefNo_Array(k)) & "</NAME>" & "    <BILLTYPE>" & EscapeTallyText(BillRefTypeArray(k)) & "</BILLTYPE>" & "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & "    <AMOUNT>-" & If(BillRefAmount = "", CStr(Math.Abs(Val(NetAmount)) + RoundOff), EscapeTallyText(BillRefAmount_Array(k))) & "</AMOUNT>" &
                 "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & "</BILLALLOCATIONS.LIST>"
                     End If
                 Next
             End If
 
-            SemuDownCreationXML = SemuDownCreationXML + "</LEDGERENTRIES.LIST>"
-            Dim StockItemArray() As String
+            ImportXml = ImportXml + "</LEDGERENTRIES.LIST>"
+            Dim ItemBatches() As String
 
 
             For m = 0 To TaxNameArray.Length - 1
@@ -353,7 +353,7 @@ Partial Module ObjConMod
                     TaxNameArray(m) = ConverToEncode(TaxNameArray(m))
                     ' The voucher posts tax to the upper-cased OUTPUT spelling of the name,
                     ' whichever spelling the caller passed.
-                    SemuDownCreationXML = SemuDownCreationXML & "<LEDGERENTRIES.LIST>" & NewLine & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine & "<LEDGERNAME>" & Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT") & "</LEDGERNAME>" & NewLine &
+                    ImportXml = ImportXml & "<LEDGERENTRIES.LIST>" & NewLine & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine & "<LEDGERNAME>" & Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT") & "</LEDGERNAME>" & NewLine &
                     "<AMOUNT>" & IIf(Val(TaxAmountArray(m)) > 0, Math.Abs(Val(TaxAmountArray(m))), "-" & Math.Abs(Val(TaxAmountArray(m)))) & "</AMOUNT>" & NewLine &
                     "</LEDGERENTRIES.LIST>" & NewLine
                 Else
@@ -364,7 +364,7 @@ Partial Module ObjConMod
             ' A positive RoundOff is written unsigned and a negative one with a minus, mirroring
             ' its addition to the party amount.
             If RoundOff <> 0.0 Then
-                SemuDownCreationXML = SemuDownCreationXML & "<LEDGERENTRIES.LIST>" & NewLine &
+                ImportXml = ImportXml & "<LEDGERENTRIES.LIST>" & NewLine &
                 "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine &
                 "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine &
                 "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine &
@@ -402,7 +402,7 @@ Partial Module ObjConMod
                         ' The same item amount is written here and in the ledger allocation below.
                         ' ItemAmountArray(m) is read unguarded, so Itemamount needs an entry per
                         ' item.
-                        SemuDownCreationXML = SemuDownCreationXML & "<ALLINVENTORYENTRIES.LIST>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<STOCKITEMNAME>" & StockItem(m) & "</STOCKITEMNAME>" & NewLine &
+                        ImportXml = ImportXml & "<ALLINVENTORYENTRIES.LIST>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<STOCKITEMNAME>" & StockItem(m) & "</STOCKITEMNAME>" & NewLine &
                                 "<AMOUNT>" & Math.Abs(Val(ItemAmountArray(m))) & "</AMOUNT>" & NewLine &
                                 "<ACTUALQTY>" & EscapeTallyText(QtyArray(m)) & " " & EscapeTallyText(StockItemUnit) & "</ACTUALQTY>" & NewLine &
                                 "<BILLEDQTY>" & EscapeTallyText(QtyArray(m)) & " " & EscapeTallyText(StockItemUnit) & "</BILLEDQTY>" & NewLine &
@@ -411,18 +411,18 @@ Partial Module ObjConMod
                         ' BatchNameArray(m) is read without a guard, so BatchName needs one
                         ' þ-separated entry for every item, even an empty one. Within an entry,
                         ' batches are comma-separated.
-                        StockItemArray = BatchNameArray(m).Split(",")
+                        ItemBatches = BatchNameArray(m).Split(",")
 
-                        For CC As Integer = 0 To StockItemArray.Length - 1
-                            If Trim(StockItemArray(CC)) <> "" Then
+                        For CC As Integer = 0 To ItemBatches.Length - 1
+                            If Trim(ItemBatches(CC)) <> "" Then
                                 Dim BatchDetArray() As String
                                 ' Each batch entry holds ÿ-separated fields in this order: batch
                                 ' name, actual quantity, billed quantity, amount, godown, order
                                 ' number. Field 5 is read, so every non-blank entry needs at least
                                 ' six fields or the call fails and returns False. An order-number
                                 ' field holding only "," is written as empty.
-                                BatchDetArray = StockItemArray(CC).Split("ÿ")
-                                SemuDownCreationXML = SemuDownCreationXML & "<BATCHALLOCATIONS.LIST>" & NewLine &
+                                BatchDetArray = ItemBatches(CC).Split("ÿ")
+                                ImportXml = ImportXml & "<BATCHALLOCATIONS.LIST>" & NewLine &
                                    "<TRACKINGNUMBER/>" & NewLine &
                                    "<BATCHNAME>" & ConverToEncode(BatchDetArray(0)) & "</BATCHNAME>" & NewLine &
                                    "<GODOWNNAME>" & ConverToEncode(BatchDetArray(4)) & "</GODOWNNAME>" & NewLine &
@@ -440,21 +440,21 @@ Partial Module ObjConMod
                         If ItemDescArray.Length > 1 Then
                             Dim ItemDescArray2() As String
                             ItemDescArray2 = ItemDescArray(m).Split(",")
-                            SemuDownCreationXML = SemuDownCreationXML + "<BASICUSERDESCRIPTION.LIST TYPE=""String"">"
+                            ImportXml = ImportXml + "<BASICUSERDESCRIPTION.LIST TYPE=""String"">"
                             For m1 As Integer = 0 To ItemDescArray2.Length - 1
                                 If Trim(ItemDescArray2(m1)) <> "" Then
-                                    SemuDownCreationXML = SemuDownCreationXML + "<BASICUSERDESCRIPTION>" + EscapeTallyText(ItemDescArray2(m1)) + "</BASICUSERDESCRIPTION>" + NewLine
+                                    ImportXml = ImportXml + "<BASICUSERDESCRIPTION>" + EscapeTallyText(ItemDescArray2(m1)) + "</BASICUSERDESCRIPTION>" + NewLine
                                 End If
                             Next
-                            SemuDownCreationXML = SemuDownCreationXML + "</BASICUSERDESCRIPTION.LIST>"
+                            ImportXml = ImportXml + "</BASICUSERDESCRIPTION.LIST>"
                         End If
 
                         If SalesLedgerMulti.Replace(",", "").Trim = "" Then
-                            SemuDownCreationXML = SemuDownCreationXML & "<ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine & "<TAXCLASSIFICATIONNAME/>" & NewLine & "<LEDGERNAME>" & IIf(SalesLedger.Trim = "", "Sales", EscapeTallyText(SalesLedger)) & "</LEDGERNAME>" & NewLine & "<AMOUNT>" & Math.Abs(Val(ItemAmountArray(m))) & "</AMOUNT>" & NewLine & "</ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "</ALLINVENTORYENTRIES.LIST>"
+                            ImportXml = ImportXml & "<ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine & "<TAXCLASSIFICATIONNAME/>" & NewLine & "<LEDGERNAME>" & IIf(SalesLedger.Trim = "", "Sales", EscapeTallyText(SalesLedger)) & "</LEDGERNAME>" & NewLine & "<AMOUNT>" & Math.Abs(Val(ItemAmountArray(m))) & "</AMOUNT>" & NewLine & "</ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "</ALLINVENTORYENTRIES.LIST>"
                         Else
                             ' A blank entry falls back to "Sales". SalesLedgerMultiArray(m) is
                             ' read unguarded, so the list needs an entry for every item.
-                            SemuDownCreationXML = SemuDownCreationXML & "<ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine & "<TAXCLASSIFICATIONNAME/>" & NewLine & "<LEDGERNAME>" & IIf(SalesLedgerMultiArray(m) = "", "Sales", EscapeTallyText(SalesLedgerMultiArray(m))) & "</LEDGERNAME>" & NewLine & "<AMOUNT>" & Math.Abs(Val(ItemAmountArray(m))) & "</AMOUNT>" & NewLine & "</ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "</ALLINVENTORYENTRIES.LIST>"
+                            ImportXml = ImportXml & "<ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "<REMOVEZEROENTRIES>No</REMOVEZEROENTRIES>" & NewLine & "<ISDEEMEDPOSITIVE>No</ISDEEMEDPOSITIVE>" & NewLine & "<LEDGERFROMITEM>No</LEDGERFROMITEM>" & NewLine & "<TAXCLASSIFICATIONNAME/>" & NewLine & "<LEDGERNAME>" & IIf(SalesLedgerMultiArray(m) = "", "Sales", EscapeTallyText(SalesLedgerMultiArray(m))) & "</LEDGERNAME>" & NewLine & "<AMOUNT>" & Math.Abs(Val(ItemAmountArray(m))) & "</AMOUNT>" & NewLine & "</ACCOUNTINGALLOCATIONS.LIST>" & NewLine & "</ALLINVENTORYENTRIES.LIST>"
                         End If
                     End If
 
@@ -465,22 +465,22 @@ Partial Module ObjConMod
 
             Next
 
-            SemuDownCreationXML = SemuDownCreationXML + "<INVOICEDELNOTES.LIST/>" + NewLine + "</VOUCHER>" + NewLine + "</TALLYMESSAGE>" + NewLine + "</REQUESTDATA>" + NewLine + "</IMPORTDATA>" + NewLine + "</BODY>" + NewLine + "</ENVELOPE>"
+            ImportXml = ImportXml + "<INVOICEDELNOTES.LIST/>" + NewLine + "</VOUCHER>" + NewLine + "</TALLYMESSAGE>" + NewLine + "</REQUESTDATA>" + NewLine + "</IMPORTDATA>" + NewLine + "</BODY>" + NewLine + "</ENVELOPE>"
 
             ' Upper-casing text that already holds XML entities leaves them as &AMP; or &APOS;,
             ' which an XML parser does not recognise. These two are turned back to lower case just
             ' before sending. Any other upper-cased entity is sent as it stands.
-            RtsResponse = Mydocument.Send(SemuDownCreationXML.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
+            RtsResponse = Mydocument.Send(ImportXml.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
             ' Success requires a non-empty response with no line error, no "unknown request" and
             ' no "<ERRORS>1</ERRORS>". Only this branch makes the result True.
             If Mydocument.GetResponse = "" Or Mydocument.GetResponse.Contains("<LINEERROR>") Or Mydocument.GetResponse.ToLower.Contains("unknown request") Or Mydocument.GetResponse.Contains("<ERRORS>1</ERRORS>") Then
-                RecParams10 = "Tally and Selected Company should be open. Please Check Again."
+                ErrMsg = "Tally and Selected Company should be open. Please Check Again."
             Else
-                Tallyprime = True
+                IsPosted = True
 
             End If
 
-            Return Tallyprime
+            Return IsPosted
         Catch ex As Exception
 
         End Try
