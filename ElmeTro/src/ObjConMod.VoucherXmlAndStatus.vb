@@ -54,7 +54,7 @@ Partial Module ObjConMod
     End Function
 
     Public Function GetSingleVoucherXML(ByVal CmpName As String, ByVal LedgerName As String, ByVal Status As String, ByVal Guid As String, ByVal MasterID As String, ByVal VDate As String, ByVal ServerIp As String, ByRef xmlout As String, Optional ByVal TagName As String = "VoucherNumber") As Boolean
-        Dim IsError As Boolean = False
+        Dim Success As Boolean = False
         Try
             Dim objNode As MSXML2.IXMLDOMNode
             Dim Retrow As DataRow
@@ -84,7 +84,7 @@ Partial Module ObjConMod
                 Dim strExportVchXML As String = "<ENVELOPE><HEADER><TALLYREQUEST>Export Data</TALLYREQUEST></HEADER><BODY><EXPORTDATA><REQUESTDESC><STATICVARIABLES>" & IIf(CmpName <> "", "<SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY>", "") & "<SVRTSGUID>" & strSplitVal(0) & "</SVRTSGUID></STATICVARIABLES><REPORTNAME>RTS C6JV5E VoucherRegister</REPORTNAME></REQUESTDESC></EXPORTDATA></BODY></ENVELOPE>"
                 ' Upper-case entity names are turned into lower-case ones before sending.
                 iCount1 = rts.Send(strExportVchXML.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
-                ' An empty reply leaves IsError False, so the caller sees failure along with this
+                ' An empty reply leaves Success False, so the caller sees failure along with this
                 ' error text.
                 If rts.GetResponse() = "" Then
                     xmlout = "<ERROR>Tally and Selected Company should be open. Please Check Again.</ERROR>"
@@ -150,18 +150,18 @@ Partial Module ObjConMod
                             ' matched the remote id, xmlout is left as it came in and the
                             ' function returns False.
                             xmlout = "<ENVELOPE><HEADER><TALLYREQUEST>Import Data</TALLYREQUEST></HEADER><BODY><IMPORTDATA><REQUESTDESC><REPORTNAME>All Masters</REPORTNAME><STATICVARIABLES><SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY></STATICVARIABLES></REQUESTDESC><REQUESTDATA><TALLYMESSAGE  xmlns:UDF=""TallyUDF""><VOUCHER DATE=""" & VDate & """ TAGNAME= """ & TagName & """ TAGVALUE=""" & MasterID & """ Action=""Alter"" VCHTYPE= ""Payment"">" & xmlout & "</VOUCHER></TALLYMESSAGE></REQUESTDATA></IMPORTDATA></BODY></ENVELOPE>"
-                            IsError = True
+                            Success = True
                         End If
                     End If
                 End With
             End If
         Catch ex As Exception
-            IsError = False
+            Success = False
             xmlout = "<ERROR>Tally and Selected Company should be open. Please Check Again.</ERROR>"
         End Try
         ' True means the request was built. False means an exception, an empty or unparsable
         ' reply, or no matching voucher.
-        Return IsError
+        Return Success
     End Function
     Private Function ChildXml(ByVal objParent As MSXML2.IXMLDOMNode, ByVal ChildName As String) As String
         Dim objChild As MSXML2.IXMLDOMNode = objParent.selectSingleNode(ChildName)
@@ -169,7 +169,7 @@ Partial Module ObjConMod
         Return objChild.xml
     End Function
     Public Function GetSingleSalesVoucherXML(ByVal CmpName As String, ByVal LedgerName As String, ByVal Status As String, ByVal Guid As String, ByVal MasterID As Integer, ByVal VDate As String, ByVal ServerIp As String, ByRef xmlout As String, Optional ByRef FullXML As String = "") As Boolean
-        Dim IsError As Boolean = False
+        Dim Success As Boolean = False
         Try
             Dim objNode As MSXML2.IXMLDOMNode
             Dim Retrow As DataRow
@@ -214,13 +214,13 @@ Partial Module ObjConMod
                         xmlout = objNodeElement.xml
                     End If
                 End With
-                IsError = True
+                Success = True
             End If
         Catch ex As Exception
-            IsError = False
+            Success = False
             xmlout = "<ERROR>Tally and Selected Company should be open. Please Check Again.</ERROR>"
         End Try
-        Return IsError
+        Return Success
     End Function
     Public Function UpdateTreeView(ByVal SearchStr As String, ByRef ColorName As Color) As Boolean
         Dim whereclause As String = String.Empty
@@ -309,7 +309,7 @@ Partial Module ObjConMod
         Return rstr
     End Function
     Public Function UpdateVchStatus(ByVal CmpName As String, ByVal vDate As String, ByVal MasterID As String, ByVal Status As Integer, ByVal ServerIp As String, ByRef strout As String, ByVal Narration As String, ByVal GUID As String, ByVal LedgerName As String, Optional ByVal TagName As String = "") As Boolean
-        Dim IsError As Boolean = False
+        Dim Success As Boolean = False
         Try
             Dim rts As New RTSlinkDLL.RTSlink
             rts.Init("RTSLINK-LICENSE-KEY")
@@ -343,21 +343,21 @@ Partial Module ObjConMod
                     ' ALTERED node, the catch reports the "should be open" message instead of
                     ' "Failed".
                     If AlertedNode.text = 1 Then
-                        IsError = True
+                        Success = True
                         strout = "Altered"
                     Else
-                        IsError = False
+                        Success = False
                         strout = "Failed"
                     End If
                 Else
-                    IsError = False
+                    Success = False
                     strout = "Failed"
                 End If
             End With
         Catch ex As Exception
-            IsError = False
+            Success = False
             strout = "Tally and Selected Company should be open. Please Check Again."
         End Try
-        Return IsError
+        Return Success
     End Function
 End Module
