@@ -153,7 +153,7 @@ Partial Module ObjConMod
         Try
             Dim objRTS As New RTSLINK()
             objRTS.Init("YOUR_RTSLINK_KEY")
-            Dim MCostCentremasterid() As String
+            Dim ItemDescGroups() As String
             Dim i, j, k, l As Integer
             i = 0
             j = 0
@@ -161,19 +161,19 @@ Partial Module ObjConMod
             l = 0
             Dim lngRetVal As Long
             lngRetVal = 0
-            Dim strXML1, strXML, AccMasterID As String
-            AccMasterID = ""
-            GetSingleSalesVoucherXML(CmpName, "", "", GUID, MasterID, "", ServerIp, AccMasterID, "")
+            Dim strXML1, strXML, VoucherXml As String
+            VoucherXml = ""
+            GetSingleSalesVoucherXML(CmpName, "", "", GUID, MasterID, "", ServerIp, VoucherXml, "")
 
             strXML1 = ""
-            Dim xlsDoc, xlsInNode As DOMDocument30
-            xlsDoc = New DOMDocument30
-            With xlsDoc
+            Dim VchDoc, DescDoc As DOMDocument30
+            VchDoc = New DOMDocument30
+            With VchDoc
                 .async = False
-                If .loadXML(AccMasterID) Then
+                If .loadXML(VoucherXml) Then
                     Dim oNode As MSXML2.IXMLDOMNode
                     Dim oIXMLElement As MSXML2.IXMLDOMElement
-                    oNode = xlsDoc.selectSingleNode("VOUCHER")
+                    oNode = VchDoc.selectSingleNode("VOUCHER")
                     oIXMLElement = oNode
                     If oNode.text <> "" Then
                         bReturn = True
@@ -190,28 +190,28 @@ Partial Module ObjConMod
                 End If
             End With
 
-            MCostCentremasterid = Desc.Split(Chr(254))
+            ItemDescGroups = Desc.Split(Chr(254))
             Dim InvNodeList As MSXML2.IXMLDOMNodeList
 
-            xlsInNode = New DOMDocument30
+            DescDoc = New DOMDocument30
             Dim oNode2, oNode1, oNode3 As MSXML2.IXMLDOMNode
-            InvNodeList = xlsDoc.getElementsByTagName("ALLINVENTORYENTRIES.LIST")
-            Dim strDate As String = xlsDoc.getElementsByTagName("DATE").item(0).text
+            InvNodeList = VchDoc.getElementsByTagName("ALLINVENTORYENTRIES.LIST")
+            Dim strDate As String = VchDoc.getElementsByTagName("DATE").item(0).text
             Dim sxml As String
             Dim i1 As Integer = 0
-            For Each oNode2 In xlsDoc.getElementsByTagName("ALLINVENTORYENTRIES.LIST")
-                sxml = "<BASICUSERDESCRIPTION.LIST  TYPE=""String""><BASICUSERDESCRIPTION>" & MCostCentremasterid(i1).Replace("|", "</BASICUSERDESCRIPTION><BASICUSERDESCRIPTION>") & "</BASICUSERDESCRIPTION></BASICUSERDESCRIPTION.LIST>"
-                xlsInNode.loadXML(sxml)
+            For Each oNode2 In VchDoc.getElementsByTagName("ALLINVENTORYENTRIES.LIST")
+                sxml = "<BASICUSERDESCRIPTION.LIST  TYPE=""String""><BASICUSERDESCRIPTION>" & ItemDescGroups(i1).Replace("|", "</BASICUSERDESCRIPTION><BASICUSERDESCRIPTION>") & "</BASICUSERDESCRIPTION></BASICUSERDESCRIPTION.LIST>"
+                DescDoc.loadXML(sxml)
                 If Not oNode2.selectSingleNode("BASICUSERDESCRIPTION.LIST") Is Nothing Then
-                    oNode2.replaceChild(xlsInNode.selectSingleNode("BASICUSERDESCRIPTION.LIST"), oNode2.selectSingleNode("BASICUSERDESCRIPTION.LIST"))
+                    oNode2.replaceChild(DescDoc.selectSingleNode("BASICUSERDESCRIPTION.LIST"), oNode2.selectSingleNode("BASICUSERDESCRIPTION.LIST"))
                 Else
-                    oNode2.appendChild(xlsInNode.selectSingleNode("BASICUSERDESCRIPTION.LIST"))
+                    oNode2.appendChild(DescDoc.selectSingleNode("BASICUSERDESCRIPTION.LIST"))
                 End If
                 i1 += 1
             Next
 
             strout = ""
-            For Each oNode1 In xlsDoc.selectNodes("VOUCHER")
+            For Each oNode1 In VchDoc.selectNodes("VOUCHER")
                 If oNode1.hasChildNodes Then
                     For Each oNode3 In oNode1.childNodes
                         strout = strout & oNode3.xml
@@ -248,13 +248,13 @@ Partial Module ObjConMod
                 strout = "Tally and Selected Company should be open. Please Check Again."
                 Exit Function
             End If
-            xlsDoc = New DOMDocument30
-            With xlsDoc
+            VchDoc = New DOMDocument30
+            With VchDoc
                 .async = False
                 If .loadXML(objRTS.GetResponse()) Then
                     Dim oNode As MSXML2.IXMLDOMNode
                     Dim oIXMLElement As MSXML2.IXMLDOMElement
-                    oNode = xlsDoc.selectSingleNode("/RESPONSE/ALTERED")
+                    oNode = VchDoc.selectSingleNode("/RESPONSE/ALTERED")
                     oIXMLElement = oNode
                     If oIXMLElement.text = 1 Then
                         bReturn = True
