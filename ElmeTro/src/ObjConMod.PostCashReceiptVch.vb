@@ -57,7 +57,7 @@ Partial Module ObjConMod
             End If
 
             Dim mstrxml As String = ""
-            Dim DrLedgerID As Long = 0
+            Dim SendResult As Long = 0
 
             ' Missing masters are put ahead of the voucher in the same envelope, so the group and
             ' ledgers exist by the time the voucher that names them is imported.
@@ -145,17 +145,17 @@ Partial Module ObjConMod
             ' blank type entry skips that allocation. Example: types "New Ref,Agst Ref", numbers
             ' "B1,B2", amounts "600,400".
             If BillRefNo <> "" Then
-                Dim arr1() As String = BillRefType.Split(",")
-                Dim arr2() As String = BillRefNo.Split(",")
-                Dim arr3() As String = BillRefAmount.Split(",")
+                Dim RefTypes() As String = BillRefType.Split(",")
+                Dim RefNos() As String = BillRefNo.Split(",")
+                Dim RefAmounts() As String = BillRefAmount.Split(",")
 
                 Dim j As Integer = 0
-                For j = 0 To arr1.Length - 1
-                    If arr1(j) <> "" Then mstrxml = mstrxml & "<BILLALLOCATIONS.LIST>" & _
-                                                                "    <NAME>" & TallyXmlText(arr2(j)) & "</NAME>" & _
-                                                                "    <BILLTYPE>" & TallyXmlText(arr1(j)) & "</BILLTYPE>" & _
+                For j = 0 To RefTypes.Length - 1
+                    If RefTypes(j) <> "" Then mstrxml = mstrxml & "<BILLALLOCATIONS.LIST>" & _
+                                                                "    <NAME>" & TallyXmlText(RefNos(j)) & "</NAME>" & _
+                                                                "    <BILLTYPE>" & TallyXmlText(RefTypes(j)) & "</BILLTYPE>" & _
                                                                 "    <TDSDEDUCTEEISSPECIALRATE>No</TDSDEDUCTEEISSPECIALRATE>" & _
-                                                                "    <AMOUNT>" & TallyXmlText(If(BillRefAmount = "", Amount, arr3(j))) & "</AMOUNT>" & _
+                                                                "    <AMOUNT>" & TallyXmlText(If(BillRefAmount = "", Amount, RefAmounts(j))) & "</AMOUNT>" & _
                                                                 "    <INTERESTCOLLECTION.LIST></INTERESTCOLLECTION.LIST>" & _
                                                                 "    <STBILLCATEGORIES.LIST></STBILLCATEGORIES.LIST>" & _
                                                               "</BILLALLOCATIONS.LIST>"
@@ -191,7 +191,7 @@ Partial Module ObjConMod
                                 "</ENVELOPE>"
 
 
-            DrLedgerID = rtsl.Send(mstrxml.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
+            SendResult = rtsl.Send(mstrxml.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"), ServerIp)
             ' The call fails on an empty response, a line error, an unknown-request reply, or an
             ' error count of 1. All of these give the caller the same "open Tally" message.
             If rtsl.GetResponse = "" Or rtsl.GetResponse.Contains("<LINEERROR>") Or rtsl.GetResponse.ToLower.Contains("unknown request") Or rtsl.GetResponse.Contains("<ERRORS>1</ERRORS>") Then
