@@ -276,7 +276,7 @@ Partial Module ObjConMod
                 Dim QtyUnit As String = ""
                 Dim itemUnit As String = ""
                 Dim itemRate As String = ""
-                Dim IGST_Item_SlabNewDis As String = ""
+                Dim ItemDiscount As String = ""
                 Try
                     QtyUnit = QtyNew(i)
                 Catch ex As Exception
@@ -294,12 +294,12 @@ Partial Module ObjConMod
                     itemUnit = ""
                 End Try
                 Try
-                    IGST_Item_SlabNewDis = Item_DiscountSlabNew(i)
+                    ItemDiscount = Item_DiscountSlabNew(i)
 
                 Catch ex As Exception
-                    IGST_Item_SlabNewDis = ""
+                    ItemDiscount = ""
                 End Try
-                PostData = PostData + "<ALLINVENTORYENTRIES.LIST>" + vbCrLf + "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" + vbCrLf + "<STOCKITEMNAME>" + TallyXmlText(ItemsNew(i)) + "</STOCKITEMNAME>" + vbCrLf + "<AMOUNT>-" & Math.Abs(Val(ItemAmountNew(i))) & "</AMOUNT>" + vbCrLf + "<ACTUALQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</ACTUALQTY>" + vbCrLf + "<BILLEDQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</BILLEDQTY>" + vbCrLf & IIf(IGST_Item_SlabNewDis = "", "", "<DISCOUNT>" & IGST_Item_SlabNewDis & "</DISCOUNT>") & vbCrLf & "<RATE>" & itemRate & "</RATE>" & vbCrLf
+                PostData = PostData + "<ALLINVENTORYENTRIES.LIST>" + vbCrLf + "<ISDEEMEDPOSITIVE>Yes</ISDEEMEDPOSITIVE>" + vbCrLf + "<STOCKITEMNAME>" + TallyXmlText(ItemsNew(i)) + "</STOCKITEMNAME>" + vbCrLf + "<AMOUNT>-" & Math.Abs(Val(ItemAmountNew(i))) & "</AMOUNT>" + vbCrLf + "<ACTUALQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</ACTUALQTY>" + vbCrLf + "<BILLEDQTY>" & QtyUnit.Split(" ")(0) & itemUnit & "</BILLEDQTY>" + vbCrLf & IIf(ItemDiscount = "", "", "<DISCOUNT>" & ItemDiscount & "</DISCOUNT>") & vbCrLf & "<RATE>" & itemRate & "</RATE>" & vbCrLf
                 Dim ItemsBatchAlloc As String = ""
                 If IsConvertDescToBatch = False Then
                     If IsConvertBatchToDesc = False Then
