@@ -321,17 +321,17 @@ Partial Module ObjConMod
                 Dim Batch_Array_Trim() As String = If(NI1 < Batch_Array.Length, Batch_Array(NI1), "").Split(",")
                 For bCount = 0 To Batch_Array_Trim.Length - 1
                     If Not Trim(Batch_Array_Trim(bCount)) = "" Then
-                        Dim Ledger_Trim As String() = Batch_Array_Trim(bCount).Split("ÿ")
+                        Dim BatchFields As String() = Batch_Array_Trim(bCount).Split("ÿ")
                         mRes &= "<BATCHALLOCATIONS.LIST>" & vbCrLf & _
                            "<TRACKINGNUMBER/>" & vbCrLf & _
-                           "<BATCHNAME>" & ConverToEncode(Ledger_Trim(0)) & "</BATCHNAME>" & vbCrLf & _
-                           "<GODOWNNAME>" & ConverToEncode(Ledger_Trim(4)) & "</GODOWNNAME>" & vbCrLf & _
+                           "<BATCHNAME>" & ConverToEncode(BatchFields(0)) & "</BATCHNAME>" & vbCrLf & _
+                           "<GODOWNNAME>" & ConverToEncode(BatchFields(4)) & "</GODOWNNAME>" & vbCrLf & _
                            "<MFDON>" & EscapeXmlValue(vDate) & "</MFDON>" & vbCrLf & _
                            "<EXPIRYPERIOD/>" & vbCrLf & _
-                           "<AMOUNT>" & Math.Abs(Val(Ledger_Trim(3))) & "</AMOUNT>" & vbCrLf & _
-                           "<ACTUALQTY>" & EscapeXmlValue(Ledger_Trim(1)) & "</ACTUALQTY>" & vbCrLf & _
-                           "<BILLEDQTY>" & EscapeXmlValue(Ledger_Trim(2)) & "</BILLEDQTY>" & vbCrLf & _
-                           "<ORDERNO>" & ConverToEncode(IIf(Ledger_Trim(5).Trim() = ",", "", Ledger_Trim(5))) & "</ORDERNO>" & vbCrLf & _
+                           "<AMOUNT>" & Math.Abs(Val(BatchFields(3))) & "</AMOUNT>" & vbCrLf & _
+                           "<ACTUALQTY>" & EscapeXmlValue(BatchFields(1)) & "</ACTUALQTY>" & vbCrLf & _
+                           "<BILLEDQTY>" & EscapeXmlValue(BatchFields(2)) & "</BILLEDQTY>" & vbCrLf & _
+                           "<ORDERNO>" & ConverToEncode(IIf(BatchFields(5).Trim() = ",", "", BatchFields(5))) & "</ORDERNO>" & vbCrLf & _
                            "</BATCHALLOCATIONS.LIST>" + vbCrLf
                     End If
                 Next
