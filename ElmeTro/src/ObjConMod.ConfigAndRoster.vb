@@ -20,31 +20,31 @@ Partial Module ObjConMod
 
         Dim count As Integer
         Dim bStatus As Boolean = False
-        Dim accTally As SQLiteCommand
-        Dim accTallyReader As SQLiteDataReader
+        Dim ConfigCmd As SQLiteCommand
+        Dim ConfigReader As SQLiteDataReader
 
         Try
 
-            accTally = New SQLiteCommand("SELECT MapValue FROM ConfigMaster WHERE MapType=@MapType AND AccID=@AccID and PartyAccID=@PartyAccID and ActiveStatus='Y'", SqlConn)
+            ConfigCmd = New SQLiteCommand("SELECT MapValue FROM ConfigMaster WHERE MapType=@MapType AND AccID=@AccID and PartyAccID=@PartyAccID and ActiveStatus='Y'", SqlConn)
             ' Nothing is stored and matched as an empty string, so a Nothing key and "" refer to
             ' the same row.
-            accTally.Parameters.AddWithValue("@MapType", If(MapType, ""))
-            accTally.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
-            accTally.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
-            accTallyReader = accTally.ExecuteReader()
+            ConfigCmd.Parameters.AddWithValue("@MapType", If(MapType, ""))
+            ConfigCmd.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
+            ConfigCmd.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
+            ConfigReader = ConfigCmd.ExecuteReader()
 
             ' This is an upsert keyed on MapType, AccID and PartyAccID among active rows. The
             ' reader must be closed before the next command runs on the same connection.
-            If Not accTallyReader.Read() Then
-                accTallyReader.Close()
-                accTally.Dispose()
+            If Not ConfigReader.Read() Then
+                ConfigReader.Close()
+                ConfigCmd.Dispose()
 
-                accTally = New SQLiteCommand("Insert Into ConfigMaster(AccID,PartyAccID,MapType,MapValue,ActiveStatus) Values(@AccID,@PartyAccID,@MapType,@MapValue,'Y')", SqlConn)
-                accTally.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
-                accTally.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
-                accTally.Parameters.AddWithValue("@MapType", If(MapType, ""))
-                accTally.Parameters.AddWithValue("@MapValue", If(MapValue, ""))
-                count = accTally.ExecuteNonQuery()
+                ConfigCmd = New SQLiteCommand("Insert Into ConfigMaster(AccID,PartyAccID,MapType,MapValue,ActiveStatus) Values(@AccID,@PartyAccID,@MapType,@MapValue,'Y')", SqlConn)
+                ConfigCmd.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
+                ConfigCmd.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
+                ConfigCmd.Parameters.AddWithValue("@MapType", If(MapType, ""))
+                ConfigCmd.Parameters.AddWithValue("@MapValue", If(MapValue, ""))
+                count = ConfigCmd.ExecuteNonQuery()
 
                 ' True only when exactly one row changed. If several active rows share the key,
                 ' all of them are updated, yet the result is False.
@@ -53,25 +53,25 @@ Partial Module ObjConMod
                 Else
                     bStatus = False
                 End If
-                accTally.Dispose()
+                ConfigCmd.Dispose()
 
             Else
-                accTallyReader.Close()
-                accTally.Dispose()
+                ConfigReader.Close()
+                ConfigCmd.Dispose()
 
-                accTally = New SQLiteCommand("Update ConfigMaster Set MapValue=@MapValue WHERE PartyAccID=@PartyAccID AND AccID=@AccID and MapType=@MapType and ActiveStatus='Y'", SqlConn)
-                accTally.Parameters.AddWithValue("@MapValue", If(MapValue, ""))
-                accTally.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
-                accTally.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
-                accTally.Parameters.AddWithValue("@MapType", If(MapType, ""))
-                count = accTally.ExecuteNonQuery()
+                ConfigCmd = New SQLiteCommand("Update ConfigMaster Set MapValue=@MapValue WHERE PartyAccID=@PartyAccID AND AccID=@AccID and MapType=@MapType and ActiveStatus='Y'", SqlConn)
+                ConfigCmd.Parameters.AddWithValue("@MapValue", If(MapValue, ""))
+                ConfigCmd.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
+                ConfigCmd.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
+                ConfigCmd.Parameters.AddWithValue("@MapType", If(MapType, ""))
+                count = ConfigCmd.ExecuteNonQuery()
 
                 If count = 1 Then
                     bStatus = True
                 Else
                     bStatus = False
                 End If
-                accTally.Dispose()
+                ConfigCmd.Dispose()
 
             End If
         Catch ex As Exception
@@ -87,26 +87,26 @@ Partial Module ObjConMod
 
 
         Dim MapValue As String = ""
-        Dim accTally As SQLiteCommand
-        Dim accTallyReader As SQLiteDataReader
+        Dim ConfigCmd As SQLiteCommand
+        Dim ConfigReader As SQLiteDataReader
 
 
         Try
-            accTally = New SQLiteCommand("SELECT MapValue FROM ConfigMaster WHERE MapType=@MapType AND AccID=@AccID and PartyAccID=@PartyAccID and ActiveStatus='Y'", SqlConn)
-            accTally.Parameters.AddWithValue("@MapType", If(MapType, ""))
-            accTally.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
-            accTally.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
-            accTallyReader = accTally.ExecuteReader()
+            ConfigCmd = New SQLiteCommand("SELECT MapValue FROM ConfigMaster WHERE MapType=@MapType AND AccID=@AccID and PartyAccID=@PartyAccID and ActiveStatus='Y'", SqlConn)
+            ConfigCmd.Parameters.AddWithValue("@MapType", If(MapType, ""))
+            ConfigCmd.Parameters.AddWithValue("@AccID", If(ElmeTroID, ""))
+            ConfigCmd.Parameters.AddWithValue("@PartyAccID", If(PartyAccID, ""))
+            ConfigReader = ConfigCmd.ExecuteReader()
 
             Try
-                If accTallyReader.Read() Then
+                If ConfigReader.Read() Then
                     ' Only the first matching row is read. A NULL MapValue cannot convert to String,
                     ' so it lands in the catch and comes back as "", the same result as no row.
-                    MapValue = accTallyReader.Item("MapValue")
+                    MapValue = ConfigReader.Item("MapValue")
                 End If
             Finally
-                accTallyReader.Close()
-                accTally.Dispose()
+                ConfigReader.Close()
+                ConfigCmd.Dispose()
             End Try
         Catch ex As Exception
             MapValue = ""
@@ -334,30 +334,30 @@ Partial Module ObjConMod
     ''' </summary>
     Public Sub AddOnlineCompany(ByVal UserID As String, ByVal CompanyName As String, ByVal UrlPort As String, ByRef tv As TreeView, ByRef FrmSource As Form, ByVal IsSplash As Boolean, ByVal MaxCompany As String, ByVal AllowPaymentVoucher As String, ByVal AllowSalesInvoice As String, ByVal Software As String, ByVal dsn As String, ByVal dsnid As String, ByVal dsnpwd As String, ByVal BooksFrmDate As String, ByVal PostFromDate As String, ByVal Passw As String, Optional ByVal ExcelImport As String = "N", Optional ByVal InvoiceAddEdit As String = "N", Optional ByVal ServerUrl As String = "", Optional ByVal CompMobileNo As String = "")
         Dim drnew As DataRow
-        Dim UrlPort1() As String
+        Dim UrlParts() As String
         Dim TvNode As TreeNode
         Dim PortNo As Integer = 0
 
         Try
 
             Dim aa As String = UrlPort.ToString()
-            UrlPort1 = aa.Split(":")
+            UrlParts = aa.Split(":")
 
-            If UrlPort1.Length = 0 Then
+            If UrlParts.Length = 0 Then
                 If Software = "Busy" Then
                     UrlPort = UrlPort
                 Else
                     PortNo = 9000
                 End If
-            ElseIf UrlPort1.Length = 1 Then
-                UrlPort = UrlPort1(0)
+            ElseIf UrlParts.Length = 1 Then
+                UrlPort = UrlParts(0)
                 PortNo = 9000
             Else
                 If Software = "Busy" Then
                     UrlPort = UrlPort
                 Else
-                    UrlPort = UrlPort1(0)
-                    PortNo = UrlPort1(1)
+                    UrlPort = UrlParts(0)
+                    PortNo = UrlParts(1)
                 End If
             End If
 
@@ -545,28 +545,28 @@ Partial Module ObjConMod
                     frmT.lblTallyVersion.Text = "Tally Version Running : " & TallyVersion
                 End If
 
-                Dim NosOfDays1 As Integer = 7
-                Dim NosOfDays2 As Integer = 7
+                Dim SalesVoucherDays As Integer = 7
+                Dim PaymentVoucherDays As Integer = 7
                 regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath, True)
                 Try
 
                     ' A missing, zero or non-numeric value ends at 7 days, and so does a failure
                     ' to open the key. "14" gives 14.
-                    NosOfDays1 = Val(regKey.GetValue(UserID & "svdays"))
-                    NosOfDays2 = Val(regKey.GetValue(UserID & "pvdays"))
+                    SalesVoucherDays = Val(regKey.GetValue(UserID & "svdays"))
+                    PaymentVoucherDays = Val(regKey.GetValue(UserID & "pvdays"))
                 Catch ex As Exception
 
                 End Try
-                If NosOfDays1 = 0 Then
-                    NosOfDays1 = 7
+                If SalesVoucherDays = 0 Then
+                    SalesVoucherDays = 7
                 End If
-                If NosOfDays2 = 0 Then
-                    NosOfDays2 = 7
+                If PaymentVoucherDays = 0 Then
+                    PaymentVoucherDays = 7
                 End If
 
 
-                frmT.txtSalesVoucherDays.Text = NosOfDays1
-                frmT.txtPaymentVoucherDays.Text = NosOfDays2
+                frmT.txtSalesVoucherDays.Text = SalesVoucherDays
+                frmT.txtPaymentVoucherDays.Text = PaymentVoucherDays
                 frmT.Show()
 
             ElseIf Software = "Busy" Then
