@@ -504,7 +504,7 @@ Partial Module ObjConMod
     ''' already be open.
     ''' </summary>
     Public Function GetMappedItems(ByVal OrgMapName As String, ByVal ElmeTroID As String, ByVal MapType As String) As String
-        Dim Stitle As String = ""
+        Dim MappedName As String = ""
         Try
             Dim StrQuery As String = "SELECT MapFinalName FROM MapMaster WHERE OrgMapName=@OrgMapName AND ElmeTroID=@ElmeTroID and MapType=@MapType and ActiveStatus='Y'"
             Dim SqlCmd As SQLiteCommand
@@ -516,16 +516,16 @@ Partial Module ObjConMod
             sqlRdr = SqlCmd.ExecuteReader()
             Try
                 If sqlRdr.Read() = True Then
-                    Stitle = sqlRdr("MapFinalName")
+                    MappedName = sqlRdr("MapFinalName")
                 End If
             Finally
                 sqlRdr.Close()
                 SqlCmd.Dispose()
             End Try
         Catch ex As Exception
-            Stitle = ""
+            MappedName = ""
         End Try
-        Return Stitle
+        Return MappedName
     End Function
 
     Public Function SetMappedItems(ByVal OrgMapName As String, ByVal MapFinalName As String, ByVal ElmeTroID As String, ByVal MapType As String) As Boolean
