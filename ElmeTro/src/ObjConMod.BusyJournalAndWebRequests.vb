@@ -33,19 +33,19 @@ Partial Module ObjConMod
             VoucherType = "Journal"
 
             Dim cntTemp As Long = 0
-            Dim S() As String
+            Dim LedgerNames() As String
             ' Ledger names and amounts are paired by position. Amount needs at least as many
             ' entries as LedgerName, otherwise the indexing below throws and the catch returns
             ' False.
-            S = LedgerName.Split(",") ' added two split one for ledger name and other amount
+            LedgerNames = LedgerName.Split(",") ' added two split one for ledger name and other amount
 
-            Dim S2() As String
-            S2 = Amount.Split(",")
+            Dim LedgerAmounts() As String
+            LedgerAmounts = Amount.Split(",")
 
 
             xmlstr = ""
-            For cnt As Integer = 0 To S.Length - 1
-                LedgerName = S(cnt).Trim
+            For cnt As Integer = 0 To LedgerNames.Length - 1
+                LedgerName = LedgerNames(cnt).Trim
 
                 ' Single quotes are doubled because the name is embedded in a quoted SQL literal.
                 ' The type filter matches the master type 2 used when creating the account.
@@ -84,11 +84,11 @@ Partial Module ObjConMod
             Amount = 0
             xmlstr2 = ""
             Dim dblamt As String
-            For cnt As Integer = 0 To S.Length - 1
-                dblamt = Format(Val(S2(cnt).Trim), "0.00")
-                Amount = Val(Amount) + Val(S2(cnt).Trim)
+            For cnt As Integer = 0 To LedgerNames.Length - 1
+                dblamt = Format(Val(LedgerAmounts(cnt).Trim), "0.00")
+                Amount = Val(Amount) + Val(LedgerAmounts(cnt).Trim)
 
-                xmlstr2 = xmlstr2 & "<AccDetail><SrNo>" & cnt + 2 & "</SrNo><AccountName>" & System.Security.SecurityElement.Escape(S(cnt).Trim) & "</AccountName><AmountType>1</AmountType><AmtMainCur>" & dblamt & "</AmtMainCur></AccDetail>"
+                xmlstr2 = xmlstr2 & "<AccDetail><SrNo>" & cnt + 2 & "</SrNo><AccountName>" & System.Security.SecurityElement.Escape(LedgerNames(cnt).Trim) & "</AccountName><AmountType>1</AmountType><AmtMainCur>" & dblamt & "</AmtMainCur></AccDetail>"
             Next cnt
             ' The party line is written first as SrNo 1 with AmountType 2 and the sum of all
             ' ledger amounts, 150.50 in the example above. Ledger lines follow as SrNo 2 onward
