@@ -148,33 +148,33 @@ Partial Module ObjConMod
                 m = m + 9
             End If
 
-            Dim write As New DOMDocument30()
+            Dim RegisterDoc As New DOMDocument30()
 
-            With write
+            With RegisterDoc
                 .async = False
                 If (Not (.loadXML(xTinyObj.GetResponse()))) Then
                     strout = strout & "Parse Error: " & .parseError.reason & .parseError.srcText
                     Exit Function
                 Else
                     Dim masterData As IXMLDOMNode
-                    masterData = write.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE")
+                    masterData = RegisterDoc.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE")
                     Dim BODY As IXMLDOMElement = masterData
                     Dim xn As MSXML2.IXMLDOMNodeList
-                    xn = write.getElementsByTagName("VOUCHER[@ACTION='Create']")
+                    xn = RegisterDoc.getElementsByTagName("VOUCHER[@ACTION='Create']")
                     Dim FieldName As String = ""
                     If xn.length > 0 Then
                         For i = 0 To xn.length - 1
-                            Dim write2 As New DOMDocument30()
-                            write2.async = False
-                            write2.loadXML(xn.item(i).xml)
+                            Dim VchDoc As New DOMDocument30()
+                            VchDoc.async = False
+                            VchDoc.loadXML(xn.item(i).xml)
 
                             Dim xn2 As MSXML2.IXMLDOMNodeList
-                            xn2 = write2.getElementsByTagName("ALLLEDGERENTRIES.LIST")
+                            xn2 = VchDoc.getElementsByTagName("ALLLEDGERENTRIES.LIST")
 
                             For j = 0 To xn2.length - 2
 
                                 Dim dr As DataRow
-                                If MainMDIForm.TvCompany.Nodes.Find(UserID & "#" & GetUserID(write2.selectSingleNode("VOUCHER/PARTYLEDGERNAME").text, dtRoaster, "LedgerName", UserID), True).Length > 0 Then
+                                If MainMDIForm.TvCompany.Nodes.Find(UserID & "#" & GetUserID(VchDoc.selectSingleNode("VOUCHER/PARTYLEDGERNAME").text, dtRoaster, "LedgerName", UserID), True).Length > 0 Then
                                     dr = dt.NewRow()
                                     For k = 0 To m - 1
                                         FieldName = dt.Columns.Item(k).ColumnName
