@@ -11,7 +11,7 @@ Partial Module ObjConMod
 
     ''' <summary>
     ''' Fetches sales (type "9") or sales return vouchers in a date range and appends one row per
-    ''' voucher to dt. The voucher's narration must not start with the ZFixString prefix for a row
+    ''' voucher to dt. The voucher's narration must not start with the NarrationHeader prefix for a row
     ''' to be added.
     ''' </summary>
     Public Function GetPartySalesVchBusyAll(ByVal CmpName As String, ByVal SelectFields As String, ByVal VoucherType As String, ByVal ServerIp As String, ByVal LedgerName As String, ByRef dt As DataTable, ByRef strout As String, ByVal FrmDate As String, ByVal ToDate As String, ByVal UserID As String, ByRef dtBank As DataTable, ByRef lblLoading As Label, Optional ByRef IsZedSales As Boolean = False, Optional ByVal PreLoadXml As String = "", Optional ByRef FI As Object = Nothing) As Boolean
@@ -124,8 +124,8 @@ Partial Module ObjConMod
                     Dim ColName As String = ""
 
                     If nodelist.length > 0 Then
-                        Dim ZFixString As String = "***"
-                        If IsZedSales Then ZFixString = "***$$"
+                        Dim NarrationHeader As String = "***"
+                        If IsZedSales Then NarrationHeader = "***$$"
 
                         For i = 0 To nodelist.length - 1
                             ' Any failure inside a voucher drops only that voucher. The loop
@@ -159,10 +159,10 @@ Partial Module ObjConMod
                                 Catch ex As Exception
                                     NarrationBusy = ""
                                 End Try
-                                ' Vouchers whose narration starts with ZFixString are left out. In
+                                ' Vouchers whose narration starts with NarrationHeader are left out. In
                                 ' normal mode that is any narration starting with "***". In Zed
                                 ' mode only "***$$" narrations are left out.
-                                If Strings.Left(NarrationBusy, ZFixString.Length) <> ZFixString Then
+                                If Strings.Left(NarrationBusy, NarrationHeader.Length) <> NarrationHeader Then
                                     Dim tnc() As System.Windows.Forms.TreeNode = _
                                         MainMDIForm.TvCompany.Nodes.Find(UserID & "#" & GetUserID(nodelist.item(i).selectSingleNode("MasterName1").text, dtRoaster, "LedgerName", UserID), True)
 
