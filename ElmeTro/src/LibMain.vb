@@ -65,10 +65,10 @@ Public Class LibMain
                 item.CreateReader()
                 Select Case item.Name
                     Case "countries"
-                        For Each company As JObject In item.Values
+                        For Each country As JObject In item.Values
                             dr = dsCountry.NewRow()
-                            dr("CountryCode") = Replace(company("countrycode").ToString, """", "")
-                            dr("CountryName") = Replace(company("countryname").ToString, """", "")
+                            dr("CountryCode") = Replace(country("countrycode").ToString, """", "")
+                            dr("CountryName") = Replace(country("countryname").ToString, """", "")
                             dsCountry.Rows.Add(dr)
                         Next
                 End Select
@@ -98,10 +98,10 @@ Public Class LibMain
                 item.CreateReader()
                 Select Case item.Name
                     Case "states"
-                        For Each company As JObject In item.Values
+                        For Each state As JObject In item.Values
                             dr = dsState.NewRow()
-                            dr("StateCode") = Replace(company("statecode").ToString, """", "")
-                            dr("StateName") = Replace(company("statename").ToString, """", "")
+                            dr("StateCode") = Replace(state("statecode").ToString, """", "")
+                            dr("StateName") = Replace(state("statename").ToString, """", "")
                             dsState.Rows.Add(dr)
                         Next
                 End Select
@@ -131,10 +131,10 @@ Public Class LibMain
                 item.CreateReader()
                 Select Case item.Name
                     Case "cities"
-                        For Each company As JObject In item.Values
+                        For Each city As JObject In item.Values
                             dr = dsCity.NewRow()
-                            dr("CityCode") = Replace(company("citycode").ToString, """", "")
-                            dr("CityName") = Replace(company("cityname").ToString, """", "")
+                            dr("CityCode") = Replace(city("citycode").ToString, """", "")
+                            dr("CityName") = Replace(city("cityname").ToString, """", "")
                             dsCity.Rows.Add(dr)
                         Next
                 End Select
