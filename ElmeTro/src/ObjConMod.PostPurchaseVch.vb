@@ -354,13 +354,13 @@ Partial Module ObjConMod
                 End If
 
                 If arrItemDesc.Length > 1 Then
-                    Dim batchNameExcel() As String
-                    batchNameExcel = IIf(strBatch = "", arrItemDesc(i).Split(","), strBatch.Split(","))
+                    Dim DescLines() As String
+                    DescLines = IIf(strBatch = "", arrItemDesc(i).Split(","), strBatch.Split(","))
 
                     vImportVch = vImportVch & "<BASICUSERDESCRIPTION.LIST TYPE=""String"">"
-                    For j = 0 To batchNameExcel.Length - 1
-                        If Trim(batchNameExcel(j)) <> "" Then
-                            vImportVch = vImportVch & "<BASICUSERDESCRIPTION>" & batchNameExcel(j) & "</BASICUSERDESCRIPTION>" & vbNewLine
+                    For j = 0 To DescLines.Length - 1
+                        If Trim(DescLines(j)) <> "" Then
+                            vImportVch = vImportVch & "<BASICUSERDESCRIPTION>" & DescLines(j) & "</BASICUSERDESCRIPTION>" & vbNewLine
                         End If
                     Next
                     vImportVch = vImportVch & "</BASICUSERDESCRIPTION.LIST>"
