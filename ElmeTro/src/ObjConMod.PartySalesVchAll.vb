@@ -306,7 +306,7 @@ Partial Module ObjConMod
                                                             ' are.
                                                             row(j) = VoucherType
                                                         ElseIf colval1.ToUpper = "ITEMDESC" Then
-                                                            Dim bth1 As String = ""
+                                                            Dim ItemDescText As String = ""
                                                             Try
                                                                 Dim obj2 As New MSXML2.DOMDocument30Class
                                                                 With obj2
@@ -318,19 +318,19 @@ Partial Module ObjConMod
                                                                         ' k1 is reused as a loop counter. Its earlier value
                                                                         ' from column setup is not read after this point.
                                                                         For k1 = 0 To .getElementsByTagName("BASICUSERDESCRIPTION.LIST").item(p).selectNodes("BASICUSERDESCRIPTION").length - 1
-                                                                            bth1 = bth1 & .getElementsByTagName("BASICUSERDESCRIPTION.LIST").item(p).selectNodes("BASICUSERDESCRIPTION").item(k1).text & ","
+                                                                            ItemDescText = ItemDescText & .getElementsByTagName("BASICUSERDESCRIPTION.LIST").item(p).selectNodes("BASICUSERDESCRIPTION").item(k1).text & ","
                                                                         Next
 
 
                                                                     Next
-                                                                    bth1 = bth1 & "þ"
+                                                                    ItemDescText = ItemDescText & "þ"
                                                                 End With
                                                             Catch ex As Exception
-                                                                bth1 = ""
+                                                                ItemDescText = ""
                                                             End Try
                                                             ' Unlike the other item columns, no comma is added
                                                             ' after the "þ" here.
-                                                            row(j) = row(j) & bth1
+                                                            row(j) = row(j) & ItemDescText
 
                                                         End If
                                                     End If
