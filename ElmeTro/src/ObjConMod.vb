@@ -306,7 +306,7 @@ Partial Module ObjConMod
             Dim mryUnit = AryUnit.Split(",")
             Dim mryQty = AryQty.Split(",")
             Dim mryAmount() = AryAmount.Split(",")
-            Dim TotalLotQty As Double = 0
+            Dim GrandTotal As Double = 0
             For ind = 0 To mryItem.Count - 1
                 If mryItem(ind) = "" = False Then
                     disText += "<div class='info'>" & _
@@ -337,7 +337,7 @@ Partial Module ObjConMod
     "	 	 <div class='amt' style='min-height:20px;'>" & _
     "		<p style='margin-bottom:10px;text-align:right'>"
                     Try
-                        TotalLotQty += Val(mryAmount(ind))
+                        GrandTotal += Val(mryAmount(ind))
                         disText += mryAmount(ind)
                     Catch ex As Exception
                         disText += ""
@@ -359,7 +359,7 @@ Partial Module ObjConMod
     "	 	 <div class='qty'> </div>" & _
     "	 	 <div class='rt'></div>" & _
     "	 	 <div class='amt'>" & _
-    "		<p style=' text-align:right'><strong>" & Format(TotalLotQty, "0.00") & "</strong></p>" & _
+    "		<p style=' text-align:right'><strong>" & Format(GrandTotal, "0.00") & "</strong></p>" & _
     "	 </div>" & _
 "</div>"
             Dim mryTaxName = AryTaxName.Split(",")
