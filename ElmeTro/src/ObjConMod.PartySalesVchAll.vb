@@ -168,7 +168,7 @@ Partial Module ObjConMod
                                                         ElseIf colval1.ToUpper = "PARENT" Then
                                                             ' ServerIp must be "host:port". Without a colon,
                                                             ' index 1 throws and this voucher is dropped.
-                                                            row(j) = GetParent(CmpName, olist.item(i).selectNodes("LEDGERENTRIES.LIST/LEDGERNAME").item(0).text, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString)
+                                                            row(j) = GetParent(CmpName, olist.item(i).selectNodes("LEDGERENTRIES.LIST/LEDGERNAME").item(0).text, ServerIp.Split(":")(0), ServerIp.Split(":")(1))
                                                         ElseIf colval1.ToUpper = "NARRATION" Then
                                                             Try
                                                                 ' Narration and reference are joined with "ÿ". If

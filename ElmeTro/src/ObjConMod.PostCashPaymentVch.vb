@@ -37,7 +37,7 @@ Partial Module ObjConMod
                         vbCrLf & vbCrLf
 
             CashPayment += "<!-- Create Group named ""Cash-In-Hand"" if it does not exist -->" & vbCrLf
-            If IsExist(CmpName, "RTSAllGroup", "$Name", "Cash-In-Hand", ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString) = False Then
+            If IsExist(CmpName, "RTSAllGroup", "$Name", "Cash-In-Hand", ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
                 CashPayment += _
                          "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf _
                         & "<GROUP NAME=""Cash-In-Hand"" ACTION=""Create"">" & vbCrLf _
@@ -50,7 +50,7 @@ Partial Module ObjConMod
             End If
 
             ''''''''Code Create Ledger''''''''
-            If IsExist(CmpName, "LEDGER", "$Name", LedgerName, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString) = False Then
+            If IsExist(CmpName, "LEDGER", "$Name", LedgerName, ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
                 CashPayment = CashPayment & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf _
                          & "<LEDGER NAME=""" & TallyXmlText(LedgerName) & """ ACTION=""Create"">" & vbCrLf _
                          & "<NAME.LIST>" & vbCrLf _
@@ -71,7 +71,7 @@ Partial Module ObjConMod
 
 
             ''''''''Code Create Supplier Ledger''''''''
-            If IsExist(CmpName, "LEDGER", "$Name", PartyName, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString) = False Then
+            If IsExist(CmpName, "LEDGER", "$Name", PartyName, ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
                 CashPayment = CashPayment & "<!-- Create Ledger named ""Sample Party"" if it does not exist -->" & vbCrLf _
                     & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf _
                     & "<LEDGER NAME=""" & TallyXmlText(PartyName) & """ ACTION=""Create"">" & vbCrLf _

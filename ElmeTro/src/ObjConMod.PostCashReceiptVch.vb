@@ -77,7 +77,7 @@ Partial Module ObjConMod
 
             ' ServerIp must be "host:port". Without a colon, Split(":")(1) throws, and the Catch
             ' turns that into a False return.
-            If IsExist(CmpName, "RTSAllGroup", "$Name", "Cash-In-Hand", ServerIp.Split(":")(0).ToString(), ServerIp.Split(":")(1).ToString()) = False Then
+            If IsExist(CmpName, "RTSAllGroup", "$Name", "Cash-In-Hand", ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
                 mstrxml = mstrxml & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & _
                                     "<GROUP NAME=""Cash-In-Hand"" ACTION=""Create"">" & vbCrLf & _
                                     "<NAME.LIST>" & vbCrLf & _
@@ -90,7 +90,7 @@ Partial Module ObjConMod
 
             ' An existing ledger is left untouched, so its bill-wise setting and parent are not
             ' changed by this call.
-            If IsExist(CmpName, "Ledger", "$Name", LedgerName, ServerIp.Split(":")(0).ToString(), ServerIp.Split(":")(1).ToString()) = False Then
+            If IsExist(CmpName, "Ledger", "$Name", LedgerName, ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
                 mstrxml = mstrxml & "<!-- Create Ledger named ""Cash"" if it does not exist -->" & vbCrLf & _
                                     "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & _
                                     "<LEDGER NAME=""" & TallyXmlText(LedgerName) & """ ACTION=""Create"">" & vbCrLf & _
@@ -110,7 +110,7 @@ Partial Module ObjConMod
                                     "" & vbCrLf
             End If
 
-            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString(), ServerIp.Split(":")(1).ToString()) = False Then
+            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
                 mstrxml = mstrxml & "<!-- Create Ledger named ""Sample Party"" if it does not exist -->" & vbCrLf & _
                                     "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & _
                                     "<LEDGER NAME=""" & TallyXmlText(PartyName) & """ ACTION=""Create"">" & vbCrLf & _

@@ -91,7 +91,7 @@ Partial Module ObjConMod
 
                 ' ServerIp must have the form host:port. Without a colon, the index 1 lookup
                 ' throws and the outer Catch returns False.
-                If IsExist(CmpName, "Ledger", "$Name", LedgerName, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", LedgerName, ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
 
                     REQXML = REQXML & _
                              "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & _
@@ -144,7 +144,7 @@ Partial Module ObjConMod
                 PartyParent = Parentx(strCls).Trim
                 If PartyName.Trim = "" Then Exit For
 
-                If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0), ServerIp.Split(":")(1)) = False Then
 
                     ' Party ledgers always get the address. Plain ledgers get it only under Sundry
                     ' Debtors or Sundry Creditors.

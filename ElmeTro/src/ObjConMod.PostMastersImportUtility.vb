@@ -35,7 +35,7 @@ Partial Module ObjConMod
             ' still sent with no TALLYMESSAGE.
             If MasterType.ToUpper() = "STOCKITEM" Then
                 'Creating Item
-                If IsExist(CmpName, "StockItem", "$Name", Items, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                If IsExist(CmpName, "StockItem", "$Name", Items, ServerIp.Split(":")(0), TallyPort) = False Then
                     Msg = Msg & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & Chr(13) + Chr(10) &
                           "<STOCKITEM NAME=""" & TallyXmlText(Items) & """ ACTION=""Create"">" & Chr(13) + Chr(10) &
                           "<NAME.LIST>" & Chr(13) + Chr(10) &
@@ -102,7 +102,7 @@ Partial Module ObjConMod
             If MasterType.ToUpper = "LEDGER" Then
                 ' IsExist is given only the host part of ServerIp, with TallyPort passed ByRef.
                 ' Send below is given ServerIp unchanged.
-                If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0), TallyPort) = False Then
                     Msg = Msg & "<!-- Create Ledger named ""Demo Party"" if it does not exist -->" & Chr(13) + Chr(10) &
                           "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & Chr(13) + Chr(10) &
                           "<LEDGER NAME=""" & TallyXmlText(PartyName) & """ ACTION=""Create"">" & Chr(13) + Chr(10) &

@@ -60,8 +60,8 @@ Partial Module ObjConMod
 
             For i = 0 To arrUnit.Length - 1
                 If arrUnit(i) <> "" AndAlso Array.IndexOf(arrUnit, arrUnit(i)) = i Then
-                    If IsExist(CmpName, "Unit", "$Name", arrUnit(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
-                        If IsExist(CmpName, "Unit", "OriginalName", arrUnit(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
+                    If IsExist(CmpName, "Unit", "$Name", arrUnit(i), ServerIp.Split(":")(0), CStr(TallyPort)) = False Then
+                        If IsExist(CmpName, "Unit", "OriginalName", arrUnit(i), ServerIp.Split(":")(0), CStr(TallyPort)) = False Then
 
                             vImportVch = vImportVch + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine
                             vImportVch = vImportVch + " <UNIT NAME=""" & arrUnit(i) & """ ACTION=""CREATE"">" & vbNewLine
@@ -99,7 +99,7 @@ Partial Module ObjConMod
                     Catch ex As Exception
                         vQty = ""
                     End Try
-                    If Array.IndexOf(arrItem, arrItem(i)) = i AndAlso IsExist(CmpName, "StockItem", "$Name", arrItem(i), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
+                    If Array.IndexOf(arrItem, arrItem(i)) = i AndAlso IsExist(CmpName, "StockItem", "$Name", arrItem(i), ServerIp.Split(":")(0), CStr(TallyPort)) = False Then
                         vImportVch = vImportVch & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine
                         vImportVch = vImportVch & "<STOCKITEM NAME=""" & TallyXmlText(arrItem(i)) & """ ACTION=""Create"">" & vbNewLine
                         vImportVch = vImportVch & "<NAME.LIST>" & vbNewLine
@@ -112,7 +112,7 @@ Partial Module ObjConMod
 
             Next i
 
-            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
+            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0), CStr(TallyPort)) = False Then
                 vImportVch = vImportVch & "<!-- Create Ledger named ""Sample Party"" if it does not exist -->" & vbNewLine
                 vImportVch = vImportVch & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine
                 vImportVch = vImportVch & "<LEDGER NAME=""" & TallyXmlText(PartyName) & """ ACTION=""Create"">" & vbNewLine
@@ -127,7 +127,7 @@ Partial Module ObjConMod
                 vImportVch = vImportVch & "</LEDGER>" & vbNewLine
                 vImportVch = vImportVch & "</TALLYMESSAGE>" & vbNewLine & vbNewLine
             End If
-            If IsExist(CmpName, "Ledger", "$Name", PurchaseLedger, ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
+            If IsExist(CmpName, "Ledger", "$Name", PurchaseLedger, ServerIp.Split(":")(0), CStr(TallyPort)) = False Then
                 vImportVch = vImportVch & "<!-- Create Ledger named ""Purchase"" if it does not exist -->" & vbNewLine
                 vImportVch = vImportVch & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine
                 vImportVch = vImportVch & "<LEDGER NAME=""" & PurchaseLedger & """ ACTION=""Create"">" & vbNewLine
@@ -156,7 +156,7 @@ Partial Module ObjConMod
                 If arrTaxName(i) = "" Then
                     Exit For
                 End If
-                If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(arrTaxName(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0).ToString, CStr(TallyPort)) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(arrTaxName(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0), CStr(TallyPort)) = False Then
 
 
                     Dim vParent As String

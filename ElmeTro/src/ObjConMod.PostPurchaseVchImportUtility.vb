@@ -53,8 +53,8 @@ Partial Module ObjConMod
 
             For i = 0 To UnitNew.Length - 1
                 If UnitNew(i) = "" OrElse Array.IndexOf(UnitNew, UnitNew(i)) < i Then
-                ElseIf IsExist(CmpName, "Unit", "$Name", UnitNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                    If IsExist(CmpName, "Unit", "OriginalName", UnitNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                ElseIf IsExist(CmpName, "Unit", "$Name", UnitNew(i), ServerIp.Split(":")(0), TallyPort) = False Then
+                    If IsExist(CmpName, "Unit", "OriginalName", UnitNew(i), ServerIp.Split(":")(0), TallyPort) = False Then
                         PostData += "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf + _
                                " <UNIT NAME=" & Chr(34) & UnitNew(i) & Chr(34) & " ACTION=" & Chr(34) & "CREATE" & Chr(34) & ">" & vbCrLf + _
                                 "  <NAME>" & UnitNew(i) & "</NAME>" + vbCrLf + _
@@ -89,7 +89,7 @@ Partial Module ObjConMod
                     Catch ex As Exception
                         itemQty = ""
                     End Try
-                    If Array.IndexOf(ItemsNew, ItemsNew(i)) = i AndAlso IsExist(CmpName, "StockItem", "$Name", ItemsNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If Array.IndexOf(ItemsNew, ItemsNew(i)) = i AndAlso IsExist(CmpName, "StockItem", "$Name", ItemsNew(i), ServerIp.Split(":")(0), TallyPort) = False Then
                         PostData = PostData + "<TALLYMESSAGE xmlns:UDF=" + Chr(34) + "TallyUDF" + Chr(34) + ">" + vbCrLf + "<STOCKITEM NAME=" + Chr(34) + TallyXmlText(ItemsNew(i)) + Chr(34) + " ACTION=" + Chr(34) + "Create" + Chr(34) + ">" + vbCrLf + "<NAME.LIST>" + vbCrLf + "<NAME>" + TallyXmlText(ItemsNew(i)) + "</NAME>" + vbCrLf + "</NAME.LIST>" + vbCrLf + "<BASEUNITS>" + UnitNew(i) + "</BASEUNITS>" + vbCrLf + "<ISBATCHWISEON>" & IIf(BatchNameNew.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & RateNew(i) & "</RATE>"
                         If i < OpeningBalNew.Length AndAlso Val(OpeningBalNew(i)) <> 0 Then
                             PostData = PostData & "<OPENINGBALANCE> " & OpeningBalNew(i) & " " & UnitNew(i) & "</OPENINGBALANCE><OPENINGVALUE>-" & OpeningValNew(i) & "</OPENINGVALUE><OPENINGRATE>" & OpeningRateNew(i) & "</OPENINGRATE>"
@@ -136,7 +136,7 @@ Partial Module ObjConMod
                     End If
                 End If
             Next
-            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0), TallyPort) = False Then
                 PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "Party" & Chr(34) & " if it does not exist -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & TallyXmlText(PartyName) & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & TallyXmlText(PartyName) & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>Sundry Creditors</PARENT>" & vbCrLf & "<Address>" & TallyXmlText(Address1) & ", " & TallyXmlText(Address2) & "</Address>" & vbCrLf & "<StateName>" & StateName.Replace("&amp;", "&").Replace("&", "&amp;") & "</StateName>" & vbCrLf & "<VATTINNumber>" & TinNo & "</VATTINNumber>" & vbCrLf & "<ISBILLWISEON>" & IIf(BillRefNo = "", "NO", "YES") & "</ISBILLWISEON>" & vbCrLf & "<PINCode>" & PinCode & "</PINCode>" & vbCrLf
 
                 PostData = PostData & "<GSTREGISTRATIONTYPE>" + GSTREGISTRATIONTYPE + "</GSTREGISTRATIONTYPE>" + vbCrLf
@@ -153,21 +153,21 @@ Partial Module ObjConMod
             End If
             If PurchaseLedgerMulti.Replace(",", "").Trim = "" Then
                 PurchaseLedger = PurchaseLedger.Split(",")(0)
-                If IsExist(CmpName, "Ledger", "$Name", PurchaseLedger, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", PurchaseLedger, ServerIp.Split(":")(0), TallyPort) = False Then
                     PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "Purchase" & Chr(34) & " if it does not exist -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & PurchaseLedger & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & PurchaseLedger & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>Purchase Accounts</PARENT>" & vbCrLf & "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" & vbCrLf & "</LEDGER>" & vbCrLf & "</TALLYMESSAGE>" & vbCrLf & vbCrLf
                 End If
             Else
                 For i = 0 To PurchaseLedgerMultiNew.Length - 1
                     If PurchaseLedgerMultiNew(i).ToString.Trim = "" Then
                     Else
-                        If IsExist(CmpName, "Ledger", "$Name", PurchaseLedgerMultiNew(i), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                        If IsExist(CmpName, "Ledger", "$Name", PurchaseLedgerMultiNew(i), ServerIp.Split(":")(0), TallyPort) = False Then
                             PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "Purchase" & Chr(34) & " if it does not exist -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & PurchaseLedgerMultiNew(i) & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & PurchaseLedgerMultiNew(i) & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>Purchase Accounts</PARENT>" & vbCrLf & "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" & vbCrLf & "</LEDGER>" & vbCrLf & "</TALLYMESSAGE>" & vbCrLf & vbCrLf
                         End If
                     End If
                 Next
             End If
             If RoundOff <> 0 Then
-                If IsExist(CmpName, "Ledger", "$Name", "Round Off", ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", "Round Off", ServerIp.Split(":")(0), TallyPort) = False Then
                     PostData = PostData & "<!-- Create Round Off named " & Chr(34) & "Round Off" & Chr(34) & " if it does not exist -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & "Round Off" & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>Round Off</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>Indirect Expenses</PARENT>" & vbCrLf & "</LEDGER>" & vbCrLf & "</TALLYMESSAGE>" & vbCrLf & vbCrLf
                 End If
             End If
@@ -187,7 +187,7 @@ Partial Module ObjConMod
                     Exit For
                 Else
                     parent = "Duties &amp; Taxes"
-                    If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameNew(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameNew(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT"), ServerIp.Split(":")(0), TallyPort) = False Then
                         PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "VAT Output @4%" & Chr(34) & " -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & Replace(Replace(TaxNameNew(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT") & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & Replace(Replace(TaxNameNew(i).ToUpper, "OUTPUT", "INPUT"), "OUT PUT", "IN PUT") & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>" & parent & "</PARENT>" & vbCrLf
                         If parent = "Duties &amp; Taxes" Then
                             PostData = PostData & "<RATEOFTAXCALCULATION>" & IIf((TaxNameNew(i).ToUpper.Contains("IGST")), TaxRateNew(i), Val(TaxRateNew(i)) / 2) & "</RATEOFTAXCALCULATION>" & vbCrLf

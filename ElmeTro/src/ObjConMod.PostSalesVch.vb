@@ -67,10 +67,10 @@ Partial Module ObjConMod
                 If unitname(nI) <> "" AndAlso Not mRes.Contains("<UNIT NAME=""" & EscapeXmlValue(unitname(nI)) & """ ACTION=""CREATE"">") Then
                     ' The lookup gets the host without the port, while Send below receives the
                     ' full ServerIp.
-                    If Not IsExist(CmpName, "Unit", "$Name", unitname(nI), ServerIp.Split(":")(0).ToString(), TallyPort) Then
+                    If Not IsExist(CmpName, "Unit", "$Name", unitname(nI), ServerIp.Split(":")(0), TallyPort) Then
                         ' A unit is queued for creation only when it is found under neither $Name
                         ' nor OriginalName.
-                        If Not IsExist(CmpName, "Unit", "OriginalName", unitname(nI), ServerIp.Split(":")(0).ToString(), TallyPort) Then
+                        If Not IsExist(CmpName, "Unit", "OriginalName", unitname(nI), ServerIp.Split(":")(0), TallyPort) Then
 
                             mRes &= "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine & _
                                                     " <UNIT NAME=""" & EscapeXmlValue(unitname(nI)) & """ ACTION=""CREATE"">" & vbNewLine & _
@@ -108,7 +108,7 @@ Partial Module ObjConMod
                 Catch ex As System.Exception
                     ItmQty = ""
                 End Try
-                If Not mRes.Contains("<STOCKITEM NAME=""" & EscapeXmlValue(itemname(nI)) & """ ACTION=""Create"">") AndAlso Not IsExist(CmpName, "StockItem", "$Name", itemname(nI), ServerIp.Split(":")(0).ToString(), TallyPort) Then
+                If Not mRes.Contains("<STOCKITEM NAME=""" & EscapeXmlValue(itemname(nI)) & """ ACTION=""Create"">") AndAlso Not IsExist(CmpName, "StockItem", "$Name", itemname(nI), ServerIp.Split(":")(0), TallyPort) Then
                     ' Batch tracking is switched on for every new item whenever BatchName contains
                     ' a "þ", that is, holds more than one group. It is not decided per item.
                     mRes &= "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & "<STOCKITEM NAME=""" & EscapeXmlValue(itemname(nI)) & """ ACTION=""Create"">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & EscapeXmlValue(itemname(nI)) & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<BASEUNITS>" & EscapeXmlValue(ItmUnit) & "</BASEUNITS>" & vbCrLf & "<ISBATCHWISEON>" & IIf(Batch_Array.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & EscapeXmlValue(ItmRate) & "</RATE>"
@@ -168,7 +168,7 @@ Partial Module ObjConMod
                 End If
             Next
             ' Address1 and Address2 are always joined with ", ", so two empty parts give ", ".
-            If Not IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString(), TallyPort) Then
+            If Not IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0), TallyPort) Then
                 mRes &= "<!-- Create Ledger named ""Sample Party"" if it does not exist -->" & vbNewLine & _
                         "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine & _
                         "<LEDGER NAME=""" & EscapeXmlValue(PartyName) & """ ACTION=""Create"">" & vbNewLine & _
@@ -196,7 +196,7 @@ Partial Module ObjConMod
 
             ' An empty SalesLedger skips creation here. The voucher then posts to "Sales".
             If SalesLedger <> "" Then
-                If Not IsExist(CmpName, "Ledger", "$Name", SalesLedger, ServerIp.Split(":")(0).ToString(), TallyPort) Then
+                If Not IsExist(CmpName, "Ledger", "$Name", SalesLedger, ServerIp.Split(":")(0), TallyPort) Then
                     mRes &= "<!-- Create Ledger named ""Sales"" if it does not exist -->" & vbNewLine & _
                           "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbNewLine & _
                           "<LEDGER NAME=""" & EscapeXmlValue(SalesLedger) & """ ACTION=""Create"">" & vbNewLine & _
@@ -235,7 +235,7 @@ Partial Module ObjConMod
                 ' The existence check and the created ledger use the same INPUT/OUTPUT mapping.
                 ' The created name and the posting name use the same mapping, so the voucher
                 ' entries refer to the ledger created here.
-                If Not IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxN(NI1).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0).ToString(), TallyPort) Then
+                If Not IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxN(NI1).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0), TallyPort) Then
                     mRes &= "<!-- Create Ledger named ""VAT Output @4%"" -->" & vbCrLf & _
                           "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & _
                           "<LEDGER NAME=""" & EscapeXmlValue(Replace(Replace(TaxN(NI1).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) & """ ACTION=""Create"">" & vbCrLf & _

@@ -95,8 +95,8 @@ Partial Module ObjConMod
                     ' Only the host part of ServerIp goes to IsExist, with the port taken from
                     ' TallyPort. Send uses the full ServerIp. A unit is created only when it
                     ' matches neither $Name nor OriginalName.
-                    If IsExist(CmpName, "Unit", "$Name", unitArray(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
-                        If IsExist(CmpName, "Unit", "OriginalName", unitArray(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If IsExist(CmpName, "Unit", "$Name", unitArray(m), ServerIp.Split(":")(0), TallyPort) = False Then
+                        If IsExist(CmpName, "Unit", "OriginalName", unitArray(m), ServerIp.Split(":")(0), TallyPort) = False Then
                             ImportXml = ImportXml + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + " <UNIT NAME=""" + EscapeTallyText(unitArray(m)) + """ ACTION=""CREATE"">" + NewLine + "  <NAME>" + EscapeTallyText(unitArray(m)) + "</NAME>" + NewLine + "  <ISSIMPLEUNIT>Yes</ISSIMPLEUNIT>" + NewLine + "  <FORPAYROLL>No</FORPAYROLL>" + NewLine + " </UNIT>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                         End If
                     End If
@@ -130,7 +130,7 @@ Partial Module ObjConMod
                         ItemQty = ""
                     End Try
 
-                    If Array.IndexOf(StockItem, StockItem(m)) = m AndAlso IsExist(CmpName, "StockItem", "$Name", StockItem(m), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If Array.IndexOf(StockItem, StockItem(m)) = m AndAlso IsExist(CmpName, "StockItem", "$Name", StockItem(m), ServerIp.Split(":")(0), TallyPort) = False Then
                         ImportXml = ImportXml & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" &
                                         NewLine & "<STOCKITEM NAME=""" & EscapeTallyText(StockItem(m)) & """ ACTION=""Create"">" & NewLine &
                                         "<NAME.LIST>" & NewLine & "<NAME>" & EscapeTallyText(StockItem(m)) & "</NAME>" & NewLine & "</NAME.LIST>" & NewLine &
@@ -216,7 +216,7 @@ Partial Module ObjConMod
             Next
             ' A new party is created under Sundry Debtors. Bill-wise tracking is on only when
             ' BillRefNo is given.
-            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+            If IsExist(CmpName, "Ledger", "$Name", PartyName, ServerIp.Split(":")(0), TallyPort) = False Then
                 ImportXml = ImportXml & "<!-- Create Ledger named ""Party"" if it does not exist -->" & NewLine & "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & NewLine & "<LEDGER NAME=""" & EscapeTallyText(PartyName) & """ ACTION=""Create"">" & NewLine & "<NAME.LIST>" & NewLine & "<NAME>" & EscapeTallyText(PartyName) & "</NAME>" & NewLine & "</NAME.LIST>" & NewLine & "<PARENT>Sundry Debtors</PARENT>" & NewLine & "<Address>" & EscapeTallyText(Address1) & ", " & EscapeTallyText(Address2) & "</Address>" & NewLine & "<StateName>" & EscapeTallyText(StateName) & "</StateName>" & NewLine & "<VATTINNumber>" & EscapeTallyText(TinNo) & "</VATTINNumber>" & NewLine & "<ISBILLWISEON>" & IIf((BillRefNo = ""), "NO", "YES") & "</ISBILLWISEON>" & NewLine & "<PINCode>" & EscapeTallyText(PinCode) & "</PINCode>" & NewLine
                 ImportXml = ImportXml + "<GSTREGISTRATIONTYPE>" + EscapeTallyText(GSTREGISTRATIONTYPE) + "</GSTREGISTRATIONTYPE>" + NewLine
                 ' GSTIN, country, state and GST applicability are written only when GSTN_No is
@@ -237,14 +237,14 @@ Partial Module ObjConMod
             If SalesLedgerMulti.Replace(",", "").Trim = "" Then
                 SalesLedger = SalesLedger.Split(",")(0)
                 If SalesLedger <> "" Then
-                    If IsExist(CmpName, "Ledger", "$Name", SalesLedger.Split(",")(0), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If IsExist(CmpName, "Ledger", "$Name", SalesLedger.Split(",")(0), ServerIp.Split(":")(0), TallyPort) = False Then
                         ImportXml = ImportXml + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedger) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedger.Split(",")(0)) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                     End If
                 End If
             Else
                 For m = 0 To SalesLedgerMultiArray.Length - 1
                     If SalesLedgerMultiArray(m).ToString.Trim <> "" Then
-                        If IsExist(CmpName, "Ledger", "$Name", SalesLedgerMultiArray(m).ToString(), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                        If IsExist(CmpName, "Ledger", "$Name", SalesLedgerMultiArray(m).ToString(), ServerIp.Split(":")(0), TallyPort) = False Then
                             ImportXml = ImportXml + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                         End If
                     End If
@@ -254,7 +254,7 @@ Partial Module ObjConMod
             ' The Round Off ledger is created only when the entry below will use it, which is when
             ' RoundOff is non-zero.
             If RoundOff <> 0.0 Then
-                If IsExist(CmpName, "Ledger", "$Name", "Round Off", ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                If IsExist(CmpName, "Ledger", "$Name", "Round Off", ServerIp.Split(":")(0), TallyPort) = False Then
                     ImportXml = ImportXml + "<!-- Create Round Off named ""Round Off"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""Round Off"" ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>Round Off</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Indirect Expenses</PARENT>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                 End If
             End If
@@ -278,7 +278,7 @@ Partial Module ObjConMod
                     ' This holds the entity form because it is inserted without EscapeTallyText.
                     Dim Major_Parent As String = "Duties &amp; Taxes"
 
-                    If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0).ToString, TallyPort) = False Then
+                    If IsExist(CmpName, "Ledger", "$Name", Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT"), ServerIp.Split(":")(0), TallyPort) = False Then
                         ImportXml = ImportXml + "<!-- Create Ledger named ""VAT Output @4%"" -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(Replace(Replace(TaxNameArray(m).ToUpper(), "INPUT", "OUTPUT"), "IN PUT", "OUT PUT")) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>" + Major_Parent + "</PARENT>" + NewLine
                         ' The comparison is with the entity form, so the caller must pass the
                         ' parent as "Duties &amp; Taxes", and only the first parent is checked.

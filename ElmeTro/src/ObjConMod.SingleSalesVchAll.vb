@@ -122,7 +122,7 @@ Partial Module ObjConMod
                                         ElseIf TmpColName.ToUpper = "PARENT" Then
                                             ' ServerIp must be "host:port". Without a colon,
                                             ' Split(":")(1) throws and the call fails.
-                                            nrow(i) = GetParent(CmpName, xn.item(v).selectNodes("LEDGERENTRIES.LIST/LEDGERNAME").item(0).text, ServerIp.Split(":")(0).ToString, ServerIp.Split(":")(1).ToString)
+                                            nrow(i) = GetParent(CmpName, xn.item(v).selectNodes("LEDGERENTRIES.LIST/LEDGERNAME").item(0).text, ServerIp.Split(":")(0), ServerIp.Split(":")(1))
                                         ElseIf TmpColName.ToUpper = "NARRATION" Then
                                             Try
                                                 ' Narration and reference are joined by "ÿ". If
