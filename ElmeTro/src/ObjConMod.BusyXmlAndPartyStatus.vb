@@ -115,7 +115,7 @@ Partial Module ObjConMod
             ' The narration holds comma-separated status fields. With fewer than 11 fields it is
             ' reset to 11 empty ones, since ten commas split into 11 items.
             If myTable.Rows(0).Item(1).ToString = "" Or myTable.Rows(0).Item(1).ToString.Split(",").Length < 11 Then
-                str = ",,,,,,,,,,".ToString.Split(",")
+                str = ",,,,,,,,,,".Split(",")
             Else
                 str = myTable.Rows(0).Item(1).ToString.Split(",")
             End If
@@ -128,13 +128,13 @@ Partial Module ObjConMod
                         If intCount = Position Then
                             strStatus = Status
                         Else
-                            strStatus = str(intCount).ToString
+                            strStatus = str(intCount)
                         End If
                     ElseIf intCount > 0 And intCount <= str.Length - 1 Then
                         If intCount = Position Then
                             strStatus = strStatus & "," & Status
                         Else
-                            strStatus = strStatus & "," & str(intCount).ToString
+                            strStatus = strStatus & "," & str(intCount)
                         End If
                     End If
                 Next
@@ -180,7 +180,7 @@ Partial Module ObjConMod
             ' The same 11-field rule applies as in UpdatePartyStatusBusy, so both packages keep
             ' each status at the same position.
             If myTable.Rows(0).Item(1).ToString = "" Or myTable.Rows(0).Item(1).ToString.Split(",").Length < 11 Then
-                str = ",,,,,,,,,,".ToString.Split(",")
+                str = ",,,,,,,,,,".Split(",")
             Else
                 str = myTable.Rows(0).Item(1).ToString.Split(",")
             End If
@@ -190,13 +190,13 @@ Partial Module ObjConMod
                         If intCount = Position Then
                             strStatus = Status
                         Else
-                            strStatus = str(intCount).ToString
+                            strStatus = str(intCount)
                         End If
                     ElseIf intCount > 0 And intCount <= str.Length - 1 Then
                         If intCount = Position Then
                             strStatus = strStatus & "," & Status
                         Else
-                            strStatus = strStatus & "," & str(intCount).ToString
+                            strStatus = strStatus & "," & str(intCount)
                         End If
                     End If
                 Next

@@ -235,13 +235,13 @@ Partial Module ObjConMod
                                                                 ' splitting on a space, part 1 is the unit "Nos" and
                                                                 ' part 0 is the quantity "5". With no unit part,
                                                                 ' "Nos" is used.
-                                                                row(j) = row(j) & olistn.item(m).selectNodes("ACTUALQTY").item(0).text.Trim.Split(" ")(1).ToString & ","
+                                                                row(j) = row(j) & olistn.item(m).selectNodes("ACTUALQTY").item(0).text.Trim.Split(" ")(1) & ","
                                                             Catch ex As Exception
                                                                 row(j) = row(j) & "Nos" & ","
                                                             End Try
                                                         ElseIf colval1.ToUpper = "QTY" Then
                                                             Try
-                                                                row(j) = row(j) & olistn.item(m).selectNodes("ACTUALQTY").item(0).text.Trim.Split(" ")(0).ToString & ","
+                                                                row(j) = row(j) & olistn.item(m).selectNodes("ACTUALQTY").item(0).text.Trim.Split(" ")(0) & ","
                                                             Catch ex As Exception
                                                                 row(j) = row(j) & "0" & ","
                                                             End Try

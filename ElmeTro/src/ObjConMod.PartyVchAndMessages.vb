@@ -126,7 +126,7 @@ Partial Module ObjConMod
                 strout = "Tally and Selected Company should be open. Please Check Again."
                 Exit Function
             End If
-            If xTinyObj.GetResponse().ToString.Contains("<LINEERROR>") Then
+            If xTinyObj.GetResponse().Contains("<LINEERROR>") Then
                 Exit Function
             End If
 

@@ -158,7 +158,7 @@ Partial Module ObjConMod
                 End If
             Else
                 For i = 0 To PurchaseLedgerMultiNew.Length - 1
-                    If PurchaseLedgerMultiNew(i).ToString.Trim = "" Then
+                    If PurchaseLedgerMultiNew(i).Trim = "" Then
                     Else
                         If IsExist(CmpName, "Ledger", "$Name", PurchaseLedgerMultiNew(i), ServerIp.Split(":")(0), TallyPort) = False Then
                             PostData = PostData & "<!-- Create Ledger named " & Chr(34) & "Purchase" & Chr(34) & " if it does not exist -->" & vbCrLf & "<TALLYMESSAGE xmlns:UDF=" & Chr(34) & "TallyUDF" & Chr(34) & ">" & vbCrLf & "<LEDGER NAME=" & Chr(34) & PurchaseLedgerMultiNew(i) & Chr(34) & " ACTION=" & Chr(34) & "Create" & Chr(34) & ">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & PurchaseLedgerMultiNew(i) & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<PARENT>Purchase Accounts</PARENT>" & vbCrLf & "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" & vbCrLf & "</LEDGER>" & vbCrLf & "</TALLYMESSAGE>" & vbCrLf & vbCrLf

@@ -243,9 +243,9 @@ Partial Module ObjConMod
                 End If
             Else
                 For m = 0 To SalesLedgerMultiArray.Length - 1
-                    If SalesLedgerMultiArray(m).ToString.Trim <> "" Then
-                        If IsExist(CmpName, "Ledger", "$Name", SalesLedgerMultiArray(m).ToString(), ServerIp.Split(":")(0), TallyPort) = False Then
-                            ImportXml = ImportXml + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedgerMultiArray(m).ToString()) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
+                    If SalesLedgerMultiArray(m).Trim <> "" Then
+                        If IsExist(CmpName, "Ledger", "$Name", SalesLedgerMultiArray(m), ServerIp.Split(":")(0), TallyPort) = False Then
+                            ImportXml = ImportXml + "<!-- Create Ledger named ""Sales"" if it does not exist -->" + NewLine + "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" + NewLine + "<LEDGER NAME=""" + EscapeTallyText(SalesLedgerMultiArray(m)) + """ ACTION=""Create"">" + NewLine + "<NAME.LIST>" + NewLine + "<NAME>" + EscapeTallyText(SalesLedgerMultiArray(m)) + "</NAME>" + NewLine + "</NAME.LIST>" + NewLine + "<PARENT>Sales Accounts</PARENT>" + NewLine + "<AFFECTSSTOCK>Yes</AFFECTSSTOCK>" + NewLine + "</LEDGER>" + NewLine + "</TALLYMESSAGE>" + NewLine + NewLine
                         End If
                     End If
                 Next
