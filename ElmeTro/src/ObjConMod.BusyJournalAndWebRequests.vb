@@ -307,8 +307,8 @@ Partial Module ObjConMod
 
             Dim hwresponse = GetRawResponse(hwrequest)
 
-            req = CType(hwrequest, WebRequest)
-            Dim resp As HttpWebResponse = CType(hwresponse, HttpWebResponse)
+            req = hwrequest
+            Dim resp As HttpWebResponse = hwresponse
 
             Stream = resp.GetResponseStream()
             Dim sr = New StreamReader(Stream)
@@ -623,8 +623,8 @@ Partial Module ObjConMod
 
             Dim hwresponse = GetRawResponse(hwrequest)
 
-            req = CType(hwrequest, WebRequest)
-            Dim resp As HttpWebResponse = CType(hwresponse, HttpWebResponse)
+            req = hwrequest
+            Dim resp As HttpWebResponse = hwresponse
 
             Stream = resp.GetResponseStream()
             Dim sr = New StreamReader(Stream)

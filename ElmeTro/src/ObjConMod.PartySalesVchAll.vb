@@ -30,7 +30,7 @@ Partial Module ObjConMod
             Dim XMLString As String, svTallyVoucherDoc_ As String
             Dim arrStrg() As String
             Dim i As Integer, j As Integer, k1 As Integer, l As Integer, m As Integer, p As Integer
-            Dim ResponseInt As Int64 = Convert.ToInt64(0)
+            Dim ResponseInt As Int64 = 0
             Dim ResponseStr As String = ""
             ' Empty arguments leave their tag out of the request. Values are inserted without XML
             ' escaping.
