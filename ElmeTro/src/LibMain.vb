@@ -152,11 +152,9 @@ Public Class LibMain
     End Function
     Public Function GetIPAddress() As String
         Dim strHostName As String = ""
-        Dim strIPAddress As String = ""
         strHostName = System.Net.Dns.GetHostName()
         ' The first address can be IPv6.
-        strIPAddress = System.Net.Dns.GetHostEntry(strHostName).AddressList(0).ToString()
-        Return strIPAddress
+        Return System.Net.Dns.GetHostEntry(strHostName).AddressList(0).ToString()
     End Function
     Private Function GetIPv4Address() As String
         GetIPv4Address = String.Empty

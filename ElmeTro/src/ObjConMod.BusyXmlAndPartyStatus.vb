@@ -24,16 +24,13 @@ Partial Module ObjConMod
                 End If
             End If
 
-            Dim masterVoucher As String = xmlStr
             Dim strResult As String
             strResult = ""
 
-            Dim retValue As Object
             ' A failure inside the save returns False and leaves StrOut as the interface set it.
             ' Only failures while creating or opening the interface set "Please check Busy.".
             Try
-                retValue = FI.SaveMasterFromXML(MasterType, masterVoucher.Trim(), StrOut)
-                ExecuteMasterXMLInBusy = CBool(retValue)
+                ExecuteMasterXMLInBusy = CBool(FI.SaveMasterFromXML(MasterType, xmlStr.Trim(), StrOut))
             Catch ex As Exception
                 ExecuteMasterXMLInBusy = False
                 Exit Function
@@ -69,14 +66,11 @@ Partial Module ObjConMod
                 End If
             End If
 
-            Dim masterVoucher As String = xmlStr
             Dim strResult As String
             strResult = ""
 
-            Dim retValue As Object
             Try
-                retValue = FI.SaveVchFromXML(VoucherType, xmlStr, StrOut)
-                ExecuteVoucherXMLInBusy = CBool(retValue)
+                ExecuteVoucherXMLInBusy = CBool(FI.SaveVchFromXML(VoucherType, xmlStr, StrOut))
             Catch ex As Exception
                 ExecuteVoucherXMLInBusy = False
                 Exit Function
@@ -159,8 +153,7 @@ Partial Module ObjConMod
     Public Function Utfdecode(ByVal str As String) As String
         Dim utf8 As New UTF8Encoding()
         Dim encodedString() As Byte = utf8.GetBytes(str)
-        Dim decodedString As [String] = utf8.GetString(encodedString)
-        Return (decodedString)
+        Return (utf8.GetString(encodedString))
     End Function
     Public Function UpdatePartyStatus(ByVal CmpName As String, ByVal PartyName As String, ByVal Status As String, ByVal ServerIp As String, ByVal Position As Integer, ByRef TallyPort As Integer) As Boolean
         UpdatePartyStatus = False

@@ -340,8 +340,7 @@ Partial Module ObjConMod
 
         Try
 
-            Dim aa As String = UrlPort.ToString()
-            UrlParts = aa.Split(":")
+            UrlParts = UrlPort.Split(":")
 
             If UrlParts.Length = 0 Then
                 If Software = "Busy" Then

@@ -287,13 +287,12 @@ Partial Module ObjConMod
 
     Public Function StatementRequest(ByRef XmppCtrl As XmppClientConnection, ByVal FromUser As String, ByVal ToUser As String, ByVal FromDate As String, ByVal ToDate As String, ByVal ShKey As String) As Boolean
         Dim Rst As Boolean = False
-        Dim ToUser1, msg, msgid As String
+        Dim msg, msgid As String
         Try
             msgid = Format(Date.Now, "yyyyMMddHHmmssfff")
-            ToUser1 = ToUser
             msg = "{""msgid"":""" & msgid & """,""vtype"":""statementreq"",""fromdate"":""" & FromDate & """,""todate"":""" & ToDate & """}"
             msg = EncryptWithKey(msg, ShKey)
-            SendXmppMessage(msg, XmppCtrl, New Jid(FromUser), New Jid(ToUser1), "Notification")
+            SendXmppMessage(msg, XmppCtrl, New Jid(FromUser), New Jid(ToUser), "Notification")
             Rst = True
         Catch ex As Exception
             Rst = False

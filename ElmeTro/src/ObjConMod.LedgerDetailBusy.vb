@@ -83,9 +83,7 @@ Partial Module ObjConMod
             Finally
                 RsX.Close()
             End Try
-            Dim XmlStr As String = ""
-            XmlStr = "<ENVELOP>" & VchList & "</ENVELOP>"
-            RetStr = XmlStr
+            RetStr = "<ENVELOP>" & VchList & "</ENVELOP>"
         Catch ex As Exception
             ' Any failure, including from the package, returns this fixed message instead of
             ' throwing.

@@ -230,10 +230,8 @@ Partial Module ObjConMod
                 If .loadXML(rl.GetResponse()) Then
                     Dim objRootList As MSXML2.IXMLDOMNodeList
                     Dim objLastNode As MSXML2.IXMLDOMNode
-                    Dim varstnode As MSXML2.IXMLDOMNode
                     Dim objRoot As MSXML2.IXMLDOMElement
-                    varstnode = vDoc.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE")
-                    objRoot = varstnode
+                    objRoot = vDoc.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE")
                     strout = "Root node: " & objRoot.nodeName & vbCrLf & vbCrLf
                     objRootList = vDoc.getElementsByTagName("VOUCHER[@ACTION='Create']")
                     Dim tvDoc As MSXML2.DOMDocument30

@@ -217,8 +217,7 @@ Partial Module ObjConMod
     ''' </summary>
     Private Function TallyXmlText(ByVal value As String) As String
         If value Is Nothing Then Return ""
-        Dim decoded As String = System.Net.WebUtility.HtmlDecode(value.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;"))
-        Return System.Security.SecurityElement.Escape(decoded)
+        Return System.Security.SecurityElement.Escape(System.Net.WebUtility.HtmlDecode(value.Replace("&AMP;", "&amp;").Replace("&APOS;", "&apos;")))
     End Function
 
 End Module

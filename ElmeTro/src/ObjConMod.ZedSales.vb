@@ -35,9 +35,7 @@ Partial Module ObjConMod
             requestStream.Write(bytes, 0, bytes.Length)
             requestStream.Close()
             Dim rawreponse As System.Net.HttpWebResponse = GetRawResponse(request)
-            Dim webResp As WebResponse
-            webResp = rawreponse
-            requestStream = webResp.GetResponseStream()
+            requestStream = rawreponse.GetResponseStream()
             Dim streamRead As New StreamReader(requestStream)
             ReceiveStr = streamRead.ReadToEnd()
             streamRead.Close()
@@ -88,9 +86,7 @@ Partial Module ObjConMod
             requestStream.Write(bytes, 0, bytes.Length)
             requestStream.Close()
             Dim rawreponse As System.Net.HttpWebResponse = GetRawResponse(request)
-            Dim webResp As WebResponse
-            webResp = rawreponse
-            requestStream = webResp.GetResponseStream()
+            requestStream = rawreponse.GetResponseStream()
             Dim streamRead As New StreamReader(requestStream)
             result = streamRead.ReadToEnd()
             streamRead.Close()
@@ -264,9 +260,7 @@ Partial Module ObjConMod
             requestStream.Write(bytes, 0, bytes.Length)
             requestStream.Close()
             Dim rawreponse As System.Net.HttpWebResponse = GetRawResponse(request)
-            Dim webResp As WebResponse
-            webResp = rawreponse
-            requestStream = webResp.GetResponseStream()
+            requestStream = rawreponse.GetResponseStream()
             Dim streamRead As New StreamReader(requestStream)
             result = streamRead.ReadToEnd()
             streamRead.Close()
@@ -340,14 +334,11 @@ Partial Module ObjConMod
         ' InvoiceNo goes into the query string unencoded, so characters such as & or # must be
         ' encoded by the caller.
         Dim GetUrl As String = String.Concat(BaseUrl, "sale/", AccountID, "?invoice=", InvoiceNo)
-        Dim postData As String = ""
-        Dim result As String = postData
-        result = ""
+        Dim result As String = ""
         Try
             Dim objWebClient As New WebClient()
             objWebClient.Headers.Add("authKey", AuthKey)
-            Dim response = objWebClient.DownloadString(GetUrl)
-            result = response
+            result = objWebClient.DownloadString(GetUrl)
         Catch ex As Exception
             result = "FAILED"
         End Try
@@ -404,14 +395,11 @@ Partial Module ObjConMod
     Public Function GetZedViewSalesDateWise(ByVal AuthKey As String, ByVal AccountID As String, ByVal FromDate As String, ByVal ToDate As String, ByVal BaseUrl As String) As String
         ' The dates are URL-encoded so separators like "/" or spaces survive in the query string.
         Dim GetUrl As String = String.Concat(BaseUrl, "sale/", AccountID, "?fromdate=", UrlEncode(FromDate), "&todate=", UrlEncode(ToDate))
-        Dim postData As String = ""
-        Dim result As String = postData
-        result = ""
+        Dim result As String = ""
         Try
             Dim objWebClient As New WebClient()
             objWebClient.Headers.Add("authKey", AuthKey)
-            Dim response = objWebClient.DownloadString(GetUrl)
-            result = response
+            result = objWebClient.DownloadString(GetUrl)
 
         Catch ex As Exception
             result = "FAILED"
