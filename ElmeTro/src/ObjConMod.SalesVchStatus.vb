@@ -125,10 +125,8 @@ Partial Module ObjConMod
             With xmlDoc
                 .async = False
                 If .loadXML(objRTS.GetResponse()) Then
-                    Dim oNode As MSXML2.IXMLDOMNode
                     Dim oIXMLElement As MSXML2.IXMLDOMElement
-                    oNode = xmlDoc.selectSingleNode("/RESPONSE/ALTERED")
-                    oIXMLElement = oNode
+                    oIXMLElement = xmlDoc.selectSingleNode("/RESPONSE/ALTERED")
                     If oIXMLElement.text = 1 Then
                         bReturn = True
                         strout = "Altered"
@@ -252,10 +250,8 @@ Partial Module ObjConMod
             With VchDoc
                 .async = False
                 If .loadXML(objRTS.GetResponse()) Then
-                    Dim oNode As MSXML2.IXMLDOMNode
                     Dim oIXMLElement As MSXML2.IXMLDOMElement
-                    oNode = VchDoc.selectSingleNode("/RESPONSE/ALTERED")
-                    oIXMLElement = oNode
+                    oIXMLElement = VchDoc.selectSingleNode("/RESPONSE/ALTERED")
                     If oIXMLElement.text = 1 Then
                         bReturn = True
                         strout = "Altered"

@@ -206,8 +206,7 @@ Partial Module ObjConMod
                     .async = False
                     If .loadXML(FullXML) Then
 
-                        Dim objNode2 As MSXML2.IXMLDOMNode = dom2.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE/VOUCHER[@REMOTEID='" & strSplitVal(0) & "']")
-                        Dim objNodeElement As MSXML2.IXMLDOMElement = objNode2
+                        Dim objNodeElement As MSXML2.IXMLDOMElement = dom2.selectSingleNode("/ENVELOPE/BODY/IMPORTDATA/REQUESTDATA/TALLYMESSAGE/VOUCHER[@REMOTEID='" & strSplitVal(0) & "']")
                         ' If no voucher has the requested REMOTEID, objNodeElement is Nothing.
                         ' This line then throws, and the function returns False with the error
                         ' envelope.
@@ -337,8 +336,7 @@ Partial Module ObjConMod
             With dom
                 .async = False
                 If .loadXML(rts.GetResponse()) Then
-                    Dim nodeAlerted As MSXML2.IXMLDOMNode = dom.selectSingleNode("/RESPONSE/ALTERED")
-                    Dim AlertedNode As MSXML2.IXMLDOMElement = nodeAlerted
+                    Dim AlertedNode As MSXML2.IXMLDOMElement = dom.selectSingleNode("/RESPONSE/ALTERED")
                     ' Success depends only on the ALTERED count being 1. If the response has no
                     ' ALTERED node, the catch reports the "should be open" message instead of
                     ' "Failed".
