@@ -155,9 +155,9 @@ Partial Public Class FrmBusy
 
             ' These calls run before the connected and credential checks below, so they run even
             ' when those checks return early.
-            PhraseBuilder_Thread_CheckLd()
-            PhraseBuilder_Thread()
-            PhraseBuilder_Thread_xmpp()
+            StartPartyBalanceRefresh()
+            StartVoucherPolling()
+            StartXmppKeepAlive()
 
             If Button1.Text = "Connected" Then
                 Return ""

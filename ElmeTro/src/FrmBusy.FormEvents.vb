@@ -184,7 +184,7 @@ Partial Public Class FrmBusy
 
             LoadVoucher()
             LoadNotifications()
-            PhraseBuilder_Thread_LoadFrom()
+            StartConnectAndLoadCompany()
             ' The prefix test ignores case, so "trust1" and "Zenbenor2" both match.
             If txtUserID.Text.ToUpper.StartsWith("TRUST") Or txtUserID.Text.ToUpper.StartsWith("ZENBENOR") Then
                 ChkBatchIMEI.Visible = True

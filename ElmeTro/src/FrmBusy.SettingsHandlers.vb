@@ -351,7 +351,7 @@ Partial Public Class FrmBusy
     End Sub
 
     Private Sub Button7_Click_2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
-        PhraseBuilder_Thread_CheckLd()
+        StartPartyBalanceRefresh()
     End Sub
 
     Private Sub ListView1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ListView1.KeyDown

@@ -40,7 +40,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Public Sub PhraseBuilder3() 'update Connection
+    Public Sub KeepXmppConnectionAlive() 'update Connection
         Try
             Dim blnStop As Boolean = False
             ' blnStop is set once the window is closed, so the loop ends with its window. Presence
@@ -71,7 +71,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Public Sub PhraseBuilder4()
+    Public Sub ConnectAndLoadCompany()
         Try
             Connect()
             LoadCompany()
@@ -80,9 +80,9 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Public Sub PhraseBuilder_Thread_xmpp()
+    Public Sub StartXmppKeepAlive()
         Try
-            Dim pb As New Threading.Thread(AddressOf PhraseBuilder3)
+            Dim pb As New Threading.Thread(AddressOf KeepXmppConnectionAlive)
             pb.Priority = Threading.ThreadPriority.Lowest
             pb.Start()
         Catch ex As Exception
@@ -90,9 +90,9 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Public Sub PhraseBuilder_Thread_LoadFrom()
+    Public Sub StartConnectAndLoadCompany()
         Try
-            Dim pb As New Threading.Thread(AddressOf PhraseBuilder4)
+            Dim pb As New Threading.Thread(AddressOf ConnectAndLoadCompany)
             pb.Priority = Threading.ThreadPriority.Lowest
             pb.Start()
         Catch ex As Exception
@@ -100,7 +100,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Public Sub PhraseBuilder() 'Update Payment
+    Public Sub PollVouchers() 'Update Payment
         Dim blnStop As Boolean = False
         While blnStop = False
             Try
@@ -305,10 +305,10 @@ Partial Public Class FrmBusy
 
     End Function
 
-    Public Sub PhraseBuilder_Thread()
+    Public Sub StartVoucherPolling()
 
         Try
-            Dim pb As New Threading.Thread(AddressOf PhraseBuilder)
+            Dim pb As New Threading.Thread(AddressOf PollVouchers)
             pb.Priority = Threading.ThreadPriority.Lowest
             pb.Start()
         Catch ex As Exception
@@ -316,7 +316,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Sub PhraseBuilder1()
+    Sub RefreshPartyBalances()
         Dim blnStop As Boolean = False
         Dim blnReply As Boolean = False
         Try
@@ -339,7 +339,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Sub PhraseBuilder2()
+    Sub ShowUpdatingWindow()
         Try
             Dim pb As New frmProcess
             pb.Name = "frm1"
@@ -355,10 +355,10 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Public Sub PhraseBuilder_Thread_Update()
+    Public Sub StartUpdatingWindow()
 
         Try
-            Dim pb As New Threading.Thread(AddressOf PhraseBuilder2)
+            Dim pb As New Threading.Thread(AddressOf ShowUpdatingWindow)
             pb.Priority = Threading.ThreadPriority.Lowest
             ' A background thread does not keep the process alive. The threads started without
             ' this flag do.
@@ -369,10 +369,10 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Public Sub PhraseBuilder_Thread_CheckLd()
+    Public Sub StartPartyBalanceRefresh()
 
         Try
-            Dim pb As New Threading.Thread(AddressOf PhraseBuilder1)
+            Dim pb As New Threading.Thread(AddressOf RefreshPartyBalances)
             pb.Priority = Threading.ThreadPriority.Lowest
             pb.IsBackground = True
             pb.Start()
