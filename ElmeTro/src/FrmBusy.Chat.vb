@@ -159,7 +159,7 @@ Partial Public Class FrmBusy
         If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
-    Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+    Private Sub FrmBusy_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
 
     End Sub
 

@@ -13,7 +13,7 @@ Partial Public Class FrmBusy
 
     Dim FIObj As Object
 
-    Private Sub FrmTally_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub FrmBusy_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         BringWindowToTop(Me.Handle)
         CloseDb_Sub(FIObj)
     End Sub
@@ -35,7 +35,7 @@ Partial Public Class FrmBusy
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub FrmTally_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
+    Private Sub FrmBusy_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
 
         Splash.Visible = False
     End Sub
@@ -56,7 +56,7 @@ Partial Public Class FrmBusy
     Private Sub FrmBusy_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         CloseDb_Sub(FIObj)
     End Sub
-    Private Sub FrmQuery_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FrmBusy_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Holding Ctrl keeps the form open, and then CloseCurrentForm is skipped, so xmpp is only
         ' closed when the form really closes.
         If My.Computer.Keyboard.CtrlKeyDown Then e.Cancel = True
@@ -67,7 +67,7 @@ Partial Public Class FrmBusy
 
 
     End Sub
-    Private Sub FrmQuery_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FrmBusy_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         Try
 
@@ -127,7 +127,7 @@ Partial Public Class FrmBusy
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub FrmQuery_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmBusy_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Label15.Text = "ElmeTro Version " & ObjConMod.AccVersion & " - For Busy Users"
             Control.CheckForIllegalCrossThreadCalls = False
