@@ -13,14 +13,14 @@ Partial Public Class FrmBusy
     ''' Count guard covers the deselect event.
     ''' </summary>
     Private Sub LvFriendListMessage_ItemSelectionChanged(sender As Object, e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles LvFriendListMessage.ItemSelectionChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles LvFriendListMessage.SelectedIndexChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
-    Private Sub LvFriendList_SingleClick()
+    Private Sub OpenSelectedPartnerChat()
         Try
             If LvFriendListMessage.SelectedItems.Count > 0 Then
                 txtInboxMessage.Text = ""
@@ -426,7 +426,7 @@ Partial Public Class FrmBusy
         NotificationClick()
     End Sub
 
-    Private Sub NameChange(ByVal StrStatus As String)
+    Private Sub SetSelectedNotificationName(ByVal StrStatus As String)
         ' DoEvents lets pending window messages run first. A selection must exist, or the index
         ' below throws.
         Application.DoEvents()

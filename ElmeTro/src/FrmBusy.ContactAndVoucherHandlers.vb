@@ -60,7 +60,7 @@ Partial Public Class FrmBusy
             Return
         Else
             ' IDs are lowercased before the lookup and the roster comparison.
-            populateLV(txtAccID.Text.ToLower)
+            VerifyPartner(txtAccID.Text.ToLower)
         End If
     End Sub
 
@@ -69,7 +69,7 @@ Partial Public Class FrmBusy
     ''' an empty ID, the user's own ID, and partners already in dtRoaster, matched either by ID or
     ''' by the company name the server returns.
     ''' </summary>
-    Private Sub populateLV(accid As String)
+    Private Sub VerifyPartner(accid As String)
         Dim CompCount As Integer = 0
         Try
             If IsNumeric(accid) Then
@@ -472,14 +472,14 @@ Partial Public Class FrmBusy
         End If
     End Sub
     Private Sub LvFriendListMessage_Click(sender As Object, e As EventArgs) Handles LvFriendListMessage.Click
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     ''' <summary>
     ''' A double-click does the same as a single click.
     ''' </summary>
     Private Sub LvFriendListMessage_DoubleClick(sender As Object, e As EventArgs) Handles LvFriendListMessage.DoubleClick
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
 End Class

@@ -283,11 +283,11 @@ Partial Public Class FrmBusy
                         ' culture.
                         LvsDate = LvsDate.Substring(6, 2) & "-" & MonthName(Val(LvsDate.Substring(4, 2))) & "-" & LvsDate.Substring(0, 4)
                         If LvVoucherOutbox.InvokeRequired Then
-                            Dim d As New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load)
+                            Dim d As New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem)
 
                             LvVoucherOutbox.BeginInvoke(d, New Object() {msgid, lblPartyNameSales.Text, lblVoucherTypeSales.Text, lblVDateSales.Text, lblNetAmount.Text, "", "", "", "", "", "", "", LvsDate, ackMsg})
                         Else
-                            Call LvVoucherOutbox_Load(msgid, lblPartyNameSales.Text, lblVoucherTypeSales.Text, lblVDateSales.Text, lblNetAmount.Text, "", "", "", "", "", "", "", LvsDate, ackMsg)
+                            Call ListViewVoucherOutboxAddItem(msgid, lblPartyNameSales.Text, lblVoucherTypeSales.Text, lblVDateSales.Text, lblNetAmount.Text, "", "", "", "", "", "", "", LvsDate, ackMsg)
                         End If
                         BtPostVoucherSales.Enabled = True
                     Else

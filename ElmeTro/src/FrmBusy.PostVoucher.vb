@@ -99,10 +99,10 @@ Partial Public Class FrmBusy
                     ' The call is marshalled to the UI thread when it comes from the XMPP thread.
                     ' BeginInvoke is asynchronous, so the arguments are captured here.
                     If LvVoucherDetail.InvokeRequired Then
-                        Dim d As New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load)
+                        Dim d As New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem)
                         LvVoucherDetailInbox.BeginInvoke(d, New Object() {VoucherGuid, lblPartyName.Text, lblVoucherType.Text, lblVDate.Text, LvVoucherDetail.Items(0).SubItems(1).Text.ToString, dtCurrency.Rows(0).Item(0).ToString, LvVoucherDetail.Items(0).Text.ToString, IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text), LvVoucherDetail.Items(0).SubItems(3).Text.ToString, LvVoucherDetail.Items(0).SubItems(4).Text.ToString, LvVoucherDetail.Items(0).SubItems(5).Text.ToString, LvVoucherDetail.Items(0).SubItems(6).Text.ToString, Vdt, i})
                     Else
-                        LvVoucherOutbox_Load(VoucherGuid, lblPartyName.Text, lblVoucherType.Text, lblVDate.Text, LvVoucherDetail.Items(0).SubItems(1).Text.ToString, dtCurrency.Rows(0).Item(0).ToString, LvVoucherDetail.Items(0).Text.ToString, IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text), LvVoucherDetail.Items(0).SubItems(3).Text.ToString, LvVoucherDetail.Items(0).SubItems(4).Text.ToString, LvVoucherDetail.Items(0).SubItems(5).Text.ToString, LvVoucherDetail.Items(0).SubItems(6).Text.ToString, Vdt, i)
+                        ListViewVoucherOutboxAddItem(VoucherGuid, lblPartyName.Text, lblVoucherType.Text, lblVDate.Text, LvVoucherDetail.Items(0).SubItems(1).Text.ToString, dtCurrency.Rows(0).Item(0).ToString, LvVoucherDetail.Items(0).Text.ToString, IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text), LvVoucherDetail.Items(0).SubItems(3).Text.ToString, LvVoucherDetail.Items(0).SubItems(4).Text.ToString, LvVoucherDetail.Items(0).SubItems(5).Text.ToString, LvVoucherDetail.Items(0).SubItems(6).Text.ToString, Vdt, i)
                     End If
                     BtPostVoucher.Enabled = True
                     'Remote

@@ -77,10 +77,10 @@ Partial Public Class FrmBusy
                     ' The list is updated on the UI thread. Errors here are swallowed, so Bool
                     ' stays True once the message is sent.
                     If LvVoucherDetail.InvokeRequired Then
-                        Dim d As New LvVoucherOutbox_Delegate(AddressOf LvVoucherOutbox_Load)
+                        Dim d As New ListViewVoucherOutboxAddItem_Delegate(AddressOf ListViewVoucherOutboxAddItem)
                         LvVoucherDetailInbox.BeginInvoke(d, New Object() {vnewid, json.SelectToken("partyname").ToString.Replace("""", ""), json.SelectToken("vtype").ToString.Replace("""", ""), "Posted On " + Format(Date.Now, "dd-MMM-yyyy HH:mm:ss"), json.SelectToken("netamount").ToString.Replace("""", ""), "", "", json.SelectToken("vouchernumber").ToString.Replace("""", "") + "Posted On " + Format(Date.Now, "dd-MMM-yyyy HH:mm:ss") + " by API", "", "", "", "", "", bSucess})
                     Else
-                        LvVoucherOutbox_Load(vnewid, json.SelectToken("partyname").ToString.Replace("""", ""), json.SelectToken("vtype").ToString.Replace("""", ""), "Posted On " + Format(Date.Now, "dd-MMM-yyyy HH:mm:ss"), json.SelectToken("netamount").ToString.Replace("""", ""), "", "", json.SelectToken("vouchernumber").ToString.Replace("""", "") + "Posted On " + Format(Date.Now, "dd-MMM-yyyy HH:mm:ss") + " by API", "", "", "", "", "", bSucess)
+                        ListViewVoucherOutboxAddItem(vnewid, json.SelectToken("partyname").ToString.Replace("""", ""), json.SelectToken("vtype").ToString.Replace("""", ""), "Posted On " + Format(Date.Now, "dd-MMM-yyyy HH:mm:ss"), json.SelectToken("netamount").ToString.Replace("""", ""), "", "", json.SelectToken("vouchernumber").ToString.Replace("""", "") + "Posted On " + Format(Date.Now, "dd-MMM-yyyy HH:mm:ss") + " by API", "", "", "", "", "", bSucess)
                     End If
                 Catch ex As Exception
                 End Try

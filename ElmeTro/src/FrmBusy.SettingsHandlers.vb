@@ -15,10 +15,10 @@ Partial Public Class FrmBusy
             ' In the BeginInvoke branch the rename is only queued, so it may run after the request
             ' below is sent.
             If LvNotification.InvokeRequired Then
-                Dim NameDelegate As New NameChange_Delegate(AddressOf NameChange)
+                Dim NameDelegate As New SetSelectedNotificationName_Delegate(AddressOf SetSelectedNotificationName)
                 LvNotification.BeginInvoke(NameDelegate, lblCompanyName.Text)
             Else
-                NameChange(lblCompanyName.Text)
+                SetSelectedNotificationName(lblCompanyName.Text)
             End If
             ' The partner ID is lowercased from column 5, and the same form keys the chat JID, the
             ' roster filter and the tree node.
