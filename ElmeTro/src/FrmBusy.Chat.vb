@@ -48,7 +48,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSendMessage.Click
+    Private Sub btSendMessage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSendMessage.Click
         SendMessage()
     End Sub
     Private Sub SendMessage()

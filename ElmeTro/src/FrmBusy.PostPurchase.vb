@@ -147,7 +147,7 @@ Partial Public Class FrmBusy
         End Try
     End Function
 
-    Private Sub txtPost_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPort.Click
+    Private Sub txtPort_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPort.Click
         PostVoucher("Remote", "")
     End Sub
 #End Region

@@ -15,7 +15,7 @@ Partial Public Class FrmBusy
     ''' or the end of the table, is reached. Only then are that voucher's rows flagged Imported='Y'.
     ''' A row still at 'N' is picked up again on the next run.
     ''' </summary>
-    Private Sub Button22_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPurchaseExcel.Click
+    Private Sub BtnPurchaseExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPurchaseExcel.Click
 
         Try
             Dim icount As Integer = 0
@@ -231,7 +231,7 @@ Partial Public Class FrmBusy
     ''' Imports payment vouchers. Each sheet row is one voucher, posted and flagged on its own.
     ''' Errors are swallowed without a message, and rows already flagged stay flagged.
     ''' </summary>
-    Private Sub Button24_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnPaymentExcel.Click
+    Private Sub BtnPaymentExcel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnPaymentExcel.Click
         Try
             Dim filepath As String = ""
             Dim Query As String = ""
@@ -330,7 +330,7 @@ Partial Public Class FrmBusy
     ''' Imports receipt vouchers the same way as payments: one row per voucher, each posted and
     ''' flagged on its own, with errors swallowed silently.
     ''' </summary>
-    Private Sub BtnReceipt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnReceiptExcel.Click
+    Private Sub BtnReceiptExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnReceiptExcel.Click
         Try
             Dim filepath As String = ""
             Dim Query As String = ""
@@ -543,7 +543,7 @@ Partial Public Class FrmBusy
     ''' Opens the invoice editor in Edit mode, one editor per user ID. The form's Name is set to the
     ''' ID so OpenForms can find it and bring it back instead of opening a second copy.
     ''' </summary>
-    Private Sub Button24_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btAlterInvoice.Click
+    Private Sub btAlterInvoice_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btAlterInvoice.Click
         Dim frms As FormCollection = Application.OpenForms
         If frms.OfType(Of FrmNewInvoice).Any Then
             ' Item returns Nothing when no open form has this name, for example when the open

@@ -29,7 +29,7 @@ Partial Public Class FrmBusy
     ''' Builds the serial-number sales report with one row per serial, numbered from 1, then shows
     ''' the report panel. ChkBatchIMEI selects which subitem holds the serials.
     ''' </summary>
-    Private Sub Button19_Click_1(sender As System.Object, e As System.EventArgs) Handles btSaleReport.Click
+    Private Sub btSaleReport_Click(sender As System.Object, e As System.EventArgs) Handles btSaleReport.Click
         Try
             With gvSaleReport
                 Dim i As Integer = 0

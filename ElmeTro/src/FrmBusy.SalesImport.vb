@@ -10,7 +10,7 @@ Partial Public Class FrmBusy
     Inherits System.Windows.Forms.Form
 
 
-    Private Sub Button21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSalesExcel.Click
+    Private Sub BtnSalesExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSalesExcel.Click
         Dim Conn As OleDbConnection = Nothing
         Try
 

@@ -454,7 +454,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Private Sub Button19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLedgerDisplay.Click
+    Private Sub BtLedgerDisplay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLedgerDisplay.Click
         Try
             Dim LedgerDetail As String
             Dim Lname As String = cmbLedgerName.Text.Trim

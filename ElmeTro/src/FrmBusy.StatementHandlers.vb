@@ -195,7 +195,7 @@ Partial Public Class FrmBusy
         End Try
         UpdateLabelText("Load Complete")
     End Sub
-    Private Sub CheckBox1_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkBatchIMEI.CheckedChanged
+    Private Sub ChkBatchIMEI_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkBatchIMEI.CheckedChanged
         ' The value name starts with the user ID, so each login keeps its own batch-IMEI setting
         ' under the same key.
         regKey = Registry.CurrentUser.CreateSubKey(_RegPath)
@@ -214,7 +214,7 @@ Partial Public Class FrmBusy
     ''' Sends the ledger detail for the chosen period, then removes the request it answers from the
     ''' list and from the saved notification file.
     ''' </summary>
-    Private Sub Button20_Click(sender As System.Object, e As System.EventArgs) Handles BtSendStatement.Click
+    Private Sub BtSendStatement_Click(sender As System.Object, e As System.EventArgs) Handles BtSendStatement.Click
         Try
             Dim CoName As String
             Dim DetailBusy As String = ""
@@ -361,7 +361,7 @@ GoExport:
     End Sub
 #End Region
 
-    Private Sub Button17_Click(sender As System.Object, e As System.EventArgs) Handles btExportPendingIMEi.Click
+    Private Sub btExportPendingIMEi_Click(sender As System.Object, e As System.EventArgs) Handles btExportPendingIMEi.Click
         Try
 GoExport:
             If Not GridExportToExcel(gvZedItemDetail, Label2) Then

@@ -47,7 +47,7 @@ Partial Public Class FrmBusy
             UpdateLabelText("Some error occured in Zed Sales Login. Please Try Again. " & ex.Message)
         End Try
     End Sub
-    Private Sub Button24_Click_2(sender As Object, e As EventArgs) Handles BtZedZenbenor.Click
+    Private Sub BtZedZenbenor_Click(sender As Object, e As EventArgs) Handles BtZedZenbenor.Click
         If txtZedSalesUerID.Text = "" Or txtZedSalesPWD.Text = "" Or txtZedSaleCode.Text = "" Then
             MsgBox("All fields are mandatory. Please fill.")
             Exit Sub
@@ -84,7 +84,7 @@ Partial Public Class FrmBusy
         PnlZedSalesLogin.Visible = False
     End Sub
 
-    Private Sub Button24_Click_3(sender As Object, e As EventArgs) Handles btFetchVoucher.Click
+    Private Sub btFetchVoucher_Click(sender As Object, e As EventArgs) Handles btFetchVoucher.Click
         IsManualFetch = True
         Try
             btFetchVoucher.Enabled = False
@@ -119,7 +119,7 @@ Partial Public Class FrmBusy
         PnlVoucherTypeUpdate.Visible = False
     End Sub
 
-    Private Sub Button25_Click(sender As Object, e As EventArgs) Handles btConfigVouchersZedSales.Click
+    Private Sub btConfigVouchersZedSales_Click(sender As Object, e As EventArgs) Handles btConfigVouchersZedSales.Click
         Call LoadVoucherType()
         Call LoadVoucherTypeList()
         PnlVoucherTypeUpdate.Visible = True

@@ -126,7 +126,7 @@ Partial Public Class FrmBusy
     ''' <summary>
     ''' Resets the grid to its header plus one blank row before showing the report panel.
     ''' </summary>
-    Private Sub Button25_Click_1(sender As Object, e As EventArgs) Handles btZedViewReport.Click
+    Private Sub btZedViewReport_Click(sender As Object, e As EventArgs) Handles btZedViewReport.Click
         Try
             Button31.Visible = True
             With gvZedItemDetail

@@ -250,7 +250,7 @@ Public Class BusyTests
             Assert.Equal("Sharma Traders", Frm.cmbLedgerName.Text)
             ' India's short date, as the program reads it (LANG=en_IN.UTF-8).
             Frm.txtFrmLedgerDate.Text = "01-04-2026" : Frm.txtToLedgerDate.Text = "15-12-2026"
-            Assert.Equal("Sent Successfully", MessageOf(Sub() CallForm("Button20_Click", Frm.BtSendStatement, EventArgs.Empty)))
+            Assert.Equal("Sent Successfully", MessageOf(Sub() CallForm("BtSendStatement_Click", Frm.BtSendStatement, EventArgs.Empty)))
             WaitFor(Function() partner.LvNotification.Items.Count > 0)
             Assert.Contains(partner.LvNotification.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)(), Function(s) s.Text = "20260401->20261215")
         End Sub)
