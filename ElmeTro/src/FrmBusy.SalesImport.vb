@@ -293,7 +293,7 @@ Partial Public Class FrmBusy
             Using cmd As OleDbCommand = New OleDbCommand()
                 Using AccOlsda As OleDbDataAdapter = New OleDbDataAdapter()
                     Dim excdt1 As DataTable = New DataTable()
-                    cmd.CommandText = Convert.ToString("SELECT * From [") & tabNam & "]"
+                    cmd.CommandText = "SELECT * From [" & tabNam & "]"
                     cmd.Connection = AccExcon
                     AccExcon.Open()
                     AccOlsda.SelectCommand = cmd

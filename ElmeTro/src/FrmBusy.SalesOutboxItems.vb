@@ -85,7 +85,7 @@ Partial Public Class FrmBusy
                     Try
                         Dim intCount As Boolean = False
                         Dim intCount1 As Integer = 0
-                        For intCount1 = 0 To CType(jsonSON.SelectToken("validIMEIList"), JToken).Count - 1
+                        For intCount1 = 0 To jsonSON.SelectToken("validIMEIList").Count - 1
                             ' The serial must equal one entry of the validIMEI list. The first such
                             ' entry wins.
                             If Array.Exists(jsonSON.SelectToken("validIMEIList")(intCount1).SelectToken("validIMEI").ToString().Replace("[", "").Replace("]", "").Replace("""", "").Split(","c), Function(s) s.Trim = strBSOItems(I).Trim) Then

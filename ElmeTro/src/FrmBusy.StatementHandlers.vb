@@ -102,7 +102,7 @@ Partial Public Class FrmBusy
                             .Cell(RowIndx, 5).Text = "Sale To Code"
                             .Cell(RowIndx, 6).Text = "Party Name"
                             .Cell(RowIndx, 7).Text = "Status"
-                            For I = 0 To CInt(obj.SelectToken("validIMEIList").Count) - 1
+                            For I = 0 To obj.SelectToken("validIMEIList").Count - 1
                                 ' validIMEI arrives as JSON array text. Stripping brackets and
                                 ' quotes and splitting on commas gives one grid row per IMEI, and
                                 ' every row shares the entry's skuCode and partyCode.
@@ -147,7 +147,7 @@ Partial Public Class FrmBusy
                             Next
                             ' Invalid IMEIs come as plain strings with no sku or holder. They are
                             ' marked red but still counted as pending.
-                            For I = 0 To CInt(obj.SelectToken("invalidIMEIList").Count) - 1
+                            For I = 0 To obj.SelectToken("invalidIMEIList").Count - 1
                                 Str = obj.SelectToken("invalidIMEIList")(I).ToString.Replace("""", "")
                                 RowIndx += 1
                                 .Cell(RowIndx, 0).Text = RowIndx

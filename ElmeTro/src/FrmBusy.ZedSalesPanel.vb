@@ -21,7 +21,7 @@ Partial Public Class FrmBusy
             End If
             If statusCode = 200 Then
                 Dim o As JObject = JObject.Parse(JSON)
-                Dim NewAuthKey As String = CStr(o.SelectToken("authKey").ToString().Replace("""", ""))
+                Dim NewAuthKey As String = o.SelectToken("authKey").ToString().Replace("""", "")
                 Dim NewUserID As String = CStr(Val(o.SelectToken("userId").ToString().Replace("""", "")))
                 Dim NewAccountID As Integer = CInt(Val(o.SelectToken("accountId").ToString().Replace("""", "")))
                 AuthKey = NewAuthKey
@@ -103,7 +103,7 @@ Partial Public Class FrmBusy
                 SetMappedItems(lblPartyNameSales.Text, txtZedSaleToCode.Text, txtUserID.Text, "ZedSaleCode")
                 Try
                     Dim o As JObject = JObject.Parse(GetZedSalePartyNameJson(AuthKey, ZedAccountID, txtZedSaleToCode.Text, PnlZedSalesLogin.Tag))
-                    lblZedSalePartyName.Text = CStr(o.SelectToken("RDSList")(0).SelectToken("rdsname").ToString().Replace("""", ""))
+                    lblZedSalePartyName.Text = o.SelectToken("RDSList")(0).SelectToken("rdsname").ToString().Replace("""", "")
                     lblZedSalePartyName.Visible = True
                 Catch ex As Exception
                     lblZedSalePartyName.Text = ""
