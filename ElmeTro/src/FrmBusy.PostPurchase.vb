@@ -13,8 +13,7 @@ Partial Public Class FrmBusy
     ''' </summary>
     Public Sub Loading_Thred()
         Try
-            Dim TdStReader = New ThreadStart(AddressOf UpdateLoadingLabel)
-            Dim TdSt = New Thread(TdStReader)
+            Dim TdSt = New Thread(New ThreadStart(AddressOf UpdateLoadingLabel))
             TdSt.Priority = ThreadPriority.Lowest
             TdSt.Start()
         Catch ex As Exception
