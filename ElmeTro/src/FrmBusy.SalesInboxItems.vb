@@ -411,8 +411,8 @@ Partial Public Class FrmBusy
             ' A VB array bound is its upper index, so this array has Rows.Count + 1 slots, indexed
             ' by the dt1 row.
             Dim lvi(dt1.Rows.Count) As ListViewItem
-            Dim aa As String
-            aa = ""
+            Dim VchDateText As String
+            VchDateText = ""
             For x = 0 To dt1.Rows.Count - 1
                 Dim dr() As DataRow = dtPayLedger.Select("$Name='" + Replace(dt1.Rows(x)(0).ToString(), "'", "''") + "'")
                 ' Rows named like Label1.Text or like any name in dtPayLedger are skipped, which
@@ -428,11 +428,11 @@ Partial Public Class FrmBusy
                             If i = 15 Then
                                 lvi(x).SubItems.Add(dt1.Rows(x)(11).ToString())
                             ElseIf i = 14 Then
-                                aa = dt1.Rows(x)(1).ToString
+                                VchDateText = dt1.Rows(x)(1).ToString
                                 ' Column 1 must hold at least eight characters as yyyyMMdd, which
                                 ' become dd-MonthName-yyyy with the full month name.
-                                aa = aa.Substring(6, 2) + "-" + MonthName(Val(aa.Substring(4, 2))) + "-" + aa.Substring(0, 4)
-                                lvi(x).SubItems.Add(aa)
+                                VchDateText = VchDateText.Substring(6, 2) + "-" + MonthName(Val(VchDateText.Substring(4, 2))) + "-" + VchDateText.Substring(0, 4)
+                                lvi(x).SubItems.Add(VchDateText)
                             ElseIf i = 16 Then
                                 lvi(x).SubItems.Add(dt1.Rows(x)(14).ToString())
                             Else

@@ -465,14 +465,14 @@ Partial Public Class FrmBusy
             ' An empty result leaves the period panel open and shows no report.
             If LedgerDetail <> "" Then
 
-                Dim Prasemain As New frmHTMLReport
+                Dim LedgerReport As New frmHTMLReport
                 ' The report opens as a borderless MDI child that fills the parent.
-                Prasemain.MdiParent = Me.MdiParent
-                Prasemain.FormBorderStyle = Windows.Forms.FormBorderStyle.None
-                Prasemain.Name = "wbMainHTML"
-                Prasemain.Dock = System.Windows.Forms.DockStyle.Fill
-                Prasemain.wbElmeTro.DocumentText = LedgerDetail
-                Prasemain.Show()
+                LedgerReport.MdiParent = Me.MdiParent
+                LedgerReport.FormBorderStyle = Windows.Forms.FormBorderStyle.None
+                LedgerReport.Name = "wbMainHTML"
+                LedgerReport.Dock = System.Windows.Forms.DockStyle.Fill
+                LedgerReport.wbElmeTro.DocumentText = LedgerDetail
+                LedgerReport.Show()
                 pnlLedgerPeriod.Visible = False
             End If
         Catch ex As Exception
