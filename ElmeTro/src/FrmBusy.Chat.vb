@@ -13,14 +13,14 @@ Partial Public Class FrmBusy
     ''' Count guard covers the deselect event.
     ''' </summary>
     Private Sub LvFriendListMessage_ItemSelectionChanged(sender As Object, e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles LvFriendListMessage.ItemSelectionChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
     Private Sub LvFriendListMessage_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles LvFriendListMessage.SelectedIndexChanged
-        LvFriendList_SingleClick()
+        OpenSelectedPartnerChat()
     End Sub
 
-    Private Sub LvFriendList_SingleClick()
+    Private Sub OpenSelectedPartnerChat()
         Try
             If LvFriendListMessage.SelectedItems.Count > 0 Then
                 txtInboxMessage.Text = ""
@@ -48,7 +48,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSendMessage.Click
+    Private Sub btSendMessage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSendMessage.Click
         SendMessage()
     End Sub
     Private Sub SendMessage()
@@ -159,7 +159,7 @@ Partial Public Class FrmBusy
         If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
     End Sub
 
-    Private Sub FrmQuery_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+    Private Sub FrmBusy_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
 
     End Sub
 
@@ -426,7 +426,7 @@ Partial Public Class FrmBusy
         NotificationClick()
     End Sub
 
-    Private Sub NameChange(ByVal StrStatus As String)
+    Private Sub SetSelectedNotificationName(ByVal StrStatus As String)
         ' DoEvents lets pending window messages run first. A selection must exist, or the index
         ' below throws.
         Application.DoEvents()

@@ -13,8 +13,7 @@ Partial Public Class FrmBusy
     ''' </summary>
     Public Sub Loading_Thred()
         Try
-            Dim TdStReader = New ThreadStart(AddressOf UpdateLoadingLabel)
-            Dim TdSt = New Thread(TdStReader)
+            Dim TdSt = New Thread(New ThreadStart(AddressOf UpdateLoadingLabel))
             TdSt.Priority = ThreadPriority.Lowest
             TdSt.Start()
         Catch ex As Exception
@@ -147,7 +146,7 @@ Partial Public Class FrmBusy
         End Try
     End Function
 
-    Private Sub txtPost_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPort.Click
+    Private Sub txtPort_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPort.Click
         PostVoucher("Remote", "")
     End Sub
 #End Region

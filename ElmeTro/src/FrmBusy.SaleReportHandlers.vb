@@ -14,11 +14,11 @@ Partial Public Class FrmBusy
     Private Delegate Sub ListViewSalesDetailAddItem_Delegate(ByVal Item As String, ByVal Qty As String, ByVal Unit As String, ByVal Rate As String, ByVal TaxName As String, ByVal TaxRate As String, ByVal TaxAmount As String, ByRef lblNetAmount As Label, ByVal ItemAmount As String)
     Private Delegate Sub ListViewSalesDetailInboxAddItem_Delegate(ByVal Item As String, ByVal Qty As String, ByVal Unit As String, ByVal Rate As String, ByVal TaxName As String, ByVal TaxRate As String, ByVal TaxAmount As String, ByRef lblNetAmount As Label, ByRef lblItemAmount As Label, ByRef lblItemDesc As Label)
     Private Delegate Sub ListViewVoucherInboxAddItem_Delegate(ByVal TransactionID As String, ByVal NAMEOFACCOUNT As String, ByVal VOUCHERTYPE As String, ByVal vDATE As String, ByVal AMOUNT As String, ByVal CURRENCY As String, ByVal PAYMENTTYPE As String, ByVal NARRATION As String, ByVal VOUCHERGROUP As String, ByVal PAYMENTMODE As String, ByVal CHQNO As String, ByVal CHQDATE As String, ByVal VOUCHERDATE As String, ByVal TAXRATE As String, ByVal TAXPARENT As String, ByVal ITEMAMOUNT As String, ByVal FROMUSER As String, ByVal BATCHNAME As String, ByVal GODOWNNAME As String, ByVal ItemDesc As String, ByVal IMGURL As String, ByVal VoucherNumber As String)
-    Private Delegate Sub LvVoucherOutbox_Delegate(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String, ByVal fld6 As String, ByVal fld7 As String, ByVal fld8 As String, ByVal fld9 As String, ByVal fld10 As String, ByVal fld11 As String, ByVal fld12 As String, ByVal fld13 As String, ByVal fld14 As Integer)
+    Private Delegate Sub ListViewVoucherOutboxAddItem_Delegate(ByVal fld1 As String, ByVal fld2 As String, ByVal fld3 As String, ByVal fld4 As String, ByVal fld5 As String, ByVal fld6 As String, ByVal fld7 As String, ByVal fld8 As String, ByVal fld9 As String, ByVal fld10 As String, ByVal fld11 As String, ByVal fld12 As String, ByVal fld13 As String, ByVal fld14 As Integer)
     Private Delegate Sub UpdateLabelText_Delegate(ByRef lblStatus As String)
     Private Delegate Sub ListViewSalesOutboxCount_Delegate(ByVal ItmIdx As Int32, ByVal CntAdd As Int32)
     Private Delegate Sub pnlSales_Delegate()
-    Private Delegate Sub NameChange_Delegate(ByVal StrStatus As String)
+    Private Delegate Sub SetSelectedNotificationName_Delegate(ByVal StrStatus As String)
     Private Delegate Sub pnlLoading_Delegate()
     Private Delegate Sub ListViewAddPaymentItem_Delegate(ByRef LvOutbox As ListView, ByRef dt1 As DataTable, ByRef dtBank As DataTable, ByRef dtPayLedger As DataTable)
     Private Delegate Sub del()
@@ -29,7 +29,7 @@ Partial Public Class FrmBusy
     ''' Builds the serial-number sales report with one row per serial, numbered from 1, then shows
     ''' the report panel. ChkBatchIMEI selects which subitem holds the serials.
     ''' </summary>
-    Private Sub Button19_Click_1(sender As System.Object, e As System.EventArgs) Handles btSaleReport.Click
+    Private Sub btSaleReport_Click(sender As System.Object, e As System.EventArgs) Handles btSaleReport.Click
         Try
             With gvSaleReport
                 Dim i As Integer = 0

@@ -10,7 +10,7 @@ Partial Public Class FrmBusy
     Inherits System.Windows.Forms.Form
 
 
-    Private Sub Button21_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSalesExcel.Click
+    Private Sub BtnSalesExcel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSalesExcel.Click
         Dim Conn As OleDbConnection = Nothing
         Try
 
@@ -293,7 +293,7 @@ Partial Public Class FrmBusy
             Using cmd As OleDbCommand = New OleDbCommand()
                 Using AccOlsda As OleDbDataAdapter = New OleDbDataAdapter()
                     Dim excdt1 As DataTable = New DataTable()
-                    cmd.CommandText = Convert.ToString("SELECT * From [") & tabNam & "]"
+                    cmd.CommandText = "SELECT * From [" & tabNam & "]"
                     cmd.Connection = AccExcon
                     AccExcon.Open()
                     AccOlsda.SelectCommand = cmd

@@ -15,10 +15,10 @@ Partial Public Class FrmBusy
             ' In the BeginInvoke branch the rename is only queued, so it may run after the request
             ' below is sent.
             If LvNotification.InvokeRequired Then
-                Dim NameDelegate As New NameChange_Delegate(AddressOf NameChange)
+                Dim NameDelegate As New SetSelectedNotificationName_Delegate(AddressOf SetSelectedNotificationName)
                 LvNotification.BeginInvoke(NameDelegate, lblCompanyName.Text)
             Else
-                NameChange(lblCompanyName.Text)
+                SetSelectedNotificationName(lblCompanyName.Text)
             End If
             ' The partner ID is lowercased from column 5, and the same form keys the chat JID, the
             ' roster filter and the tree node.
@@ -351,7 +351,7 @@ Partial Public Class FrmBusy
     End Sub
 
     Private Sub Button7_Click_2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
-        PhraseBuilder_Thread_CheckLd()
+        StartPartyBalanceRefresh()
     End Sub
 
     Private Sub ListView1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ListView1.KeyDown
@@ -454,7 +454,7 @@ Partial Public Class FrmBusy
         End Try
     End Sub
 
-    Private Sub Button19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLedgerDisplay.Click
+    Private Sub BtLedgerDisplay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtLedgerDisplay.Click
         Try
             Dim LedgerDetail As String
             Dim Lname As String = cmbLedgerName.Text.Trim
@@ -465,14 +465,14 @@ Partial Public Class FrmBusy
             ' An empty result leaves the period panel open and shows no report.
             If LedgerDetail <> "" Then
 
-                Dim Prasemain As New frmHTMLReport
+                Dim LedgerReport As New frmHTMLReport
                 ' The report opens as a borderless MDI child that fills the parent.
-                Prasemain.MdiParent = Me.MdiParent
-                Prasemain.FormBorderStyle = Windows.Forms.FormBorderStyle.None
-                Prasemain.Name = "wbMainHTML"
-                Prasemain.Dock = System.Windows.Forms.DockStyle.Fill
-                Prasemain.wbElmeTro.DocumentText = LedgerDetail
-                Prasemain.Show()
+                LedgerReport.MdiParent = Me.MdiParent
+                LedgerReport.FormBorderStyle = Windows.Forms.FormBorderStyle.None
+                LedgerReport.Name = "wbMainHTML"
+                LedgerReport.Dock = System.Windows.Forms.DockStyle.Fill
+                LedgerReport.wbElmeTro.DocumentText = LedgerDetail
+                LedgerReport.Show()
                 pnlLedgerPeriod.Visible = False
             End If
         Catch ex As Exception

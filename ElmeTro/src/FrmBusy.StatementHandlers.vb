@@ -102,7 +102,7 @@ Partial Public Class FrmBusy
                             .Cell(RowIndx, 5).Text = "Sale To Code"
                             .Cell(RowIndx, 6).Text = "Party Name"
                             .Cell(RowIndx, 7).Text = "Status"
-                            For I = 0 To CInt(obj.SelectToken("validIMEIList").Count) - 1
+                            For I = 0 To obj.SelectToken("validIMEIList").Count - 1
                                 ' validIMEI arrives as JSON array text. Stripping brackets and
                                 ' quotes and splitting on commas gives one grid row per IMEI, and
                                 ' every row shares the entry's skuCode and partyCode.
@@ -147,7 +147,7 @@ Partial Public Class FrmBusy
                             Next
                             ' Invalid IMEIs come as plain strings with no sku or holder. They are
                             ' marked red but still counted as pending.
-                            For I = 0 To CInt(obj.SelectToken("invalidIMEIList").Count) - 1
+                            For I = 0 To obj.SelectToken("invalidIMEIList").Count - 1
                                 Str = obj.SelectToken("invalidIMEIList")(I).ToString.Replace("""", "")
                                 RowIndx += 1
                                 .Cell(RowIndx, 0).Text = RowIndx
@@ -195,7 +195,7 @@ Partial Public Class FrmBusy
         End Try
         UpdateLabelText("Load Complete")
     End Sub
-    Private Sub CheckBox1_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkBatchIMEI.CheckedChanged
+    Private Sub ChkBatchIMEI_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkBatchIMEI.CheckedChanged
         ' The value name starts with the user ID, so each login keeps its own batch-IMEI setting
         ' under the same key.
         regKey = Registry.CurrentUser.CreateSubKey(_RegPath)
@@ -214,7 +214,7 @@ Partial Public Class FrmBusy
     ''' Sends the ledger detail for the chosen period, then removes the request it answers from the
     ''' list and from the saved notification file.
     ''' </summary>
-    Private Sub Button20_Click(sender As System.Object, e As System.EventArgs) Handles BtSendStatement.Click
+    Private Sub BtSendStatement_Click(sender As System.Object, e As System.EventArgs) Handles BtSendStatement.Click
         Try
             Dim CoName As String
             Dim DetailBusy As String = ""
@@ -361,7 +361,7 @@ GoExport:
     End Sub
 #End Region
 
-    Private Sub Button17_Click(sender As System.Object, e As System.EventArgs) Handles btExportPendingIMEi.Click
+    Private Sub btExportPendingIMEi_Click(sender As System.Object, e As System.EventArgs) Handles btExportPendingIMEi.Click
         Try
 GoExport:
             If Not GridExportToExcel(gvZedItemDetail, Label2) Then

@@ -21,7 +21,7 @@ Partial Public Class FrmBusy
             End If
             If statusCode = 200 Then
                 Dim o As JObject = JObject.Parse(JSON)
-                Dim NewAuthKey As String = CStr(o.SelectToken("authKey").ToString().Replace("""", ""))
+                Dim NewAuthKey As String = o.SelectToken("authKey").ToString().Replace("""", "")
                 Dim NewUserID As String = CStr(Val(o.SelectToken("userId").ToString().Replace("""", "")))
                 Dim NewAccountID As Integer = CInt(Val(o.SelectToken("accountId").ToString().Replace("""", "")))
                 AuthKey = NewAuthKey
@@ -47,7 +47,7 @@ Partial Public Class FrmBusy
             UpdateLabelText("Some error occured in Zed Sales Login. Please Try Again. " & ex.Message)
         End Try
     End Sub
-    Private Sub Button24_Click_2(sender As Object, e As EventArgs) Handles BtZedZenbenor.Click
+    Private Sub BtZedZenbenor_Click(sender As Object, e As EventArgs) Handles BtZedZenbenor.Click
         If txtZedSalesUerID.Text = "" Or txtZedSalesPWD.Text = "" Or txtZedSaleCode.Text = "" Then
             MsgBox("All fields are mandatory. Please fill.")
             Exit Sub
@@ -84,7 +84,7 @@ Partial Public Class FrmBusy
         PnlZedSalesLogin.Visible = False
     End Sub
 
-    Private Sub Button24_Click_3(sender As Object, e As EventArgs) Handles btFetchVoucher.Click
+    Private Sub btFetchVoucher_Click(sender As Object, e As EventArgs) Handles btFetchVoucher.Click
         IsManualFetch = True
         Try
             btFetchVoucher.Enabled = False
@@ -103,7 +103,7 @@ Partial Public Class FrmBusy
                 SetMappedItems(lblPartyNameSales.Text, txtZedSaleToCode.Text, txtUserID.Text, "ZedSaleCode")
                 Try
                     Dim o As JObject = JObject.Parse(GetZedSalePartyNameJson(AuthKey, ZedAccountID, txtZedSaleToCode.Text, PnlZedSalesLogin.Tag))
-                    lblZedSalePartyName.Text = CStr(o.SelectToken("RDSList")(0).SelectToken("rdsname").ToString().Replace("""", ""))
+                    lblZedSalePartyName.Text = o.SelectToken("RDSList")(0).SelectToken("rdsname").ToString().Replace("""", "")
                     lblZedSalePartyName.Visible = True
                 Catch ex As Exception
                     lblZedSalePartyName.Text = ""
@@ -119,7 +119,7 @@ Partial Public Class FrmBusy
         PnlVoucherTypeUpdate.Visible = False
     End Sub
 
-    Private Sub Button25_Click(sender As Object, e As EventArgs) Handles btConfigVouchersZedSales.Click
+    Private Sub btConfigVouchersZedSales_Click(sender As Object, e As EventArgs) Handles btConfigVouchersZedSales.Click
         Call LoadVoucherType()
         Call LoadVoucherTypeList()
         PnlVoucherTypeUpdate.Visible = True
