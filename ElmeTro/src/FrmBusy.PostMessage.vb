@@ -187,10 +187,6 @@ Partial Public Class FrmBusy
         End If
         Return False
     End Function
-
-    Private Function JsonText(ByVal s As String) As String
-        Return s.Replace("\", "\\").Replace("""", "\""")
-    End Function
 #End Region
 
 End Class

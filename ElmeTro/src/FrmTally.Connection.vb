@@ -415,13 +415,6 @@ Partial Public Class FrmTally
         ManageMessage(Sender, msg)
     End Sub
 
-    ''' <summary>
-    ''' Doubles single quotes so the value stays one string literal inside a DataTable.Select
-    ''' expression. Nothing becomes an empty string.
-    ''' </summary>
-    Private Shared Function EscapeFilterValue(ByVal value As String) As String
-        Return If(value, "").Replace("'", "''")
-    End Function
 #End Region
 
     Private Sub Thread_Process_Alert(ByVal Message As String)

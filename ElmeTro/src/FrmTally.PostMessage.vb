@@ -129,9 +129,4 @@ Partial Public Class FrmTally
         Return OnlineStatus
     End Function
 
-    Private Function JsonText(ByVal s As String) As String
-        Dim q As String = Newtonsoft.Json.JsonConvert.ToString(s)
-        Return q.Substring(1, q.Length - 2)
-    End Function
-
 End Class

@@ -408,10 +408,5 @@ Partial Public Class FrmURL
         End Try
     End Sub
 
-    Private Shared Function EscapeFilterValue(ByVal value As String) As String
-        If value Is Nothing Then Return ""
-        Return value.Replace("'", "''")
-    End Function
-
 
 End Class

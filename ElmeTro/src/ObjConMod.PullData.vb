@@ -47,6 +47,23 @@ Partial Module ObjConMod
     End Function
 
     ''' <summary>
+    ''' Escapes a value for a JSON string literal built by hand, without the quotes, e.g. a"b becomes a\"b.
+    ''' Nothing becomes an empty string. (FrmODBC's and LibMain's own JsonText return the quoted literal.)
+    ''' </summary>
+    Friend Function JsonText(ByVal s As String) As String
+        Dim q As String = Newtonsoft.Json.JsonConvert.ToString(If(s, ""))
+        Return q.Substring(1, q.Length - 2)
+    End Function
+
+    ''' <summary>
+    ''' Doubles single quotes so the value stays one string literal inside a DataTable.Select
+    ''' expression. Nothing becomes an empty string.
+    ''' </summary>
+    Friend Function EscapeFilterValue(ByVal value As String) As String
+        Return If(value, "").Replace("'", "''")
+    End Function
+
+    ''' <summary>
     ''' Sends an SQL export request to the server and fills dt with one string column per selected
     ''' field, one row per returned ROW.
     ''' </summary>

@@ -251,14 +251,6 @@ Public Class RsCompany
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Escapes a value for a JSON string literal built by hand, e.g. a"b becomes a\"b.
-    ''' </summary>
-    Private Function JsonText(ByVal s As String) As String
-        Dim q As String = Newtonsoft.Json.JsonConvert.ToString(If(s, ""))
-        Return q.Substring(1, q.Length - 2)
-    End Function
-
     Public Sub AdNewNodeCompany(ByVal UserID As String, ByVal CompanyName As String, ByVal UrlPort As String, ByRef tv As TreeView, ByRef FrmSource As Form)
         Try
             Dim aray As String() = UrlPort.ToString.Split(":")
