@@ -222,9 +222,7 @@ Partial Module ObjConMod
             If xmlHttp.GetResponse() = "" Then
                 strErr = "Tally and Selected Company should be open. Please Check Again."
             Else
-                Dim xmlDoc As New MSXML2.DOMDocument30
-                xmlDoc.async = False
-                If xmlDoc.loadXML(xmlHttp.GetResponse()) AndAlso xmlDoc.selectSingleNode("/RESPONSE/ALTERED") IsNot Nothing Then UpdatePartyStatus = Val(xmlDoc.selectSingleNode("/RESPONSE/ALTERED").text) > 0
+                UpdatePartyStatus = TallyReplyAltered(xmlHttp.GetResponse())
             End If
         Catch ex As Exception
         End Try

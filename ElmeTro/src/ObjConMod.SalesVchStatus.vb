@@ -332,11 +332,7 @@ Partial Module ObjConMod
                 Exit Function
             End If
 
-            Dim xmlDoc As New DOMDocument30
-            xmlDoc.async = False
-            Dim oNode As MSXML2.IXMLDOMNode = Nothing
-            If xmlDoc.loadXML(objRTS.GetResponse()) Then oNode = xmlDoc.selectSingleNode("/RESPONSE/ALTERED")
-            bReturn = oNode IsNot Nothing AndAlso Val(oNode.text) > 0
+            bReturn = TallyReplyAltered(objRTS.GetResponse())
             strout = objRTS.GetResponse()
 
         Catch ex As Exception
@@ -344,5 +340,14 @@ Partial Module ObjConMod
             strout = "Tally and Selected Company should be open. Please Check Again."
         End Try
         UpdatePartyStatus = bReturn
+    End Function
+
+    ''' <summary>True when a Tally import reply parses and reports ALTERED &gt; 0.</summary>
+    Friend Function TallyReplyAltered(ByVal response As String) As Boolean
+        Dim doc As New DOMDocument30
+        doc.async = False
+        If Not doc.loadXML(response) Then Return False
+        Dim node As IXMLDOMNode = doc.selectSingleNode("/RESPONSE/ALTERED")
+        Return node IsNot Nothing AndAlso Val(node.text) > 0
     End Function
 End Module
