@@ -69,8 +69,9 @@ Partial Module ObjConMod
                 End If
             End With
 
+            Dim BaseNarr As String = Narration.Split(Chr(255))(0)
             Dim NewNarr As String
-            NewNarr = Narration.Split(Chr(255))(0)
+            NewNarr = BaseNarr
             If NewNarr <> "" Then
                 NewNarr = NewNarr.Substring(0, IIf(NewNarr.Length < 5, NewNarr.Length, 5))
             End If
@@ -88,7 +89,6 @@ Partial Module ObjConMod
                 End If
             End If
             If (Not NewNarr.Contains("$$") And Not NewNarr.Contains("***")) Then Return bReturn
-            Dim BaseNarr As String = Narration.Split(Chr(255))(0)
             If BaseNarr.StartsWith("***") Then BaseNarr = BaseNarr.Substring(3)
             If BaseNarr.StartsWith("$$") Then BaseNarr = BaseNarr.Substring(2)
 
