@@ -19,15 +19,7 @@ Partial Module ObjConMod
             Dim i As Integer = 0
             Dim j As Integer = 0
             Dim qrt As Long = 0
-            If FI Is Nothing Then
-                Dim NewFI As Object = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
-                If Datatype.ToLower = "msaccess" Then
-                    NewFI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
-                Else
-                    NewFI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
-                End If
-                FI = NewFI
-            End If
+            If FI Is Nothing Then FI = OpenBusyInterface(BusyVersion, Datatype, GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
 
             If Datatype.ToLower <> "msaccess" Then
                 qry = Replace(qry, "ucase(", "upper(")
@@ -102,15 +94,7 @@ Nextline:
             Dim i As Integer = 0
             Dim j As Integer = 0
             Dim qrt As Long = 0
-            If FI Is Nothing Then
-                Dim NewFI As Object = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
-                If Datatype.ToLower = "msaccess" Then
-                    NewFI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
-                Else
-                    NewFI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
-                End If
-                FI = NewFI
-            End If
+            If FI Is Nothing Then FI = OpenBusyInterface(BusyVersion, Datatype, GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
             qry = "Update " & TbName & Conditions
 
             Dim result As String = ""
@@ -148,15 +132,7 @@ Nextline:
             Dim i As Integer = 0
             Dim j As Integer = 0
             Dim qrt As Long = 0
-            If FI Is Nothing Then
-                Dim NewFI As Object = CreateObject("Busy2L" & BusyVersion & ".CFixedInterface")
-                If Datatype.ToLower = "msaccess" Then
-                    NewFI.OpenDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(7))
-                Else
-                    NewFI.OpenCSDB(GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
-                End If
-                FI = NewFI
-            End If
+            If FI Is Nothing Then FI = OpenBusyInterface(BusyVersion, Datatype, GetCmpDetails(2).Replace("\\", "\") & "\", GetCmpDetails(3).Replace("\\", "\"), GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6), GetCmpDetails(7))
 
             Dim result As String = ""
             Try
@@ -174,6 +150,18 @@ Nextline:
         End Try
         Return returnrecord
 
+    End Function
+
+    ''' <summary>Creates Busy's CFixedInterface and opens the company; throws on failure, so nothing half-open is returned.</summary>
+    Friend Function OpenBusyInterface(ByVal Version As String, ByVal Kind As String, ByVal Folder As String, ByVal AccessFile As String,
+                                      ByVal Server As String, ByVal User As String, ByVal Pwd As String, ByVal Comp As String) As Object
+        Dim NewFI As Object = CreateObject("Busy2L" & Version & ".CFixedInterface")
+        If Kind.ToLower = "msaccess" Then
+            NewFI.OpenDB(Folder, AccessFile, Comp)
+        Else
+            NewFI.OpenCSDB(Folder, Server, User, Pwd, Comp)
+        End If
+        Return NewFI
     End Function
 
     Public Sub LoadBusyObj(ByRef Obj As Object, ByVal ServerIp As String)

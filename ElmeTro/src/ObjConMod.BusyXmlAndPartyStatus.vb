@@ -15,14 +15,7 @@ Partial Module ObjConMod
             Dim ServerDet As String() = ServerIp.Split("þ")
             ' FI is passed ByRef, so the interface is created and its database opened only on the
             ' first call. Later calls reuse the caller's open object.
-            If FI Is Nothing Then
-                FI = CreateObject("Busy2L" & ServerDet(1) & ".CFixedInterface")
-                If ServerDet(0).ToLower = "msaccess" Then
-                    FI.OpenDB(ServerDet(2).Replace("\\", "\") & "\", ServerDet(3).Replace("\\", "\"), ServerDet(7))
-                Else
-                    FI.OpenCSDB(ServerDet(2).Replace("\\", "\") & "\", ServerDet(4), ServerDet(5), ServerDet(6), ServerDet(7))
-                End If
-            End If
+            If FI Is Nothing Then FI = OpenBusyInterface(ServerDet(1), ServerDet(0), ServerDet(2).Replace("\\", "\") & "\", ServerDet(3).Replace("\\", "\"), ServerDet(4), ServerDet(5), ServerDet(6), ServerDet(7))
 
             Dim strResult As String
             strResult = ""
@@ -40,7 +33,6 @@ Partial Module ObjConMod
             Try
             Catch ex1 As Exception
             End Try
-            FI = Nothing
             ExecuteMasterXMLInBusy = False
             StrOut = "Please check Busy."
             Exit Function
@@ -57,14 +49,7 @@ Partial Module ObjConMod
             Dim ServerDet As String() = ServerIp.Split("þ")
             ' FI is created and opened only when null, as in ExecuteMasterXMLInBusy, so the caller
             ' keeps one open interface across calls.
-            If FI Is Nothing Then
-                FI = CreateObject("Busy2L" & ServerDet(1) & ".CFixedInterface")
-                If ServerDet(0).ToLower = "msaccess" Then
-                    FI.OpenDB(ServerDet(2).Replace("\\", "\") & "\", ServerDet(3).Replace("\\", "\"), ServerDet(7))
-                Else
-                    FI.OpenCSDB(ServerDet(2).Replace("\\", "\") & "\", ServerDet(4), ServerDet(5), ServerDet(6), ServerDet(7))
-                End If
-            End If
+            If FI Is Nothing Then FI = OpenBusyInterface(ServerDet(1), ServerDet(0), ServerDet(2).Replace("\\", "\") & "\", ServerDet(3).Replace("\\", "\"), ServerDet(4), ServerDet(5), ServerDet(6), ServerDet(7))
 
             Dim strResult As String
             strResult = ""
@@ -80,7 +65,6 @@ Partial Module ObjConMod
             Try
             Catch ex1 As Exception
             End Try
-            FI = Nothing
             ExecuteVoucherXMLInBusy = False
             StrOut = "Please check Busy."
             Exit Function

@@ -25,17 +25,9 @@ Partial Module ObjConMod
 
             ' FI is ByRef and is created and opened only when Nothing, so a caller can pass the
             ' same opened object back on later calls.
-            If FI Is Nothing Then
-                Dim NewFI As Object = CreateObject("Busy2L" & param(1) & ".CFixedInterface")
-                ' Only "msaccess" (any case) opens a file database; every other value takes the
-                ' client-server path.
-                If param(0).ToLower = "msaccess" Then
-                    NewFI.OpenDB(param(2), param(3), param(7))
-                Else
-                    NewFI.OpenCSDB(param(2), param(4), param(5), param(6), param(7))
-                End If
-                FI = NewFI
-            End If
+            ' Only "msaccess" (any case) opens a file database; every other value takes the
+            ' client-server path.
+            If FI Is Nothing Then FI = OpenBusyInterface(param(1), param(0), param(2), param(3), param(4), param(5), param(6), param(7))
 
             ' Only the first 8 characters are read, as yyyyMMdd. A shorter or non-date string
             ' throws and ends in the catch message.

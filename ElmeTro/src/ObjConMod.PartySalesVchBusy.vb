@@ -24,15 +24,7 @@ Partial Module ObjConMod
 
             ' A caller-supplied FI is reused without reopening the database. Because FI is ByRef,
             ' a newly created one is handed back for later calls.
-            If FI Is Nothing Then
-                Dim NewFI As Object = CreateObject("Busy2L" & x(1) & ".CFixedInterface")
-                If x(0).ToLower = "msaccess" Then
-                    NewFI.OpenDB(x(2), x(3), x(7))
-                Else
-                    NewFI.OpenCSDB(x(2), x(4), x(5), x(6), x(7))
-                End If
-                FI = NewFI
-            End If
+            If FI Is Nothing Then FI = OpenBusyInterface(x(1), x(0), x(2), x(3), x(4), x(5), x(6), x(7))
 
             Dim cmd As String
             If x(0).ToLower = "msaccess" Then
