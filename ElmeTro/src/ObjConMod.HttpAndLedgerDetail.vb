@@ -395,7 +395,7 @@ ExitHandler:
                     .resolveExternals = False
                     ' "&#4;" names a character that XML 1.0 forbids, so it is removed (with the
                     ' line breaks) before parsing; other references are decoded by loadXML.
-                    If .loadXML(ChkResp.ToString.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "").Replace("<NAME>", "<VOUCHERNUMBER>").Replace("</NAME>", "</VOUCHERNUMBER>").Replace("<NAME/>", "<VOUCHERNUMBER/>")) Then
+                    If .loadXML(StripTallyCharRefs(ChkResp.ToString).Replace("<NAME>", "<VOUCHERNUMBER>").Replace("</NAME>", "</VOUCHERNUMBER>").Replace("<NAME/>", "<VOUCHERNUMBER/>")) Then
                         strchk = ""
                         ' Only direct children of the first document node are read. Nested
                         ' elements and any element not listed below are ignored.

@@ -53,7 +53,7 @@ Partial Module ObjConMod
             Dim objXML As MSXML2.DOMDocument30 = New MSXML2.DOMDocument30Class
             With objXML
                 .async = False
-                If .loadXML(GetLedgerDetailHTML.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "").Replace("<NAME>", "<VOUCHERNUMBER>").Replace("</NAME>", "</VOUCHERNUMBER>").Replace("<NAME/>", "<VOUCHERNUMBER/>")) = True Then
+                If .loadXML(StripTallyCharRefs(GetLedgerDetailHTML).Replace("<NAME>", "<VOUCHERNUMBER>").Replace("</NAME>", "</VOUCHERNUMBER>").Replace("<NAME/>", "<VOUCHERNUMBER/>")) = True Then
                     rhtml = "<HTML><head><meta name='viewport' content='width=device-width, initial-scale=1, maximum-scale=1'></head><body><Font face=verdana size=2 ><b>Company Name : " & System.Net.WebUtility.HtmlEncode(CmpName) & "<br> Party Name : " & System.Net.WebUtility.HtmlEncode(LedgerName) & "</b><br>From : " & System.Net.WebUtility.HtmlEncode(If(FrmDate = "", "", FrmDate.Substring(6, 2) & "-" & FrmDate.Substring(4, 2) & "-" & FrmDate.Substring(0, 4))) & "<br>To : " & System.Net.WebUtility.HtmlEncode(If(ToDate = "", "", ToDate.Substring(6, 2) & "-" & ToDate.Substring(4, 2) & "-" & ToDate.Substring(0, 4))) & "<br><table width=1200 border=1 cellspacing=0 cellpadding=5 style='border-width:1px;border-style:solid'><tr><td width=20% >Date</td><td width=30% >Particular</td><td width=10% >VoucherType</td><td width=10% >Dr</td><td width=10% >Cr</td><td width=10% >Balance</td><td width=10% >Voucher Number</td></tr><tr>"
                     Dim smDate As String = ""
                     Dim smLedger As String = ""

@@ -63,6 +63,11 @@ Partial Module ObjConMod
         Return If(value, "").Replace("'", "''")
     End Function
 
+    ''' <summary>Removes the character references Tally emits that XML 1.0 cannot load (&amp;#4;) and its line-break references.</summary>
+    Friend Function StripTallyCharRefs(ByVal xml As String) As String
+        Return xml.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "")
+    End Function
+
     ''' <summary>
     ''' Sends an SQL export request to the server and fills dt with one string column per selected
     ''' field, one row per returned ROW.
@@ -121,7 +126,7 @@ Partial Module ObjConMod
                     .async = False
                     ' A character reference such as "&#4;" names a control character that XML 1.0
                     ' does not allow, so these references are removed before parsing.
-                    If .loadXML(Rts.GetResponse.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "")) = True Then
+                    If .loadXML(StripTallyCharRefs(Rts.GetResponse)) = True Then
 
                         Dim RowDescree As MSXML2.IXMLDOMNode
                         Dim SingleColumn As MSXML2.IXMLDOMNode
