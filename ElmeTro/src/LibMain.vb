@@ -230,45 +230,32 @@ Public Class LibMain
             Else
 
                 ' SQL
-                Try
+                ' The COM class name is built from the version, e.g. version "9" gives
+                ' "Busy2L9.CFixedInterface".
+                CS = CreateObject("Busy2L" + BusyVersion + ".CFixedInterface")
 
-                    ' The COM class name is built from the version, e.g. version "9" gives
-                    ' "Busy2L9.CFixedInterface".
-                    CS = CreateObject("Busy2L" + BusyVersion + ".CFixedInterface")
+                Dim CL As Object
+                CL = CS.GetCompListForCS(BusyServer, UserID, Pwd)
+                ' The list from GetCompListForCS is indexed from 1. Address1 is left empty in
+                ' this branch.
+                For i = 1 To CL.Count()
+                    Dim dr As DataRow = dtCompany.NewRow
+                    dr(0) = CL(i)("Code")
+                    dr(1) = CL(i)("Name")
+                    dr(1) = CL(i)("Name")
 
-                    Dim CL As Object
-                    CL = CS.GetCompListForCS(BusyServer, UserID, Pwd)
-                    ' The list from GetCompListForCS is indexed from 1. Address1 is left empty in
-                    ' this branch.
-                    For i = 1 To CL.Count()
-                        Dim dr As DataRow = dtCompany.NewRow
-                        dr(0) = CL(i)("Code")
-                        dr(1) = CL(i)("Name")
-                        dr(1) = CL(i)("Name")
-
-                        dtCompany.Rows.Add(dr)
-                    Next
-                    CL = Nothing
-
-                Catch ex As Exception
-                    Throw
-                End Try
+                    dtCompany.Rows.Add(dr)
+                Next
+                CL = Nothing
 
             End If
+        Finally
             ' CS may be Nothing here; the late-bound call then throws and is ignored.
-            Try
-                CS.CloseDB()
-            Catch ex As Exception
-
-            End Try
-            CS = Nothing
-        Catch ex As Exception
             Try
                 CS.CloseDB()
             Catch
             End Try
             CS = Nothing
-            Throw
         End Try
         Return dtCompany
     End Function
