@@ -31,15 +31,11 @@ Partial Module ObjConMod
             k = 1
             intCount = 0
 
-            Try
-                For i = 0 To Gv.Rows - 1
-                    For j = 0 To Gv.Cols - 1
-                        oSheet.Cells(i + 1, j + 1) = Gv.Cell(i, j).Text
-                    Next
+            For i = 0 To Gv.Rows - 1
+                For j = 0 To Gv.Cols - 1
+                    oSheet.Cells(i + 1, j + 1) = Gv.Cell(i, j).Text
                 Next
-            Catch ex As Exception
-                Throw
-            End Try
+            Next
             oBook.SaveAs(oDlg.FileName)
             GridExportToExcel = True
             lblStatus.Text = "Exported to " & oDlg.FileName
