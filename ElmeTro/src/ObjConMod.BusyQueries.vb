@@ -98,11 +98,7 @@ Nextline:
             qry = "Update " & TbName & Conditions
 
             Dim result As String = ""
-            Try
-                FI.ExecuteQuery(qry)
-            Catch ex As Exception
-                Throw
-            End Try
+            FI.ExecuteQuery(qry)
 
             returnrecord = True
 
