@@ -286,9 +286,7 @@ Partial Module ObjConMod
         Dim StrOuture = strJson
         Dim Response = ""
         Try
-            Dim oProxy = New WebProxy(Url, True)
             Dim req = System.Net.WebRequest.Create(Url)
-            oProxy.BypassProxyOnLocal = True
             req.Proxy = WebRequest.DefaultWebProxy
 
             req.Method = "POST"
@@ -307,7 +305,6 @@ Partial Module ObjConMod
 
             Dim hwresponse = GetRawResponse(hwrequest)
 
-            req = hwrequest
             Dim resp As HttpWebResponse = hwresponse
 
             Stream = resp.GetResponseStream()
@@ -602,9 +599,7 @@ Partial Module ObjConMod
         Dim StrOuture = strJson
         Dim Response = ""
         Try
-            Dim oProxy = New WebProxy(Url, True)
             Dim req = System.Net.WebRequest.Create(Url)
-            oProxy.BypassProxyOnLocal = True
             req.Proxy = WebRequest.DefaultWebProxy
 
             req.Method = "POST"
@@ -623,7 +618,6 @@ Partial Module ObjConMod
 
             Dim hwresponse = GetRawResponse(hwrequest)
 
-            req = hwrequest
             Dim resp As HttpWebResponse = hwresponse
 
             Stream = resp.GetResponseStream()

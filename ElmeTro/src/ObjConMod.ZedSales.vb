@@ -17,11 +17,9 @@ Partial Module ObjConMod
         Dim postdata As String = poststring
         Dim ReceiveStr As String = ""
         Try
-            Dim proxyObject As New System.Net.WebProxy(Url, True)
             Dim request As WebRequest
             request = WebRequest.Create(Url)
             'Set the method to POST
-            proxyObject.BypassProxyOnLocal = True
             request.Proxy = WebRequest.DefaultWebProxy
             request.Method = "POST"
             Dim MyRec As String = postdata
