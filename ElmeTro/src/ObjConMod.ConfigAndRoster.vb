@@ -403,10 +403,9 @@ Partial Module ObjConMod
             Dim MatchQtySt As String = "True"
 
             Try
-                Dim probeKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath)
-                If probeKey Is Nothing Then
+                regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath, True)
+                If regKey Is Nothing Then
                     regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\elmeTro", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
-                    regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath, True)
 
                     regKey.SetValue(UserID & "fsv", "False")
                     regKey.SetValue(UserID & "fpv", "False")
@@ -415,8 +414,6 @@ Partial Module ObjConMod
                     regKey.SetValue(UserID & "chkMatchQty", "False")
                     regKey.Close()
                 Else
-                    probeKey.Close()
-                    regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(_RegPath, True)
                     Try
                         PVstatus = regKey.GetValue(UserID & "fpv")
                         SVstatus = regKey.GetValue(UserID & "fsv")
@@ -553,6 +550,7 @@ Partial Module ObjConMod
                     ' to open the key. "14" gives 14.
                     SalesVoucherDays = Val(regKey.GetValue(UserID & "svdays"))
                     PaymentVoucherDays = Val(regKey.GetValue(UserID & "pvdays"))
+                    regKey.Close()
                 Catch ex As Exception
 
                 End Try
