@@ -64,7 +64,7 @@ Partial Module ObjConMod
             ItemDesc_Array = ItemDesc.Split("þ")
             Batch_Array = BatchName.Split("þ")
             For nI = 0 To unitname.Length - 1
-                If unitname(nI) <> "" AndAlso Not mRes.Contains("<UNIT NAME=""" & EscapeXmlValue(unitname(nI)) & """ ACTION=""CREATE"">") Then
+                If unitname(nI) <> "" AndAlso Array.IndexOf(unitname, unitname(nI)) = nI Then
                     ' The lookup gets the host without the port, while Send below receives the
                     ' full ServerIp.
                     If Not IsExist(CmpName, "Unit", "$Name", unitname(nI), ServerIp.Split(":")(0), TallyPort) Then
@@ -108,7 +108,7 @@ Partial Module ObjConMod
                 Catch ex As System.Exception
                     ItmQty = ""
                 End Try
-                If Not mRes.Contains("<STOCKITEM NAME=""" & EscapeXmlValue(itemname(nI)) & """ ACTION=""Create"">") AndAlso Not IsExist(CmpName, "StockItem", "$Name", itemname(nI), ServerIp.Split(":")(0), TallyPort) Then
+                If Array.IndexOf(itemname, itemname(nI)) = nI AndAlso Not IsExist(CmpName, "StockItem", "$Name", itemname(nI), ServerIp.Split(":")(0), TallyPort) Then
                     ' Batch tracking is switched on for every new item whenever BatchName contains
                     ' a "þ", that is, holds more than one group. It is not decided per item.
                     mRes &= "<TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & vbCrLf & "<STOCKITEM NAME=""" & EscapeXmlValue(itemname(nI)) & """ ACTION=""Create"">" & vbCrLf & "<NAME.LIST>" & vbCrLf & "<NAME>" & EscapeXmlValue(itemname(nI)) & "</NAME>" & vbCrLf & "</NAME.LIST>" & vbCrLf & "<BASEUNITS>" & EscapeXmlValue(ItmUnit) & "</BASEUNITS>" & vbCrLf & "<ISBATCHWISEON>" & IIf(Batch_Array.Length > 1, "Yes", "No") & "</ISBATCHWISEON>" & "<RATE>" & EscapeXmlValue(ItmRate) & "</RATE>"
