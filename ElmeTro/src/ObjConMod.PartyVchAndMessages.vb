@@ -30,7 +30,7 @@ Partial Module ObjConMod
     End Function
     Public Function SendNotification(ByVal OutMessage As String, ByRef SendFrom As String, ByRef Sendto As String, ByVal Pwd As String) As Boolean
         Try
-            Dim Auth As String = " {""reqtype"":""sendnotification"",""userid"":""" & SendFrom & """,""passwd"":""" & Pwd & """,""message"":""" & OutMessage.Replace("\", "\\").Replace("""", "\""") & """,""receiveraccid"":""" & Sendto & """}"
+            Dim Auth As String = " {""reqtype"":""sendnotification"",""userid"":""" & SendFrom & """,""passwd"":""" & Pwd & """,""message"":""" & JsonText(OutMessage) & """,""receiveraccid"":""" & Sendto & """}"
             Dim Reply As String = WRequestNew(ApiUrl, "POST", EncryptWithKey(Auth, encKey))
             SendNotification = Reply <> "" AndAlso Not Reply.StartsWith("An error occurred: ")
         Catch ex As Exception
