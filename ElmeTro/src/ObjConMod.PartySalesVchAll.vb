@@ -140,7 +140,8 @@ Partial Module ObjConMod
                                     ' A voucher without a NARRATION node is kept. A missing
                                     ' VOUCHERNUMBER node throws, and the catch below drops that
                                     ' voucher.
-                                    If olist.item(i).selectNodes("NARRATION").length = 0 OrElse Strings.Left(olist.item(i).selectNodes("NARRATION").item(0).text, NarrationHeader.Length) <> NarrationHeader Then
+                                    Dim narrNode As MSXML2.IXMLDOMNode = olist.item(i).selectSingleNode("NARRATION")
+                                    If narrNode Is Nothing OrElse Strings.Left(narrNode.text, NarrationHeader.Length) <> NarrationHeader Then
                                         Dim sNodes() As TreeNode = MainMDIForm.TvCompany.Nodes.Find(UserID & "#" & GetUserID(.selectSingleNode("VOUCHER/PARTYLEDGERNAME").text, dtRoaster, "LedgerName", UserID), True)
                                         ' This compares the dates as strings, so the order holds
                                         ' only for fixed-width formats such as yyyyMMdd. When it
@@ -170,15 +171,12 @@ Partial Module ObjConMod
                                                             ' index 1 throws and this voucher is dropped.
                                                             row(j) = GetParent(CmpName, olist.item(i).selectNodes("LEDGERENTRIES.LIST/LEDGERNAME").item(0).text, ServerIp.Split(":")(0), ServerIp.Split(":")(1))
                                                         ElseIf colval1.ToUpper = "NARRATION" Then
-                                                            Try
-                                                                ' Narration and reference are joined with "ÿ". If
-                                                                ' REFERENCE is missing, the narration is kept with
-                                                                ' an empty reference.
-                                                                row(j) = olist.item(i).selectNodes(colval1).item(0).text & ("ÿ") & "Reference No:" & olist.item(i).selectNodes("REFERENCE").item(0).text
-                                                            Catch ex As Exception
-                                                                row(j) = ""
-                                                                If olist.item(i).selectNodes(colval1).length > 0 Then row(j) = olist.item(i).selectNodes(colval1).item(0).text & ("ÿ") & "Reference No:"
-                                                            End Try
+                                                            ' Narration and reference are joined with "ÿ". If
+                                                            ' REFERENCE is missing, the narration is kept with
+                                                            ' an empty reference.
+                                                            Dim narr As MSXML2.IXMLDOMNode = olist.item(i).selectSingleNode(colval1)
+                                                            Dim ref As MSXML2.IXMLDOMNode = olist.item(i).selectSingleNode("REFERENCE")
+                                                            row(j) = If(narr Is Nothing, "", narr.text & "ÿ" & "Reference No:" & If(ref Is Nothing, "", ref.text))
                                                         ElseIf colval1.ToUpper = "GUID" Then
                                                             row(j) = olist.item(i).selectNodes(colval1).item(0).text
                                                         Else
