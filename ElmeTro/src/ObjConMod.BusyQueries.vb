@@ -56,7 +56,8 @@ Partial Module ObjConMod
                 While rs.EOF = False
                     dr = dt.NewRow
                     For i = 0 To rs.Fields.Count - 1
-                        dr(i) = If(IsDBNull(rs.Fields(rs.Fields.Item(i).Name).Value), "", Trim(rs.Fields(rs.Fields.Item(i).Name).Value))
+                        Dim v As Object = rs.Fields(i).Value
+                        dr(i) = If(IsDBNull(v), "", Trim(v))
                     Next i
                     dt.Rows.Add(dr)
                     rs.MoveNext()
