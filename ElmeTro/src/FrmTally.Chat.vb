@@ -22,43 +22,7 @@ Partial Public Class FrmTally
                 ' and nothing is changed.
                 Dim SelectIdx As Integer = LvVoucherInbox.SelectedItems.Item(0).Index
                 Dim SelectItem As String = LvVoucherInbox.SelectedItems.Item(0).Text
-                Dim FileName, Line, Splitstr(), UPDTString As String
-                Dim objReader As StreamReader
-                Dim objWriter As StreamWriter
-                Dim Errstr As String = ""
-                FileName = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                If System.IO.File.Exists(FileName) = True Then
-
-
-                    objReader = New StreamReader(FileName)
-                    Try
-
-                    UPDTString = ""
-                    Do While objReader.Peek() <> -1
-                        Line = objReader.ReadLine()
-                        Splitstr = Line.Split(",")
-                        If Splitstr(0).ToString <> "" Then
-                            Splitstr(0) = DecryptWithKey(Splitstr(0), ShKey)
-                            ' Lines match the selected voucher by their decrypted first field,
-                            ' ignoring case and all double quotes. Only non-matching lines survive
-                            ' the rewrite.
-                            If Replace(Splitstr(0).ToUpper, """", "", 1).Replace("""", "") <> SelectItem.ToUpper.Replace("""", "") Then
-                                ' Kept lines are joined with newlines and no trailing newline.
-                                ' Only the re-encrypted first field and the second field are
-                                ' written back. Lines with an empty first field are dropped.
-                                UPDTString &= IIf(UPDTString.ToString <> "", vbNewLine & EncryptWithKey(Splitstr(0), ShKey) & "," & Splitstr(1), EncryptWithKey(Splitstr(0), ShKey) & "," & Splitstr(1))
-                            End If
-                        End If
-                    Loop
-                    Finally
-                    ' The reader must be closed first, because the StreamWriter below reopens the
-                    ' same file for overwrite and would fail while it is still open.
-                    objReader.Close()
-                    End Try
-                    objWriter = New StreamWriter(FileName)
-                    objWriter.Write(UPDTString)
-                    objWriter.Close()
-                End If
+                RemoveFromVoucherInbox(SelectItem)
                 ''Purchase Reject msg
 
                 JidRecv = LvVoucherInbox.SelectedItems.Item(0).SubItems(16).Text.Replace("""", "") & "@" & Srvr

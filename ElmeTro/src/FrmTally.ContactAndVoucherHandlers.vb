@@ -270,39 +270,7 @@ Partial Public Class FrmTally
                 Dim index As Integer = LvVoucherInbox.SelectedItems.Item(0).Index
                 Dim vid As String = LvVoucherInbox.SelectedItems.Item(0).Text
                 Dim i As String = ""
-                ' Each user ID has its own inbox file. Entries are encrypted with ShKey, not the
-                ' API key.
-                Dim tpath As String = LocalFolder + "\" + FileNameEncode(Me.txtUserID.Text) + "VoucherInbox.txt"
-                If File.Exists(tpath) Then
-                    Dim objReader As New StreamReader(tpath)
-
-
-                    Dim line As String
-                    Dim outline As String = ""
-                    Dim colvalue() As String
-                    Do While objReader.Peek() <> -1
-                        line = objReader.ReadLine()
-                        ' Each line is the encrypted voucher ID, a comma, then the rest. Only the
-                        ' first two fields are written back, and lines with a blank first field
-                        ' are dropped.
-                        colvalue = line.Split(",")
-                        If colvalue(0).ToString <> "" Then
-                            colvalue(0) = DecryptWithKey(colvalue(0), ShKey)
-                            ' The match ignores case and double quotes, so a quoted ID in the file
-                            ' still matches the list item's text.
-                            If Replace(colvalue(0).ToUpper, """", "").Replace("""", "") <> vid.Replace("""", "").ToUpper Then
-                                outline &= IIf(outline.ToString <> "", vbCrLf + EncryptWithKey(colvalue(0), ShKey) + "," + colvalue(1), EncryptWithKey(colvalue(0), ShKey) + "," + colvalue(1))
-                            End If
-                        End If
-                    Loop
-                    objReader.Close()
-                    ' Opening the writer truncates the file, so the reader has to be closed first
-                    ' or the file is still held open. An empty outline leaves an empty file.
-                    Dim objWriter As New StreamWriter(tpath)
-
-                    objWriter.Write(outline)
-                    objWriter.Close()
-                End If
+                RemoveFromVoucherInbox(vid)
 
                 JidRecv = LvVoucherInbox.SelectedItems.Item(0).SubItems(16).Text.Replace("""", "") + "@" + Srvr
                 ' The rejection notice goes out only when the sender ID in column 16 is all

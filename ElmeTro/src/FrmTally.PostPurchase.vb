@@ -81,39 +81,7 @@ Partial Public Class FrmTally
                     Label2.Text = RetRes
                 Else
                     Label2.Text = "Posted Successfully."
-                    Dim filfullpath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    If File.Exists(filfullpath) Then
-                        Dim objFileRead As New StreamReader(filfullpath)
-                        Dim strData As String = ""
-                        Dim FullLine As String
-                        Dim StrRes() As String
-                        Dim NewLine As String = ""
-                        While objFileRead.Peek <> -1
-                            FullLine = objFileRead.ReadLine
-                            StrRes = FullLine.Split(",")
-                            If StrRes(0).ToString <> "" Then
-                                StrRes(0) = DecryptWithKey(StrRes(0), ShKey)
-                                ' A stored line is kept only if its decrypted first field differs
-                                ' from the selected voucher's text, compared without double quotes
-                                ' and ignoring case. The matching line is dropped, and so is any
-                                ' line whose first field is empty.
-                                If Replace(StrRes(0).ToUpper, """", "").ToUpper <> LvVoucherInbox.SelectedItems(ItemNo).Text.Replace("""", "").ToUpper Then
-                                    ' Kept lines are re-encrypted with the same key, keep only the
-                                    ' first two fields, and are joined with newlines, with no
-                                    ' trailing newline after the last.
-                                    NewLine = NewLine & IIf(NewLine.ToString <> "", vbNewLine & EncryptWithKey(StrRes(0), ShKey) & "," & StrRes(1), EncryptWithKey(StrRes(0), ShKey) & "," & StrRes(1))
-                                End If
-                            End If
-                        End While
-                        ' The reader must be closed before the writer opens the same path, or the
-                        ' file would still be locked for writing.
-                        objFileRead.Close()
-                        ' The writer overwrites the file, so if every line was dropped the inbox
-                        ' file ends up empty.
-                        Dim objFile As New StreamWriter(filfullpath)
-                        objFile.Write(NewLine)
-                        objFile.Close()
-                    End If
+                    RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
 
                     ' ItemNo indexes SelectedItems, not Items, so the selected item is resolved to
                     ' its list index before removal.

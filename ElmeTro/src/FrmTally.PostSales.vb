@@ -360,30 +360,7 @@ Partial Public Class FrmTally
                 Else
                     Label2.Text = "Posted Successfully."
                     ' After a successful post, the inbox file is rewritten without this voucher.
-                    ' Each line's first field is decrypted and compared to the selected item's
-                    ' text, ignoring case and double quotes. Lines with an empty first field are
-                    ' also dropped, and kept lines are re-encrypted.
-                    Dim VchPath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    If File.Exists(VchPath) Then
-                        Dim objStream As New System.IO.StreamReader(VchPath)
-                        Dim ReadLine As String
-                        Dim NewFILE As String = ""
-                        Do While objStream.Peek() <> -1
-                            ReadLine = objStream.ReadLine()
-                            Dim ArrLine As String()
-                            ArrLine = ReadLine.Split(",")
-                            If Not ArrLine(0).ToString = "" Then
-                                ArrLine(0) = DecryptWithKey(ArrLine(0), ShKey)
-                                If Not Replace(ArrLine(0).ToUpper, """", "").ToUpper = LvVoucherInbox.SelectedItems(ItemNo).Text.Replace("""", "").ToUpper Then
-                                    NewFILE = NewFILE & IIf(Not NewFILE.ToString = "", vbCrLf & EncryptWithKey(ArrLine(0), ShKey) & "," & ArrLine(1), EncryptWithKey(ArrLine(0), ShKey) & "," & ArrLine(1))
-                                End If
-                            End If
-                        Loop
-                        objStream.Close()
-                        Dim objWriter As New System.IO.StreamWriter(VchPath)
-                        objWriter.Write(NewFILE)
-                        objWriter.Close()
-                    End If
+                    RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
                     ' The list entry is removed only after the file rewrite, while
                     ' SelectedItems(ItemNo) still points at it.
                     LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(ItemNo).Index))

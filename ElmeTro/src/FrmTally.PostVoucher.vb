@@ -171,46 +171,10 @@ Partial Public Class FrmTally
 
                         Label2.Text = "Posted Successfully."
 
-                        ' The inbox file holds one line per voucher, as "encrypted id,rest". The
-                        ' voucher is already booked at this point, so an exception during cleanup
-                        ' leaves it booked but still listed. Such an exception is shown in Label2
-                        ' and passed on to the outer catch, which logs it.
-                        Dim Path = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-
-                        If System.IO.File.Exists(Path) Then
-                            Dim sr As New System.IO.StreamReader(Path)
-                            Dim line As String = ""
-                            Dim concatstring As String = ""
-
-                            Try
-                            Do While sr.Peek() <> -1
-                                line = sr.ReadLine()
-                                ' A line without a comma has no parts(1), so that line raises the
-                                ' exception described above.
-                                Dim parts() As String = line.Split(",")
-                                If Not parts(0).ToString = "" Then
-                                    parts(0) = DecryptWithKey(parts(0), ShKey)
-                                    ' Ids are compared with quotes removed and case ignored. Every
-                                    ' matching line is dropped, including duplicates.
-                                    If Not Replace(parts(0).ToUpper, """", "").ToUpper = LvVoucherInbox.SelectedItems(ItemNo).Text.Replace("""", "").ToUpper Then
-                                        ' Only the first two fields are kept; anything after a
-                                        ' second comma is lost. Lines are joined with newlines and
-                                        ' there is no trailing newline.
-                                        concatstring = concatstring & IIf(Not concatstring.ToString = "", vbNewLine & EncryptWithKey(parts(0), ShKey) & "," & parts(1), EncryptWithKey(parts(0), ShKey) & "," & parts(1))
-
-                                    End If
-
-                                End If
-                            Loop
-                            Finally
-                            ' The reader must be closed first, because the writer opens the same
-                            ' file and overwrites it. If no lines remain, the file is left empty.
-                            sr.Close()
-                            End Try
-                            Dim sw As New System.IO.StreamWriter(Path)
-                            sw.Write(concatstring)
-                            sw.Close()
-                        End If
+                        ' The voucher is already booked at this point, so an exception during
+                        ' cleanup leaves it booked but still listed. Such an exception is shown in
+                        ' Label2 and passed on to the outer catch, which logs it.
+                        RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
 
                         LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(ItemNo).Index))
 
@@ -227,7 +191,7 @@ Partial Public Class FrmTally
                         LvVoucherInbox.Focus()
                     End If
                 Catch ex As Exception
-                    BtPostVoucherInbox.Enabled = True
+                    ' The outer catch enables BtPostVoucherInbox again.
                     Label2.Text = ex.Message
                     Throw
                 End Try
@@ -268,33 +232,7 @@ Partial Public Class FrmTally
 
                         Label2.Text = "Posted Successfully."
 
-                        Dim Path = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-
-                        If System.IO.File.Exists(Path) Then
-                            Dim sr As New System.IO.StreamReader(Path)
-                            Dim line As String = ""
-                            Dim concatstring As String = ""
-
-                            Try
-                            Do While sr.Peek() <> -1
-                                line = sr.ReadLine()
-                                Dim parts() As String = line.Split(",")
-                                If Not parts(0).ToString = "" Then
-                                    parts(0) = DecryptWithKey(parts(0), ShKey)
-                                    If Not Replace(parts(0).ToUpper, """", "").ToUpper = LvVoucherInbox.SelectedItems(ItemNo).Text.Replace("""", "").ToUpper Then
-                                        concatstring = concatstring & IIf(Not concatstring.ToString = "", vbNewLine & EncryptWithKey(parts(0), ShKey) & "," & parts(1), EncryptWithKey(parts(0), ShKey) & "," & parts(1))
-
-                                    End If
-
-                                End If
-                            Loop
-                            Finally
-                            sr.Close()
-                            End Try
-                            Dim sw As New System.IO.StreamWriter(Path)
-                            sw.Write(concatstring)
-                            sw.Close()
-                        End If
+                        RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
 
                         LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(ItemNo).Index))
 
@@ -310,7 +248,7 @@ Partial Public Class FrmTally
                         LvVoucherInbox.Focus()
                     End If
                 Catch ex As Exception
-                    BtPostVoucherInbox.Enabled = True
+                    ' The outer catch enables BtPostVoucherInbox again.
                     Label2.Text = ex.Message
                     Throw
                 End Try
@@ -355,34 +293,7 @@ Partial Public Class FrmTally
                     Else
 
                         Label2.Text = "Posted Successfully."
-                        Dim Path = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-
-                        If System.IO.File.Exists(Path) Then
-                            Dim sr As New System.IO.StreamReader(Path)
-                            Dim line As String = ""
-                            Dim concatstring As String = ""
-
-                            Try
-                            Do While sr.Peek() <> -1
-                                line = sr.ReadLine()
-                                Dim parts() As String = line.Split(",")
-                                If Not parts(0).ToString = "" Then
-                                    parts(0) = DecryptWithKey(parts(0), ShKey)
-
-                                    If Not Replace(parts(0).ToUpper, """", "").ToUpper = LvVoucherInbox.SelectedItems(ItemNo).Text.Replace("""", "").ToUpper Then
-                                        concatstring = concatstring & IIf(Not concatstring.ToString = "", vbNewLine & EncryptWithKey(parts(0), ShKey) & "," & parts(1), EncryptWithKey(parts(0), ShKey) & "," & parts(1))
-
-                                    End If
-
-                                End If
-                            Loop
-                            Finally
-                            sr.Close()
-                            End Try
-                            Dim sw As New System.IO.StreamWriter(Path)
-                            sw.Write(concatstring)
-                            sw.Close()
-                        End If
+                        RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
                         ' Blocks the calling thread for two seconds before the approval is sent.
                         System.Threading.Thread.Sleep(2000)
 
@@ -411,7 +322,7 @@ Partial Public Class FrmTally
                         LvVoucherInbox.Focus()
                     End If
                 Catch ex As Exception
-                    BtPostVoucherInbox.Enabled = True
+                    ' The outer catch enables BtPostVoucherInbox again.
                     Label2.Text = ex.Message
                     Throw
                 End Try
@@ -427,5 +338,30 @@ Partial Public Class FrmTally
         End Try
         Exit Function
     End Function
+
+    ''' <summary>
+    ''' Rewrites the user's VoucherInbox.txt ("encrypted id,rest" per line) without every line whose
+    ''' decrypted id equals voucherId, ignoring case and double quotes. Lines with an empty id are
+    ''' dropped; kept lines keep only their first two fields, CRLF-joined with no trailing newline.
+    ''' An id that does not decrypt, or a kept line without a comma, throws to the caller.
+    ''' </summary>
+    Private Sub RemoveFromVoucherInbox(ByVal voucherId As String)
+        Dim path As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
+        If Not File.Exists(path) Then Exit Sub
+        Dim wanted As String = voucherId.Replace("""", "").ToUpper
+        Dim kept As New List(Of String)
+        Using sr As New StreamReader(path)
+            Do While sr.Peek() <> -1
+                Dim parts() As String = sr.ReadLine().Split(","c)
+                If parts(0) <> "" Then
+                    Dim id As String = DecryptWithKey(parts(0), ShKey)
+                    ' Strings.Replace returns Nothing for an empty id, so such a line throws, as before.
+                    If Replace(id.ToUpper, """", "").ToUpper <> wanted Then kept.Add(EncryptWithKey(id, ShKey) & "," & parts(1))
+                End If
+            Loop
+        End Using
+        ' Like New StreamWriter(path), this overwrites the file as UTF-8 without a BOM.
+        File.WriteAllText(path, String.Join(vbCrLf, kept))
+    End Sub
 
 End Class
