@@ -70,7 +70,6 @@ Partial Public Class FrmTally
                 Catch ex As Exception
 
                     Me.BeginInvoke(New MethodInvoker(Sub()
-                                                         Button1.Text = "Connect"
                                                          Button1.Enabled = True
                                                          Button1.Text = "Connecting..."
                                                          lblConnectionState.Text = "Connection Status : " & "Connecting..."
