@@ -20,7 +20,7 @@ Partial Public Class FrmBusy
                         Dim doc As New MSXML2.DOMDocument30Class
                         doc.async = False
                         doc.loadXML(Msg.ToString)
-                        Dim strOutMsg As String = "<message from=""" & System.Security.SecurityElement.Escape(txtUserID.Text & UseSrvr) & """ to=""" & System.Security.SecurityElement.Escape(Msg.From.ToString) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(doc.getElementsByTagName("message/received").item(0).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
+                        Dim strOutMsg As String = ChatSuccessReceiptXml(txtUserID.Text & UseSrvr, Msg.From.ToString, doc.getElementsByTagName("message/received").item(0).attributes.item(2).text)
                         xmpp.Send(strOutMsg)
                     Catch ex As Exception
 
@@ -30,7 +30,7 @@ Partial Public Class FrmBusy
             Else
 
                 Try
-                    Dim strOutMsg As String = "<message from='" & System.Security.SecurityElement.Escape(txtUserID.Text & UseSrvr) & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id) & "'></received></message>"
+                    Dim strOutMsg As String = DisplayedReceiptXml(txtUserID.Text & UseSrvr, Msg.From.ToString, Msg.Id)
                     xmpp.Send(strOutMsg)
                     If Msg.Id Is Nothing = False Then
                         If ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Replace(Msg.Id, "'", "''") & "'") = False Then

@@ -106,7 +106,7 @@ Partial Public Class FrmODBC
                         oDomDoc.async = False
                         oDomDoc.resolveExternals = False
                         oDomDoc.loadXML(Msg.ToString)
-                        Dim strreceipt As String = "<message from=""" & txtUserID.Text & UseSrvr & """ to=""" & System.Security.SecurityElement.Escape(Msg.From.ToString()) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(CType(oDomDoc.getElementsByTagName("message/received").item(0), IXMLDOMElement).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
+                        Dim strreceipt As String = ChatSuccessReceiptXml(txtUserID.Text & UseSrvr, Msg.From.ToString(), CType(oDomDoc.getElementsByTagName("message/received").item(0), IXMLDOMElement).attributes.item(2).text)
                         xmpp.Send(strreceipt)
                     Catch ex As Exception
 
@@ -114,7 +114,7 @@ Partial Public Class FrmODBC
                     Exit Function
                 End If
             Else
-                Dim strreceipt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString()) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id) & "'></received></message>"
+                Dim strreceipt As String = DisplayedReceiptXml(txtUserID.Text & UseSrvr, Msg.From.ToString(), Msg.Id)
                 xmpp.Send(strreceipt)
                 If Msg.Id Is Nothing Then ' an acknowledgement carries no Id: no repeat check
                 ElseIf Not ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Replace(Msg.Id, "'", "''") & "'") Then

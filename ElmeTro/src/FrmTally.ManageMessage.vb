@@ -25,7 +25,7 @@ Partial Public Class FrmTally
                         Dim xDom As New MSXML2.DOMDocument30Class()
                         xDom.async = False
                         xDom.loadXML(Msg.ToString())
-                        Dim sndrcpt As String = "<message from=""" & txtUserID.Text & (UseSrvr & """ to=""" & System.Security.SecurityElement.Escape(Msg.From.ToString) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(xDom.getElementsByTagName("message/received").item(0).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>")
+                        Dim sndrcpt As String = ChatSuccessReceiptXml(txtUserID.Text & UseSrvr, Msg.From.ToString, xDom.getElementsByTagName("message/received").item(0).attributes.item(2).text)
                         xmpp.Send(sndrcpt)
                     Catch ex As Exception
 
@@ -34,8 +34,7 @@ Partial Public Class FrmTally
                 End If
             Else
                 Try
-                    Dim sndrcpt As String = "<message from='" & txtUserID.Text & UseSrvr & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id)
-                    xmpp.Send(sndrcpt & "'></received></message>")
+                    xmpp.Send(DisplayedReceiptXml(txtUserID.Text & UseSrvr, Msg.From.ToString, Msg.Id))
                     If Not Msg.Id Is Nothing Then
                         If ObjConMod.ExecuteScalar("Select msgid from [" & txtUserID.Text & "] where msgid='" & Msg.Id.Replace("'", "''") & "'") = False Then
                             objConMod.ExecuteNonQuery("Insert into [" & txtUserID.Text & "](msgid,transid) values('" & Msg.Id.Replace("'", "''") & "','" & Msg.Id.Replace("'", "''") & "')")

@@ -130,7 +130,7 @@ Partial Public Class FrmURL
                         xmlDom.loadXML(Msg.ToString)
                         ' attributes.item(2) is the id, relying on the receipt attribute order
                         ' xmlns, type, id that is built further down.
-                        Dim outMessage As String = "<message from=""" & System.Security.SecurityElement.Escape(txtUserID.Text & [UseSrvr]) & """ to=""" & System.Security.SecurityElement.Escape(Msg.From.ToString) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(xmlDom.getElementsByTagName("message/received").item(0).attributes.item(2).text) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
+                        Dim outMessage As String = ChatSuccessReceiptXml(txtUserID.Text & [UseSrvr], Msg.From.ToString, xmlDom.getElementsByTagName("message/received").item(0).attributes.item(2).text)
                         xmpp.Send(outMessage)
                     Catch ex As Exception
                     End Try
@@ -139,7 +139,7 @@ Partial Public Class FrmURL
             Else
                 ' Every message with a body is acknowledged before the duplicate check, so a
                 ' repeated message is still acknowledged.
-                Dim outMessage As String = "<message from='" & System.Security.SecurityElement.Escape(txtUserID.Text & [UseSrvr]) & "' to='" & System.Security.SecurityElement.Escape(Msg.From.ToString) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(Msg.Id) & "'></received></message>"
+                Dim outMessage As String = DisplayedReceiptXml(txtUserID.Text & [UseSrvr], Msg.From.ToString, Msg.Id)
                 xmpp.Send(outMessage)
                 ' The per-user table records each message Id once; a second arrival with the same
                 ' Id stops here. A message without an Id (an acknowledgement) is not checked.

@@ -315,4 +315,14 @@ Partial Module ObjConMod
         End If
     End Function
 
+    ''' <summary>The "displayed" receipt for an incoming message, every value XML-escaped.</summary>
+    Friend Function DisplayedReceiptXml(ByVal fromJid As String, ByVal toJid As String, ByVal id As String) As String
+        Return "<message from='" & System.Security.SecurityElement.Escape(fromJid) & "' to='" & System.Security.SecurityElement.Escape(toJid) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(id) & "'></received></message>"
+    End Function
+
+    ''' <summary>The "chatsuccess" reply to a displayed receipt, every value XML-escaped.</summary>
+    Friend Function ChatSuccessReceiptXml(ByVal fromJid As String, ByVal toJid As String, ByVal id As String) As String
+        Return "<message from=""" & System.Security.SecurityElement.Escape(fromJid) & """ to=""" & System.Security.SecurityElement.Escape(toJid) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(id) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
+    End Function
+
 End Module
