@@ -88,7 +88,7 @@ Partial Public Class FrmBusy
                         For intCount1 = 0 To jsonSON.SelectToken("validIMEIList").Count - 1
                             ' The serial must equal one entry of the validIMEI list. The first such
                             ' entry wins.
-                            If Array.Exists(jsonSON.SelectToken("validIMEIList")(intCount1).SelectToken("validIMEI").ToString().Replace("[", "").Replace("]", "").Replace("""", "").Split(","c), Function(s) s.Trim = strBSOItems(I).Trim) Then
+                            If Array.IndexOf(ValidImeis(jsonSON.SelectToken("validIMEIList")(intCount1)), strBSOItems(I).Trim) >= 0 Then
                                 Me.UpdateLabelText("Validating IMEI " & strBSOItems(I))
                                 ' The row's first column is replaced by the matched skuCode, so
                                 ' the sort at the end orders rows by SKU.

@@ -103,11 +103,10 @@ Partial Public Class FrmBusy
                             .Cell(RowIndx, 6).Text = "Party Name"
                             .Cell(RowIndx, 7).Text = "Status"
                             For I = 0 To obj.SelectToken("validIMEIList").Count - 1
-                                ' validIMEI arrives as JSON array text. Stripping brackets and
-                                ' quotes and splitting on commas gives one grid row per IMEI, and
-                                ' every row shares the entry's skuCode and partyCode.
-                                Str = obj.SelectToken("validIMEIList")(I).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "")
-                                Txt = Str.Split(",")
+                                ' validIMEI arrives as JSON array text. ValidImeis gives one grid
+                                ' row per IMEI, and every row shares the entry's skuCode and
+                                ' partyCode.
+                                Txt = ValidImeis(obj.SelectToken("validIMEIList")(I))
                                 For j = 0 To Txt.Length - 1
                                     RowIndx += 1
                                     .Cell(RowIndx, 0).Text = RowIndx

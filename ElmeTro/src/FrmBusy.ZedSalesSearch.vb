@@ -218,7 +218,7 @@ Partial Public Class FrmBusy
                         .Cell(m, 3).Text = "In Stock of"
                         For o = 0 To jObjItem.SelectToken("validIMEIList").Count - 1
                             Dim s() As String
-                            s = jObjItem.SelectToken("validIMEIList")(o).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "").Split(",")
+                            s = ValidImeis(jObjItem.SelectToken("validIMEIList")(o))
                             For i = 0 To s.Length - 1
                                 m = m + 1
                                 .Cell(m, 0).Text = m

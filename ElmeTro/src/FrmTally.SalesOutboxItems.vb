@@ -100,7 +100,7 @@ Partial Public Class FrmTally
                         ' Exit For leaves v on the matching entry, and 118, 132 and 159 read that
                         ' same entry. The serial must equal one entry of the validIMEI list to count as valid.
                         For v = 0 To jsonResponse.SelectToken("validIMEIList").Count - 1
-                            If Array.Exists(jsonResponse.SelectToken("validIMEIList")(v).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "").Split(","c), Function(s) s.Trim = WordArr(i).Trim) Then
+                            If Array.IndexOf(ValidImeis(jsonResponse.SelectToken("validIMEIList")(v)), WordArr(i).Trim) >= 0 Then
                                 UpdateLabelText("Validating IMEI " + WordArr(i))
                                 LvZedSalesOutbox.Items(lviDetail(i).Index).Text = jsonResponse.SelectToken("validIMEIList")(v).SelectToken("skuCode").ToString.Replace("""", "").Trim
                                 lviDetail(i).SubItems.Add(jsonResponse.SelectToken("validIMEIList")(v).SelectToken("skuCode").ToString.Replace("""", "").Trim)

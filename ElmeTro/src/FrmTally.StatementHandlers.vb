@@ -85,11 +85,9 @@ Partial Public Class FrmTally
                             .Cell(m, 6).Text = "Party Name"
                             .Cell(m, 7).Text = "Status"
                             ' Each valid entry holds a validIMEI array with its skuCode and
-                            ' partyCode. Removing brackets and quotes turns ["a","b"] into the
-                            ' list a,b.
+                            ' partyCode. ValidImeis turns ["a","b"] into the IMEIs a and b.
                             For i = 0 To objJson.SelectToken("validIMEIList").Count - 1
-                                Dim arrText As String = objJson.SelectToken("validIMEIList")(i).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "")
-                                Dim arrImeis() As String = arrText.Split(",")
+                                Dim arrImeis() As String = ValidImeis(objJson.SelectToken("validIMEIList")(i))
                                 For j As Integer = 0 To arrImeis.Length - 1
                                     m = m + 1
                                     .Cell(m, 0).Text = m

@@ -241,8 +241,7 @@ Partial Public Class FrmTally
                         For s As Integer = 0 To JsonObject.SelectToken("validIMEIList").Count - 1
                             ' One entry can hold several IMEIs. They are split on commas, and each
                             ' row repeats the same skuCode and partyCode.
-                            Dim ImeiNo As String = JsonObject.SelectToken("validIMEIList")(s).SelectToken("validIMEI").ToString().Replace("[", "").Replace("]", "").Replace("""", "")
-                            Dim ImeiSplit() As String = ImeiNo.Split(",")
+                            Dim ImeiSplit() As String = ValidImeis(JsonObject.SelectToken("validIMEIList")(s))
                             For r As Integer = 0 To ImeiSplit.Length - 1
                                 Count = Count + 1
                                 .Cell(Count, 0).Text = Count

@@ -566,4 +566,9 @@ Partial Module ObjConMod
         End Try
     End Function
 
+    ''' <summary>The IMEIs of one validIMEIList entry: its validIMEI array text without brackets and quotes, split on commas, each trimmed.</summary>
+    Friend Function ValidImeis(ByVal entry As Newtonsoft.Json.Linq.JToken) As String()
+        Return Array.ConvertAll(entry.SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "").Split(","c), Function(x) x.Trim)
+    End Function
+
 End Module
