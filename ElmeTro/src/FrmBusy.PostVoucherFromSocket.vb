@@ -53,7 +53,7 @@ Partial Public Class FrmBusy
             descstr = json.SelectToken("message").ToString.Replace("""", "")
 
             msgstr = msgstr.Replace("""id""", """msgid""")
-            msgstr = msgstr.Replace("""msgid"": " + json.SelectToken("id").ToString(Newtonsoft.Json.Formatting.None), """msgid"": " + json.SelectToken("id").ToString(Newtonsoft.Json.Formatting.None).Replace(json.SelectToken("id").ToString.Replace("""", ""), vnewid))
+            msgstr = ReplacePropertyValue(msgstr, "msgid", json.SelectToken("id"), vnewid)
             msgstr = msgstr.Replace(json.SelectToken("apikey").ToString.Replace("""", ""), apikey)
             outMessage = msgstr
 

@@ -33,9 +33,9 @@ Partial Public Class FrmTally
             End If
             Dim msgid As String = txtUserID.Text & json.SelectToken("to").ToString.Replace("""", "") & json.SelectToken("id").ToString.Replace("""", "")
             Dim outMessage As String = json.ToString.Replace("~", "ÿ").Replace("||", "þ")
-            outMessage = outMessage.Replace("""to"": " & json.SelectToken("to").ToString(Newtonsoft.Json.Formatting.None), """to"": " & json.SelectToken("to").ToString(Newtonsoft.Json.Formatting.None).Replace(json.SelectToken("to").ToString.Replace("""", ""), LedgerName))
+            outMessage = ReplacePropertyValue(outMessage, "to", json.SelectToken("to"), LedgerName)
             outMessage = outMessage.Replace("""id""", """msgid""")
-            outMessage = outMessage.Replace("""msgid"": " & json.SelectToken("id").ToString(Newtonsoft.Json.Formatting.None), """msgid"": " & json.SelectToken("id").ToString(Newtonsoft.Json.Formatting.None).Replace(json.SelectToken("id").ToString.Replace("""", ""), msgid))
+            outMessage = ReplacePropertyValue(outMessage, "msgid", json.SelectToken("id"), msgid)
             outMessage = outMessage.Replace(json.SelectToken("apikey").ToString.Replace("""", ""), apiKey)
 
             Me.outMessage = outMessage

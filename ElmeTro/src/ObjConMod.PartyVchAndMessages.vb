@@ -325,4 +325,10 @@ Partial Module ObjConMod
         Return "<message from=""" & System.Security.SecurityElement.Escape(fromJid) & """ to=""" & System.Security.SecurityElement.Escape(toJid) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(id) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
     End Function
 
+    ''' <summary>In JSON text from JToken.ToString ("name": value), swaps the raw value of property name for newText there only.</summary>
+    Friend Function ReplacePropertyValue(ByVal jsonText As String, ByVal name As String, ByVal value As Newtonsoft.Json.Linq.JToken, ByVal newText As String) As String
+        Dim raw As String = value.ToString(Newtonsoft.Json.Formatting.None)
+        Return jsonText.Replace("""" & name & """: " & raw, """" & name & """: " & raw.Replace(value.ToString.Replace("""", ""), newText))
+    End Function
+
 End Module
