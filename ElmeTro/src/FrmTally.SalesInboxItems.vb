@@ -79,21 +79,13 @@ Partial Public Class FrmTally
                     ' The "*Ledger*" prefix looks up the purchase ledger mapped to this party
                     ' item, separate from the item mapping above.
                     s1 = ObjConMod.GetItemName("*Ledger*" & items(i).ToString(), txtUserID.Text, LvVoucherInbox.SelectedItems(ItemNo).SubItems(1).Text.Replace("&&", "&"))
-                    If s = "" Then
-                        Dim drr() As Data.DataRow = dtItems.Select("$Name='" + Replace(items(i).ToString(), "'", "''") + "'")
-                        Try
-                            s2 = drr(0)(2).ToString()
-                        Catch ex As Exception
-                            s2 = ""
-                        End Try
-                        R(1) = items(i).ToString()
-                    Else
-                        ' A mapped name missing from the stock items gives no base unit.
-                        ' Column 2 of dtItems is $BaseUnits.
-                        Dim drr() As Data.DataRow = dtItems.Select("$Name='" + Replace(s, "'", "''") + "'")
-                        If drr.Length > 0 Then s2 = drr(0)(2).ToString()
-                        R(1) = s
-                    End If
+                    ' The mapped name, or the party's own name when there is no mapping, is
+                    ' looked up in the stock items; a name missing there gives no base unit.
+                    ' Column 2 of dtItems is $BaseUnits.
+                    Dim itemName As String = If(s = "", items(i).ToString(), s)
+                    Dim drr() As Data.DataRow = dtItems.Select("$Name='" & EscapeFilterValue(itemName) & "'")
+                    If drr.Length > 0 Then s2 = drr(0)(2).ToString()
+                    R(1) = itemName
                     Try
                         ' Shorter quantity or rate lists give blank cells instead of ending the
                         ' row. Amounts have no such guard and need one entry per item.
