@@ -62,21 +62,9 @@ Partial Public Class FrmTally
                     ' The search text has quotes removed, as the stored row text does; no check
                     ' runs for the very first row.
                     strTransactionID = (strTransactionID & "").Replace("""", "")
-                    ' Only a row whose whole transaction ID matches the searched text counts as a
-                    ' duplicate, and then the new row is skipped.
-                    Dim _ItemFind As ListViewItem = Nothing
-                    For Each _Itm As ListViewItem In LvVoucherInbox.Items
-                        If String.Equals(_Itm.Text, strTransactionID, StringComparison.OrdinalIgnoreCase) Then
-                            _ItemFind = _Itm
-                            Exit For
-                        End If
-                    Next
-
-                    If Not _ItemFind Is Nothing Then
-                        Exit Sub
-                    Else
-                        _ItemFind = Nothing
-                    End If
+                    ' Only a row whose whole transaction ID matches the searched text, ignoring
+                    ' case, counts as a duplicate, and then the new row is skipped.
+                    If LvVoucherInbox.FindItemWithText(strTransactionID, False, 0, False) IsNot Nothing Then Exit Sub
                 End If
 
                 Dim lItm(1) As ListViewItem
