@@ -85,13 +85,9 @@ Partial Public Class FrmTally
                     ' The search runs before this row's serial is added at 103, so it can only
                     ' match rows already listed. Only the IMEI column of each row is compared, and
                     ' the whole serial must match.
-                    Dim item1 As ListViewItem = Nothing
                     For Each prevItem As ListViewItem In LvZedSalesOutbox.Items
-                        If prevItem.SubItems.Count > 4 AndAlso prevItem.SubItems(4).Text = WordArr(i) Then item1 = prevItem
+                        If prevItem.SubItems.Count > 4 AndAlso prevItem.SubItems(4).Text = WordArr(i) Then IsDuplicate = True : Exit For
                     Next
-                    If item1 Is Nothing = False Then
-                        IsDuplicate = True
-                    End If
                     lviDetail(i).SubItems.Add(WordArr(i))
                     lviDetail(i).SubItems.Add(Qty)
                     Try
@@ -168,7 +164,6 @@ Partial Public Class FrmTally
 
                     .View = View.Details
                 Next
-IMEIrecordedExit:
 
                 .Visible = True
 
