@@ -54,29 +54,27 @@ Partial Public Class FrmTally
                         .Cell(Count, 3).Text = "SkuQty(SkuCode Wise)"
                         .Cell(Count, 4).Text = "IMEI NO"
                         For s As Integer = 0 To JsonObject.SelectToken("saleItemList").Count - 1
-                            For t As Integer = 0 To 0
-                                ' ToString keeps JSON quotes, so they are stripped before
-                                ' splitting on commas. Each IMEI gets its own row with a quantity
-                                ' of 1.
-                                Dim ImeiNo As String = JsonObject.SelectToken("saleItemList")(s).SelectToken("imei").ToString().Replace("""", "")
-                                Dim ImeiSplit() As String = ImeiNo.Split(",")
-                                For r As Integer = 0 To ImeiSplit.Length - 1
-                                    Count = Count + 1
-                                    .Cell(Count, 0).Text = Count
-                                    .Cell(Count, 1).Text = txtZedInvoiceNo.Text.Replace("""", "").Replace("[", "").Replace("]", "").Trim
-                                    ' Brackets and quotes from the JSON text are removed. A
-                                    ' skuCode of X1 with skuQty 3 shows as "X1( Qty : 3)".
-                                    .Cell(Count, 2).Text = JsonObject.SelectToken("saleItemList")(s).SelectToken("skuCode").ToString().Replace("""", "").Replace("[", "").Replace("]", "").Trim & "( Qty : " & JsonObject.SelectToken("saleItemList")(s).SelectToken("skuQty").ToString().Replace("""", "").Replace("[", "").Replace("]", "").Trim & ")"
-                                    .Cell(Count, 3).Text = "1"
-                                    .Cell(Count, 4).Text = ImeiSplit(r).ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
-                                    ' Each result fills the current blank row and then appends a
-                                    ' new one, so the grid always ends with one empty row.
-                                    .Rows += 1
-                                    ' This reports the grid's row count, which includes the header
-                                    ' and the trailing blank row, so it reads two more than the
-                                    ' items loaded.
-                                    UpdateLabelText(.Rows & " Items Loaded.")
-                                Next
+                            ' ToString keeps JSON quotes, so they are stripped before
+                            ' splitting on commas. Each IMEI gets its own row with a quantity
+                            ' of 1.
+                            Dim ImeiNo As String = JsonObject.SelectToken("saleItemList")(s).SelectToken("imei").ToString().Replace("""", "")
+                            Dim ImeiSplit() As String = ImeiNo.Split(",")
+                            For r As Integer = 0 To ImeiSplit.Length - 1
+                                Count = Count + 1
+                                .Cell(Count, 0).Text = Count
+                                .Cell(Count, 1).Text = txtZedInvoiceNo.Text.Replace("""", "").Replace("[", "").Replace("]", "").Trim
+                                ' Brackets and quotes from the JSON text are removed. A
+                                ' skuCode of X1 with skuQty 3 shows as "X1( Qty : 3)".
+                                .Cell(Count, 2).Text = JsonObject.SelectToken("saleItemList")(s).SelectToken("skuCode").ToString().Replace("""", "").Replace("[", "").Replace("]", "").Trim & "( Qty : " & JsonObject.SelectToken("saleItemList")(s).SelectToken("skuQty").ToString().Replace("""", "").Replace("[", "").Replace("]", "").Trim & ")"
+                                .Cell(Count, 3).Text = "1"
+                                .Cell(Count, 4).Text = ImeiSplit(r).ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
+                                ' Each result fills the current blank row and then appends a
+                                ' new one, so the grid always ends with one empty row.
+                                .Rows += 1
+                                ' This reports the grid's row count, which includes the header
+                                ' and the trailing blank row, so it reads two more than the
+                                ' items loaded.
+                                UpdateLabelText(.Rows & " Items Loaded.")
                             Next
                         Next
                     Else
