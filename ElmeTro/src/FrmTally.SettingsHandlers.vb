@@ -27,7 +27,7 @@ Partial Public Class FrmTally
                 ' Only the first row with this UserID is updated. When none match, success is
                 ' still shown, but the local table and the IP and port boxes keep their old
                 ' values.
-                Dim dt As DataRow() = ObjConMod.DtOnlineCompany.Select("UserID='" & txtUserID.Text.Replace("'", "''") & "'")
+                Dim dt As DataRow() = ObjConMod.DtOnlineCompany.Select("UserID='" & EscapeFilterValue(txtUserID.Text) & "'")
                 If dt.Length > 0 Then
                     ObjConMod.DtOnlineCompany.Rows(ObjConMod.DtOnlineCompany.Rows.IndexOf(dt(0)))("IpAdd") = txtNewIp.Text
                     ' Stores the same rounded port text that was sent to the service.
