@@ -85,13 +85,9 @@ Partial Public Class FrmTally
                     ' The search runs before this row's serial is added at 103, so it can only
                     ' match rows already listed. Only the IMEI column of each row is compared, and
                     ' the whole serial must match.
-                    Dim item1 As ListViewItem = Nothing
                     For Each prevItem As ListViewItem In LvZedSalesOutbox.Items
-                        If prevItem.SubItems.Count > 4 AndAlso prevItem.SubItems(4).Text = WordArr(i) Then item1 = prevItem
+                        If prevItem.SubItems.Count > 4 AndAlso prevItem.SubItems(4).Text = WordArr(i) Then IsDuplicate = True : Exit For
                     Next
-                    If item1 Is Nothing = False Then
-                        IsDuplicate = True
-                    End If
                     lviDetail(i).SubItems.Add(WordArr(i))
                     lviDetail(i).SubItems.Add(Qty)
                     Try
@@ -100,7 +96,7 @@ Partial Public Class FrmTally
                         ' Exit For leaves v on the matching entry, and 118, 132 and 159 read that
                         ' same entry. The serial must equal one entry of the validIMEI list to count as valid.
                         For v = 0 To jsonResponse.SelectToken("validIMEIList").Count - 1
-                            If Array.Exists(jsonResponse.SelectToken("validIMEIList")(v).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "").Split(","c), Function(s) s.Trim = WordArr(i).Trim) Then
+                            If Array.IndexOf(ValidImeis(jsonResponse.SelectToken("validIMEIList")(v)), WordArr(i).Trim) >= 0 Then
                                 UpdateLabelText("Validating IMEI " + WordArr(i))
                                 LvZedSalesOutbox.Items(lviDetail(i).Index).Text = jsonResponse.SelectToken("validIMEIList")(v).SelectToken("skuCode").ToString.Replace("""", "").Trim
                                 lviDetail(i).SubItems.Add(jsonResponse.SelectToken("validIMEIList")(v).SelectToken("skuCode").ToString.Replace("""", "").Trim)
@@ -168,7 +164,6 @@ Partial Public Class FrmTally
 
                     .View = View.Details
                 Next
-IMEIrecordedExit:
 
                 .Visible = True
 

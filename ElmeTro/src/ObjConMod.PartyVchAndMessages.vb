@@ -315,4 +315,20 @@ Partial Module ObjConMod
         End If
     End Function
 
+    ''' <summary>The "displayed" receipt for an incoming message, every value XML-escaped.</summary>
+    Friend Function DisplayedReceiptXml(ByVal fromJid As String, ByVal toJid As String, ByVal id As String) As String
+        Return "<message from='" & System.Security.SecurityElement.Escape(fromJid) & "' to='" & System.Security.SecurityElement.Escape(toJid) & "'><received xmlns='urn:xmpp:receipts' type='displayed' id='" & System.Security.SecurityElement.Escape(id) & "'></received></message>"
+    End Function
+
+    ''' <summary>The "chatsuccess" reply to a displayed receipt, every value XML-escaped.</summary>
+    Friend Function ChatSuccessReceiptXml(ByVal fromJid As String, ByVal toJid As String, ByVal id As String) As String
+        Return "<message from=""" & System.Security.SecurityElement.Escape(fromJid) & """ to=""" & System.Security.SecurityElement.Escape(toJid) & """ type=""chatsuccess"" id=""" & System.Security.SecurityElement.Escape(id) & """><received xmlns=""urn:xmpp:receipts""></received></message>"
+    End Function
+
+    ''' <summary>In JSON text from JToken.ToString ("name": value), swaps the raw value of property name for newText there only.</summary>
+    Friend Function ReplacePropertyValue(ByVal jsonText As String, ByVal name As String, ByVal value As Newtonsoft.Json.Linq.JToken, ByVal newText As String) As String
+        Dim raw As String = value.ToString(Newtonsoft.Json.Formatting.None)
+        Return jsonText.Replace("""" & name & """: " & raw, """" & name & """: " & raw.Replace(value.ToString.Replace("""", ""), newText))
+    End Function
+
 End Module
