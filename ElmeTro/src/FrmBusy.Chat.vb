@@ -380,31 +380,32 @@ Partial Public Class FrmBusy
 
         End Try
     End Sub
+    ''' <summary>Rewrites the user's notification file without the lines whose first ø field matches the selected notification, ignoring case and double quotes.</summary>
+    Private Sub RemoveSelectedNotificationFromFile()
+        ' Every line is encrypted with ShKey. Blank lines are dropped, and each kept line is
+        ' written after a line break, so the file starts with a blank line that reading skips.
+        ' A line that fails to decrypt throws to the caller, after the reader is closed.
+        Dim fln As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "notification.txt"
+        If Not File.Exists(fln) Then Return
+        Dim kept As String = ""
+        Using rdr As New StreamReader(fln)
+            While rdr.Peek <> -1
+                Dim ln As String = rdr.ReadLine()
+                If ln.Trim <> "" Then
+                    Dim first As String = DecryptWithKey(ln, ShKey).Split("ø"c)(0).ToLower.Replace("""", "")
+                    If LvNotification.SelectedItems.Count = 0 OrElse first <> LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "") Then kept &= vbCrLf & ln
+                End If
+            End While
+        End Using
+        ' File.WriteAllText writes UTF-8 without a BOM, as New StreamWriter(path) did.
+        File.WriteAllText(fln, kept)
+    End Sub
+
     Private Sub LvNotification_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles LvNotification.KeyDown
         Try
             If e.KeyCode = Keys.Delete Then
                 If LvNotification.SelectedItems.Count = 1 Then
-                    ' The file is rebuilt without every line whose first ø field matches the
-                    ' selected item. The match ignores case and double quotes. Blank lines are
-                    ' dropped, and the rewritten file starts with a new line.
-                    Dim filename As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "notification.txt"
-                    If File.Exists(filename) Then
-                        Dim sr As New StreamReader(filename)
-                        Dim content As String = ""
-                        While sr.Peek <> -1
-                            Dim ln As String = sr.ReadLine
-                            If ln.Trim <> "" Then
-                                Dim Msg As String() = ObjConMod.DecryptWithKey(ln, ShKey).Split("ø")
-                                If Not (Msg(0).ToString.ToLower.Replace("""", "") = LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "")) Then
-                                    content = content + vbNewLine + ln
-                                End If
-                            End If
-                        End While
-                        sr.Close()
-                        Dim sw As New StreamWriter(filename)
-                        sw.Write(content)
-                        sw.Close()
-                    End If
+                    RemoveSelectedNotificationFromFile()
                     ' The list item is removed even when the notification file does not exist.
                     LvNotification.Items.Remove(LvNotification.Items(LvNotification.SelectedItems(0).Index))
                 End If

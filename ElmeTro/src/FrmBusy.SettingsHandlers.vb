@@ -73,39 +73,7 @@ Partial Public Class FrmBusy
 
                 MsgBox("You have successfully connected " & LvNotification.SelectedItems(0).SubItems(1).Text & " as your ElmeTro Partner.")
 
-                Dim FLname As String
-                Dim readString As String
-                Dim writeString As String
-                Dim objReader As StreamReader
-                Dim objWriter As StreamWriter
-                Dim MAlerts() As String
-                ' There is one notification file per user ID, and each line is encrypted with
-                ' ShKey. After decryption the fields are split on "ø". Every line whose first
-                ' field matches the selected item, ignoring case and double quotes, is dropped,
-                ' and the rest are rewritten. The rewrite starts with a blank line, which the
-                ' blank-line check skips on the next read.
-                FLname = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "notification.txt"
-                If File.Exists(FLname) Then
-                    objReader = New StreamReader(FLname)
-                    Try
-                    writeString = ""
-                    Do While objReader.Peek <> -1
-                        readString = objReader.ReadLine()
-                        If (readString.Trim <> "") Then
-                            MAlerts = ObjConMod.DecryptWithKey(readString, ShKey).Split("ø")
-                            If MAlerts(0).ToString.ToLower.Replace("""", "") <> LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "") Then
-                                writeString = writeString & vbCrLf & readString
-                            End If
-                        End If
-                    Loop
-                    Finally
-                    ' The reader must be closed before a writer opens the same file.
-                    objReader.Close()
-                    End Try
-                    objWriter = New StreamWriter(FLname)
-                    objWriter.Write(writeString)
-                    objWriter.Close()
-                End If
+                RemoveSelectedNotificationFromFile()
 
                 ' This removal must stay last because every earlier step reads SelectedItems(0).
                 LvNotification.Items.Remove(LvNotification.Items(LvNotification.SelectedItems(0).Index))
@@ -135,33 +103,7 @@ Partial Public Class FrmBusy
                 xmpp.SendMyPresence()
                 MsgBox("You have rejected request of " & LvNotification.SelectedItems(0).SubItems(1).Text & " to add as your ElmeTro Partner.")
 
-                Dim FLname As String
-                Dim readString As String
-                Dim writeString As String
-                Dim objReader As StreamReader
-                Dim objWriter As StreamWriter
-                Dim MAlerts() As String
-                FLname = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "notification.txt"
-                If File.Exists(FLname) Then
-                    objReader = New StreamReader(FLname)
-                    Try
-                    writeString = ""
-                    Do While objReader.Peek <> -1
-                        readString = objReader.ReadLine()
-                        If (readString.Trim <> "") Then
-                            MAlerts = ObjConMod.DecryptWithKey(readString, ShKey).Split("ø")
-                            If MAlerts(0).ToString.ToLower.Replace("""", "") <> LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "") Then
-                                writeString = writeString & vbCrLf & readString
-                            End If
-                        End If
-                    Loop
-                    Finally
-                    objReader.Close()
-                    End Try
-                    objWriter = New StreamWriter(FLname)
-                    objWriter.Write(writeString)
-                    objWriter.Close()
-                End If
+                RemoveSelectedNotificationFromFile()
 
                 LvNotification.Items.Remove(LvNotification.Items(LvNotification.SelectedItems(0).Index))
                 LvNotification.Enabled = True

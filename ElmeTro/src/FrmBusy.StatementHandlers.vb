@@ -243,37 +243,7 @@ Partial Public Class FrmBusy
                 If xmpp.Authenticated = True Then
                     SendXmppMessage(outMessage, xmpp, New agsXMPP.Jid(txtUserID.Text & UseSrvr), New agsXMPP.Jid(JidRecv), "Notification")
                     MsgBox("Sent Successfully")
-                    Dim fln As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "notification.txt"
-                    If File.Exists(fln) Then
-                        Dim SaveLines As String = ""
-                        Using rdr As New StreamReader(fln)
-                        Dim ReadText As String
-                        Dim ptr As Integer
-                        Dim Words() As String
-                        ' Every saved line is encrypted with ShKey. A line is kept unless its
-                        ' first "ø" field matches the selected notification, compared
-                        ' case-insensitively with quotes removed.
-                        While rdr.Peek <> -1
-                            ReadText = rdr.ReadLine()
-                            If Not ReadText.Trim = "" Then
-                                Words = DecryptWithKey(ReadText, ShKey).Split("ø")
-                                If LvNotification.SelectedItems.Count = 0 OrElse Not Words(0).ToString.ToLower.Replace("""", "") = LvNotification.SelectedItems(0).Text.ToLower.Replace("""", "") Then
-                                    ' Each kept line is prefixed with a line break, so the file
-                                    ' begins with a blank line. Reading skips blank lines, which
-                                    ' absorbs it.
-                                    SaveLines &= vbCrLf & ReadText
-                                End If
-                            End If
-                        End While
-                        End Using
-
-                        ' StreamWriter without append overwrites the file with only the kept
-                        ' lines.
-                        Dim Sw As New StreamWriter(fln)
-                        Sw.Write(SaveLines)
-                        Sw.Close()
-
-                    End If
+                    RemoveSelectedNotificationFromFile()
                     If LvNotification.SelectedItems.Count > 0 Then LvNotification.Items.Remove(LvNotification.Items(LvNotification.SelectedItems(0).Index))
                     LvNotification.Enabled = True
                     pnlLedgerPeriod.Visible = False
