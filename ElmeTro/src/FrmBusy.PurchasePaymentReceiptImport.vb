@@ -429,68 +429,28 @@ Partial Public Class FrmBusy
 
 
     ''' <summary>
-    ''' Enter moves focus on with a Tab and saves the day count for this user under the user ID plus
-    ''' "svdays". OpenSubKey returns Nothing when the key does not exist, and SetValue then throws.
+    ''' The look-back days of sales (svdays) and payment (pvdays) vouchers are kept in the registry
+    ''' under the user ID: Enter moves on and saves, leaving the field saves, only digits and
+    ''' backspace can be typed.
     ''' </summary>
-    Private Sub txtSalesVoucherDays_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtSalesVoucherDays.KeyDown
+    Private Sub txtVoucherDays_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtSalesVoucherDays.KeyDown, txtPaymentVoucherDays.KeyDown
         If e.KeyCode = Keys.Enter Then
             SendKeys.Send(vbTab)
-            regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
-            ' Val gives 0 for an empty box, so clearing the field saves 0.
-            regKey.SetValue(txtUserID.Text + "svdays", Val(txtSalesVoucherDays.Text))
+            txtVoucherDays_LostFocus(sender, e)
         End If
+    End Sub
+
+    Private Sub txtVoucherDays_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSalesVoucherDays.KeyPress, txtPaymentVoucherDays.KeyPress
+        e.Handled = Not (Asc(e.KeyChar) = 8 OrElse (Asc(e.KeyChar) >= 48 And Asc(e.KeyChar) <= 57))
     End Sub
 
     ''' <summary>
-    ''' Only backspace (8) and the digits 48–57 get through, so the saved value is a whole number of
-    ''' days.
+    ''' OpenSubKey returns Nothing when the key does not exist, and SetValue then throws. Val gives 0
+    ''' for an empty box, so clearing the field saves 0.
     ''' </summary>
-    Private Sub txtSalesVoucherDays_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSalesVoucherDays.KeyPress
-        If Asc(e.KeyChar) = 8 Then
-            'no action, allow to pass 
-        ElseIf Asc(e.KeyChar) >= 48 And Asc(e.KeyChar) <= 57 Then
-            e.Handled = False
-        Else
-            e.Handled = True
-            Exit Sub
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' Opens the key for writing, as the sales-days handlers do, since other handlers close it.
-    ''' </summary>
-    Private Sub txtPaymentVoucherDays_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtPaymentVoucherDays.KeyDown
-        If e.KeyCode = Keys.Enter Then
-            SendKeys.Send(vbTab)
-            ' Saves the day count under the user ID plus "pvdays".
-            regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
-            regKey.SetValue(txtUserID.Text + "pvdays", Val(txtPaymentVoucherDays.Text))
-        End If
-    End Sub
-
-    Private Sub txtPaymentVoucherDays_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtPaymentVoucherDays.KeyPress
-        If Asc(e.KeyChar) = 8 Then
-            'no action, allow to pass 
-        ElseIf Asc(e.KeyChar) >= 48 And Asc(e.KeyChar) <= 57 Then
-            e.Handled = False
-        Else
-            e.Handled = True
-            Exit Sub
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' Leaving the field by any means also saves the value. After Enter this repeats the same
-    ''' write.
-    ''' </summary>
-    Private Sub txtSalesVoucherDays_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSalesVoucherDays.LostFocus
+    Private Sub txtVoucherDays_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSalesVoucherDays.LostFocus, txtPaymentVoucherDays.LostFocus
         regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
-        regKey.SetValue(txtUserID.Text + "svdays", Val(txtSalesVoucherDays.Text))
-    End Sub
-
-    Private Sub txtPaymentVoucherDays_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPaymentVoucherDays.LostFocus
-        regKey = Registry.CurrentUser.OpenSubKey(_RegPath, True)
-        regKey.SetValue(txtUserID.Text + "pvdays", Val(txtPaymentVoucherDays.Text))
+        regKey.SetValue(txtUserID.Text + If(sender Is txtSalesVoucherDays, "svdays", "pvdays"), Val(CType(sender, TextBox).Text))
     End Sub
 
     ''' <summary>
