@@ -53,109 +53,69 @@ Partial Public Class FrmBusy
             Next
             Dim IMEILst As String = "", Rslt As String
 
+            For ptr As Integer = 0 To ExactItemIMEIList.Length - 1
+                If ExactItemIMEIList(ptr) Is Nothing Then Exit For
+                IMEILst &= ExactItemIMEIList(ptr)
+            Next
+            ' "FAILED" skips the grid refresh, so the previous grid contents stay on screen.
+            Rslt = GetZedValidIMEI(AuthKey, ZedAccountID, IMEILst, ZedApiUrl)
+            If Rslt = "FAILED" Then
+                Exit Try
+            End If
             Try
-                Dim ptr As Integer = 0
-                For ptr = 0 To ExactItemIMEIList.Length - 1
-                    If ExactItemIMEIList(ptr) Is Nothing Then Exit For
-                    IMEILst &= ExactItemIMEIList(ptr)
-                Next
-                ' "FAILED" skips the grid refresh, so the previous grid contents stay on screen.
-                Rslt = GetZedValidIMEI(AuthKey, ZedAccountID, IMEILst, ZedApiUrl)
-                If Rslt = "FAILED" Then
-                    Exit Try
-                End If
-                Try
 
 
-                    Dim obj As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(Rslt)
-                    Dim I As Integer, j As Integer, Txt() As String, Str As String
-                    Dim RowIndx As Integer
-                    With gvZedItemDetail
-                        ' Row 0 is the header. Deleting row 1 repeatedly and then setting Rows = 2
-                        ' leaves the header plus one empty row, which the first result fills.
-                        For I = 1 To .Rows - 1
-                            .Row(1).Delete()
-                        Next
-                        .Rows = 2
-                        If Not IMEILst.Trim = "" Then
+                Dim obj As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(Rslt)
+                Dim I As Integer, j As Integer, Txt() As String, Str As String
+                Dim RowIndx As Integer
+                With gvZedItemDetail
+                    ' Row 0 is the header. Deleting row 1 repeatedly and then setting Rows = 2
+                    ' leaves the header plus one empty row, which the first result fills.
+                    For I = 1 To .Rows - 1
+                        .Row(1).Delete()
+                    Next
+                    .Rows = 2
+                    If Not IMEILst.Trim = "" Then
 
-                            .Cols = 8
-                            ' The widths add up to 131% of the grid (5 + 7 × 18), so the grid
-                            ' scrolls sideways. A 1000-wide grid gives 50 for Sno and 180 for each
-                            ' other column.
-                            .Column(0).Width = Val(.Width * 5 / 100)
-                            .Column(1).Width = Val(.Width * 18 / 100)
-                            .Column(2).Width = Val(.Width * 18 / 100)
-                            .Column(3).Width = Val(.Width * 18 / 100)
-                            .Column(4).Width = Val(.Width * 18 / 100)
-                            .Column(5).Width = Val(.Width * 18 / 100)
-                            .Column(6).Width = Val(.Width * 18 / 100)
-                            .Column(7).Width = Val(.Width * 18 / 100)
-
-
-                            RowIndx = 0
-                            .Cell(RowIndx, 0).Text = "Sno"
-                            .Cell(RowIndx, 1).Text = "IMEI No"
-                            .Cell(RowIndx, 2).Text = "SkuCode"
-                            .Cell(RowIndx, 3).Text = "In Stock of"
-                            .Cell(RowIndx, 4).Text = "Invoice No"
-                            .Cell(RowIndx, 5).Text = "Sale To Code"
-                            .Cell(RowIndx, 6).Text = "Party Name"
-                            .Cell(RowIndx, 7).Text = "Status"
-                            For I = 0 To obj.SelectToken("validIMEIList").Count - 1
-                                ' validIMEI arrives as JSON array text. Stripping brackets and
-                                ' quotes and splitting on commas gives one grid row per IMEI, and
-                                ' every row shares the entry's skuCode and partyCode.
-                                Str = obj.SelectToken("validIMEIList")(I).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "")
-                                Txt = Str.Split(",")
-                                For j = 0 To Txt.Length - 1
-                                    RowIndx += 1
-                                    .Cell(RowIndx, 0).Text = RowIndx
-                                    .Cell(RowIndx, 1).Text = Txt(j).Trim
-                                    .Cell(RowIndx, 2).Text = obj.SelectToken("validIMEIList")(I).SelectToken("skuCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
-                                    .Cell(RowIndx, 3).Text = obj.SelectToken("validIMEIList")(I).SelectToken("partyCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
-                                    Dim Index As Integer
-                                    ' A negative Index means the IMEI matched no voucher, so the
-                                    ' invoice, code and party cells are left blank.
-                                    FindValueInArry(ExactItemIMEIList, Txt(j).Trim, Index)
-                                    If Index >= 0 Then
-                                        .Cell(RowIndx, 4).Text = VoucherNo(Index)
-                                        .Cell(RowIndx, 5).Text = LedgerCode(Index)
-                                        .Cell(RowIndx, 6).Text = LedgerName(Index)
-                                    Else
-                                        .Cell(RowIndx, 4).Text = ""
-                                        .Cell(RowIndx, 5).Text = ""
-                                        .Cell(RowIndx, 6).Text = ""
-                                    End If
+                        .Cols = 8
+                        ' The widths add up to 131% of the grid (5 + 7 × 18), so the grid
+                        ' scrolls sideways. A 1000-wide grid gives 50 for Sno and 180 for each
+                        ' other column.
+                        .Column(0).Width = Val(.Width * 5 / 100)
+                        .Column(1).Width = Val(.Width * 18 / 100)
+                        .Column(2).Width = Val(.Width * 18 / 100)
+                        .Column(3).Width = Val(.Width * 18 / 100)
+                        .Column(4).Width = Val(.Width * 18 / 100)
+                        .Column(5).Width = Val(.Width * 18 / 100)
+                        .Column(6).Width = Val(.Width * 18 / 100)
+                        .Column(7).Width = Val(.Width * 18 / 100)
 
 
-                                    ' A partyCode equal to ZedSaleFromCode means the unit is still
-                                    ' in this account's stock, so it is shown as pending. Any
-                                    ' other holder is shown as not in stock.
-                                    If obj.SelectToken("validIMEIList")(I).SelectToken("partyCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim = ZedSaleFromCode Then
-                                        .Cell(RowIndx, 1).ForeColor = Color.LightGreen
-                                        .Cell(RowIndx, 7).Text = "Pending"
-                                    Else
-                                        .Cell(RowIndx, 1).ForeColor = Color.Orange
-                                        .Cell(RowIndx, 7).Text = "Not In your stock"
-                                    End If
-                                    ' Rows is raised after each fill, so there is always one spare
-                                    ' row for the next IMEI.
-                                    .Rows += 1
-                                    UpdateLabelText(.Rows & " Items Loaded.")
-                                Next
-                            Next
-                            ' Invalid IMEIs come as plain strings with no sku or holder. They are
-                            ' marked red but still counted as pending.
-                            For I = 0 To obj.SelectToken("invalidIMEIList").Count - 1
-                                Str = obj.SelectToken("invalidIMEIList")(I).ToString.Replace("""", "")
+                        RowIndx = 0
+                        .Cell(RowIndx, 0).Text = "Sno"
+                        .Cell(RowIndx, 1).Text = "IMEI No"
+                        .Cell(RowIndx, 2).Text = "SkuCode"
+                        .Cell(RowIndx, 3).Text = "In Stock of"
+                        .Cell(RowIndx, 4).Text = "Invoice No"
+                        .Cell(RowIndx, 5).Text = "Sale To Code"
+                        .Cell(RowIndx, 6).Text = "Party Name"
+                        .Cell(RowIndx, 7).Text = "Status"
+                        For I = 0 To obj.SelectToken("validIMEIList").Count - 1
+                            ' validIMEI arrives as JSON array text. Stripping brackets and
+                            ' quotes and splitting on commas gives one grid row per IMEI, and
+                            ' every row shares the entry's skuCode and partyCode.
+                            Str = obj.SelectToken("validIMEIList")(I).SelectToken("validIMEI").ToString.Replace("[", "").Replace("]", "").Replace("""", "")
+                            Txt = Str.Split(",")
+                            For j = 0 To Txt.Length - 1
                                 RowIndx += 1
                                 .Cell(RowIndx, 0).Text = RowIndx
-                                .Cell(RowIndx, 1).Text = Str
-                                .Cell(RowIndx, 2).Text = ""
-                                .Cell(RowIndx, 3).Text = ""
+                                .Cell(RowIndx, 1).Text = Txt(j).Trim
+                                .Cell(RowIndx, 2).Text = obj.SelectToken("validIMEIList")(I).SelectToken("skuCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
+                                .Cell(RowIndx, 3).Text = obj.SelectToken("validIMEIList")(I).SelectToken("partyCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
                                 Dim Index As Integer
-                                FindValueInArry(ExactItemIMEIList, Str.Replace("""", ""), Index)
+                                ' A negative Index means the IMEI matched no voucher, so the
+                                ' invoice, code and party cells are left blank.
+                                FindValueInArry(ExactItemIMEIList, Txt(j).Trim, Index)
                                 If Index >= 0 Then
                                     .Cell(RowIndx, 4).Text = VoucherNo(Index)
                                     .Cell(RowIndx, 5).Text = LedgerCode(Index)
@@ -165,27 +125,59 @@ Partial Public Class FrmBusy
                                     .Cell(RowIndx, 5).Text = ""
                                     .Cell(RowIndx, 6).Text = ""
                                 End If
-                                .Cell(RowIndx, 1).ForeColor = Color.Red
-                                .Cell(RowIndx, 7).Text = "Pending"
 
+
+                                ' A partyCode equal to ZedSaleFromCode means the unit is still
+                                ' in this account's stock, so it is shown as pending. Any
+                                ' other holder is shown as not in stock.
+                                If obj.SelectToken("validIMEIList")(I).SelectToken("partyCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim = ZedSaleFromCode Then
+                                    .Cell(RowIndx, 1).ForeColor = Color.LightGreen
+                                    .Cell(RowIndx, 7).Text = "Pending"
+                                Else
+                                    .Cell(RowIndx, 1).ForeColor = Color.Orange
+                                    .Cell(RowIndx, 7).Text = "Not In your stock"
+                                End If
+                                ' Rows is raised after each fill, so there is always one spare
+                                ' row for the next IMEI.
                                 .Rows += 1
                                 UpdateLabelText(.Rows & " Items Loaded.")
                             Next
-                            ' The invalid rows have already been added by this point, so this
-                            ' message appears above a grid that can still hold rows.
-                            If obj.SelectToken("validIMEIList").Count = 0 Then
-                                MsgBox("All IMEIs are invalid or not in Zed Sales system.")
+                        Next
+                        ' Invalid IMEIs come as plain strings with no sku or holder. They are
+                        ' marked red but still counted as pending.
+                        For I = 0 To obj.SelectToken("invalidIMEIList").Count - 1
+                            Str = obj.SelectToken("invalidIMEIList")(I).ToString.Replace("""", "")
+                            RowIndx += 1
+                            .Cell(RowIndx, 0).Text = RowIndx
+                            .Cell(RowIndx, 1).Text = Str
+                            .Cell(RowIndx, 2).Text = ""
+                            .Cell(RowIndx, 3).Text = ""
+                            Dim Index As Integer
+                            FindValueInArry(ExactItemIMEIList, Str.Replace("""", ""), Index)
+                            If Index >= 0 Then
+                                .Cell(RowIndx, 4).Text = VoucherNo(Index)
+                                .Cell(RowIndx, 5).Text = LedgerCode(Index)
+                                .Cell(RowIndx, 6).Text = LedgerName(Index)
+                            Else
+                                .Cell(RowIndx, 4).Text = ""
+                                .Cell(RowIndx, 5).Text = ""
+                                .Cell(RowIndx, 6).Text = ""
                             End If
-                        End If
-                    End With
-                Catch ex As Exception
-                    MsgBox("Data not available.")
-                End Try
+                            .Cell(RowIndx, 1).ForeColor = Color.Red
+                            .Cell(RowIndx, 7).Text = "Pending"
 
+                            .Rows += 1
+                            UpdateLabelText(.Rows & " Items Loaded.")
+                        Next
+                        ' The invalid rows have already been added by this point, so this
+                        ' message appears above a grid that can still hold rows.
+                        If obj.SelectToken("validIMEIList").Count = 0 Then
+                            MsgBox("All IMEIs are invalid or not in Zed Sales system.")
+                        End If
+                    End If
+                End With
             Catch ex As Exception
-                MsgBox(ex.Message)
-                UpdateLabelText("Load Failed")
-                Exit Sub
+                MsgBox("Data not available.")
             End Try
 
         Catch ex As Exception
