@@ -54,23 +54,21 @@ Partial Public Class FrmBusy
                         .Cell(m, 3).Text = "SkuQty(SkuCode Wise)"
                         .Cell(m, 4).Text = "IMEI NO"
                         For o = 0 To jObjItem.SelectToken("saleItemList").Count - 1
-                            For y = 0 To 0
-                                Dim s() As String
-                                ' The imei token is a JSON array. Quotes are stripped before the
-                                ' comma split, but brackets stay on the first and last parts and
-                                ' are removed per cell. For example, ["A","B"] gives two rows,
-                                ' each with quantity 1.
-                                s = jObjItem.SelectToken("saleItemList")(o).SelectToken("imei").ToString.Replace("""", "").Split(",")
-                                For i = 0 To s.Length - 1
-                                    m = m + 1
-                                    .Cell(m, 0).Text = m
-                                    .Cell(m, 1).Text = txtZedInvoiceNo.Text.Replace("""", "").Replace("[", "").Replace("]", "").Trim
-                                    .Cell(m, 2).Text = jObjItem.SelectToken("saleItemList")(o).SelectToken("skuCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim & "( Qty : " & jObjItem.SelectToken("saleItemList")(o).SelectToken("skuQty").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim & ")"
-                                    .Cell(m, 3).Text = "1"
-                                    .Cell(m, 4).Text = s(i).ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
-                                    .Rows += 1
-                                    UpdateLabelText(.Rows & " Items Loaded.")
-                                Next
+                            Dim s() As String
+                            ' The imei token is a JSON array. Quotes are stripped before the
+                            ' comma split, but brackets stay on the first and last parts and
+                            ' are removed per cell. For example, ["A","B"] gives two rows,
+                            ' each with quantity 1.
+                            s = jObjItem.SelectToken("saleItemList")(o).SelectToken("imei").ToString.Replace("""", "").Split(",")
+                            For i = 0 To s.Length - 1
+                                m = m + 1
+                                .Cell(m, 0).Text = m
+                                .Cell(m, 1).Text = txtZedInvoiceNo.Text.Replace("""", "").Replace("[", "").Replace("]", "").Trim
+                                .Cell(m, 2).Text = jObjItem.SelectToken("saleItemList")(o).SelectToken("skuCode").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim & "( Qty : " & jObjItem.SelectToken("saleItemList")(o).SelectToken("skuQty").ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim & ")"
+                                .Cell(m, 3).Text = "1"
+                                .Cell(m, 4).Text = s(i).ToString.Replace("""", "").Replace("[", "").Replace("]", "").Trim
+                                .Rows += 1
+                                UpdateLabelText(.Rows & " Items Loaded.")
                             Next
                         Next
                     Else
