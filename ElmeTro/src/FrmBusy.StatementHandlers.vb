@@ -256,36 +256,23 @@ Partial Public Class FrmBusy
     End Sub
     ''' <summary>
     ''' This handler and the one for ChkBatchToItemDesc keep the two boxes mutually exclusive.
-    ''' Checking one saves "Y" and unchecks the other, and unchecking saves "N" and exits early, so
-    ''' the handlers do not bounce back and forth.
+    ''' Checking one saves "Y" and unchecks the other; unchecking saves "N" and touches nothing
+    ''' else, so the handlers do not bounce back and forth.
     ''' </summary>
     Private Sub ChkItemDescConvertBatch_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkItemDescConvertBatch.CheckedChanged
         Try
-            If ChkItemDescConvertBatch.Checked = True Then
-                ' Inside this branch the box is checked, so IIf always yields "Y".
-                SetConfigValues("ConvertItemIntoBatch", IIf(ChkItemDescConvertBatch.Checked = True, "Y", "N"), txtUserID.Text, lblPartyNameSalesInbox.Tag)
-            Else
-                SetConfigValues("ConvertItemIntoBatch", "N", txtUserID.Text, lblPartyNameSalesInbox.Tag)
-                Exit Sub
-            End If
+            SetConfigValues("ConvertItemIntoBatch", IIf(ChkItemDescConvertBatch.Checked, "Y", "N"), txtUserID.Text, lblPartyNameSalesInbox.Tag)
         Catch ex As Exception
-
         End Try
-        ChkBatchToItemDesc.Checked = IIf(ChkItemDescConvertBatch.Checked = True, False, True)
+        If ChkItemDescConvertBatch.Checked Then ChkBatchToItemDesc.Checked = False
     End Sub
 
     Private Sub ChkBatchToItemDesc_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles ChkBatchToItemDesc.CheckedChanged
         Try
-            If ChkBatchToItemDesc.Checked = True Then
-                SetConfigValues("ConvertBatchIntoItemDesc", IIf(ChkBatchToItemDesc.Checked = True, "Y", "N"), txtUserID.Text, lblPartyNameSalesInbox.Tag)
-            Else
-                SetConfigValues("ConvertBatchIntoItemDesc", "N", txtUserID.Text, lblPartyNameSalesInbox.Tag)
-                Exit Sub
-            End If
+            SetConfigValues("ConvertBatchIntoItemDesc", IIf(ChkBatchToItemDesc.Checked, "Y", "N"), txtUserID.Text, lblPartyNameSalesInbox.Tag)
         Catch ex As Exception
-
         End Try
-        ChkItemDescConvertBatch.Checked = IIf(ChkBatchToItemDesc.Checked = True, False, True)
+        If ChkBatchToItemDesc.Checked Then ChkItemDescConvertBatch.Checked = False
     End Sub
 
 #Region "Ledger Statement"
