@@ -99,27 +99,18 @@ Partial Public Class FrmBusy
                     ' The item's ledger mapping is stored under the item name prefixed with
                     ' "*Ledger*".
                     MappedItemGroup = objConMod.GetItemName("*Ledger*" + arr(i).ToString, txtUserID.Text, LvVoucherInbox.SelectedItems(0).SubItems(1).Text.Replace("&&", "&"))
-                    If MappedItemName = "" Then
-                        ' Single quotes are doubled so the name cannot break the filter
-                        ' expression. An unmapped item keeps the party's name and gets no unit if
-                        ' it is not a local item.
-                        Dim dr() As DataRow = dtItems.Select("$Name='" + Replace(arr(i).ToString, "'", "''") + "'")
-
-                        Try
-                            MappedItemGroup1 = dr(0).Item(2).ToString
-                        Catch ex As Exception
-                            MappedItemGroup1 = ""
-                        End Try
-                        row1(1) = arr(i).ToString
-                    Else
-                        Dim dr() As DataRow = dtItems.Select("$Name='" + Replace(MappedItemName, "'", "''") + "'")
-                        Try
-                            MappedItemGroup1 = dr(0).Item(2).ToString
-                        Catch ex As Exception
-                            MappedItemGroup1 = ""
-                        End Try
-                        row1(1) = MappedItemName
-                    End If
+                    ' An unmapped item keeps the party's name. Single quotes are doubled so the
+                    ' name cannot break the filter expression. The unit is read from column 2 of
+                    ' the matching local item; with no match (or no such column) it stays "", and
+                    ' the party's unit is used below.
+                    Dim ItemName As String = If(MappedItemName = "", arr(i).ToString, MappedItemName)
+                    Dim dr() As DataRow = dtItems.Select("$Name='" + Replace(ItemName, "'", "''") + "'")
+                    Try
+                        MappedItemGroup1 = dr(0).Item(2).ToString
+                    Catch ex As Exception
+                        MappedItemGroup1 = ""
+                    End Try
+                    row1(1) = ItemName
 
                     Try
                         row1(2) = arr2(i)
