@@ -40,21 +40,10 @@ Partial Public Class FrmBusy
                         If vtype = "Payment Voucher" Then vtype = "Payment"
                         Dim batchname As String = "", godownname As String = ""
                         Dim itemdesc As String = ""
-                        ' Each optional field has its own Try, so a missing field leaves only
-                        ' that field empty.
-                        Try
-                            batchname = o.SelectToken("batchname").ToString
-                        Catch
-                        End Try
-                        Try
-                            godownname = o.SelectToken("godownname").ToString
-                        Catch
-                        End Try
-                        Try
-                            itemdesc = o.SelectToken("itemdesc").ToString
-                        Catch ex As Exception
-
-                        End Try
+                        ' A missing optional field leaves only that field empty.
+                        batchname = If(o.SelectToken("batchname")?.ToString, "")
+                        godownname = If(o.SelectToken("godownname")?.ToString, "")
+                        itemdesc = If(o.SelectToken("itemdesc")?.ToString, "")
                         If vtype = "Payment" Then
                             Dim vouchernumber As String = ""
                             Try
