@@ -83,7 +83,7 @@ Partial Public Class FrmBusy
                 Return
             End If
             ' Column 2 of a roster row holds the name shown in the duplicate message.
-            Dim drR() As DataRow = dtRoaster.Select("CompanyID='" & Replace(txtUserID.Text, "'", "''") & "' and LedgerID='" & Replace(accid, "'", "''") & "'")
+            Dim drR() As DataRow = dtRoaster.Select("CompanyID='" & EscapeFilterValue(txtUserID.Text) & "' and LedgerID='" & EscapeFilterValue(accid) & "'")
             If drR.Length > 0 Then
                 MsgBox(drR(0)(2).ToString & " is already connected in your connection list. Please try another ElmeTro ID.")
                 Return
@@ -99,7 +99,7 @@ Partial Public Class FrmBusy
             If result.Trim(""""c).ToUpper = "OK" Then
                 ' DataTable.Select filters take single quotes as string delimiters, so they are
                 ' doubled in the name, e.g. O'Neil becomes O''Neil.
-                Dim drR1() As DataRow = dtRoaster.Select("CompanyID='" & Replace(txtUserID.Text, "'", "''") & "' and LedgerName='" & Replace(jResults.SelectToken("compname").ToString.Replace("""", ""), "'", "''") & "'")
+                Dim drR1() As DataRow = dtRoaster.Select("CompanyID='" & EscapeFilterValue(txtUserID.Text) & "' and LedgerName='" & EscapeFilterValue(jResults.SelectToken("compname").ToString.Replace("""", "")) & "'")
                 If drR1.Length > 0 Then
                     MsgBox(drR1(0)(2).ToString & " is already connected in your connection list. Please try another ElmeTro ID.")
                     drR1 = Nothing

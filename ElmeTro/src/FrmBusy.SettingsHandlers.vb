@@ -239,7 +239,7 @@ Partial Public Class FrmBusy
             If reps.Trim(""""c).ToUpper = "OK" Then
                 ' The local row is updated only if one exists for this user ID. Success is
                 ' reported either way.
-                Dim drfindr = ObjConMod.DtOnlineCompany.Select("UserID='" & txtUserID.Text.Replace("'", "''") & "'")
+                Dim drfindr = ObjConMod.DtOnlineCompany.Select("UserID='" & EscapeFilterValue(txtUserID.Text) & "'")
                 If drfindr.Length > 0 Then
                     ObjConMod.DtOnlineCompany.Rows(ObjConMod.DtOnlineCompany.Rows.IndexOf(drfindr(0))).Item("IpAdd") = txtNewIp.Text
 
