@@ -139,7 +139,6 @@ Partial Public Class FrmNewInvoice
                         MsgBox("Please Check Tally Server")
                         PnlItemMain.Enabled = False
                         PnlSalesFooter.Enabled = False
-                        pnlLoading.Visible = False
                         Exit Sub
                     End If
                     If WordWheel.Rows.Count > 0 Then
@@ -181,8 +180,9 @@ Partial Public Class FrmNewInvoice
         Catch ex As Exception
             If dtReader IsNot Nothing AndAlso Not dtReader.IsClosed Then dtReader.Close()
             MsgBox(ex.Message)
+        Finally
+            pnlLoading.Visible = False
         End Try
-        pnlLoading.Visible = False
     End Sub
 
     Private Sub FillVoucher(ByRef dtVoucher As DataTable)

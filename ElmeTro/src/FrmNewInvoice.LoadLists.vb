@@ -400,7 +400,6 @@ Partial Public Class FrmNewInvoice
                 MsgBox("Please Check Tally Server")
                 PnlItemMain.Enabled = False
                 PnlSalesFooter.Enabled = False
-                pnlLoading.Visible = False
                 Exit Sub
             End If
             txtVoucherNo.DataSource = VchNo
@@ -410,8 +409,9 @@ Partial Public Class FrmNewInvoice
             ' F4 drops down the voucher number list as soon as it is filled.
             SendKeys.Send("{F4}")
         Catch ex As Exception
+        Finally
+            pnlLoading.Visible = False
         End Try
-        pnlLoading.Visible = False
     End Sub
     Private Sub SetGridItemDetail()
         Try
