@@ -55,7 +55,6 @@ Partial Public Class FrmURL
                     Catch exLine As Exception
                     End Try
                 Loop
-                fs.Close()
                 End Using
             End If
         Catch ex As Exception
