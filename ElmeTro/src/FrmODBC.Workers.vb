@@ -72,7 +72,7 @@ Partial Public Class FrmODBC
             If LvNotification.SelectedItems(0).SubItems(3).Text = "Add ElmeTro Partner Request" Then
                 pnlAlert.Visible = True
 
-                Dim dtChk() As DataRow = ObjConMod.dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerName='" & Replace(LvNotification.SelectedItems(0).SubItems(1).Text, "'", "''") & "'")
+                Dim dtChk() As DataRow = ObjConMod.dtRoaster.Select("CompanyID='" & txtUserID.Text & "' and LedgerName='" & ObjConMod.EscapeFilterValue(LvNotification.SelectedItems(0).SubItems(1).Text) & "'")
                 If dtChk.Length > 0 Then
                     MsgBox(dtChk(0).Item(2).ToString() & " is already added in your connection list. Please try another ElmeTro ID.")
                     dtChk = Nothing
