@@ -67,7 +67,6 @@ Partial Public Class FrmODBC
             json.SelectToken("to").Replace(partyname)
             json.SelectToken("id").Replace(MsgID)
             Dim outMessage As String = json.ToString()
-            json.SelectToken("from").Replace(CmbCompany.Text)
             outMessage = outMessage.Replace("""id""", """msgid""")
             If json.SelectToken("vtype").ToString.Replace("""", "").ToUpper = "SALES" Then
                 outMessage = outMessage.Replace(json.SelectToken("vtype").ToString.Replace("""", ""), "Purchase")

@@ -79,7 +79,6 @@ Partial Public Class FrmURL
             json.SelectToken("to").Replace(JsonLedgerName)
             json.SelectToken("id").Replace(temp)
             Dim loa As String = json.ToString()
-            json.SelectToken("from").Replace(CmbCompany.Text)
             ' The key is renamed because the receiving side reads "msgid".
             loa = loa.Replace("""id""", """msgid""")
             ' The type is matched case-insensitively, but the original spelling is replaced
