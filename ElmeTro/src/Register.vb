@@ -10,6 +10,7 @@ Public Class Register
     Private _PnlY As Integer = 12
     Private _boolResult As Boolean = False
     Private _GlobalMsg As String = ""
+    Private Const RetryLaterMsg As String = "Sorry, We are unable to process your request..Try After Some time!"
 
     Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
         TextBox1.BackColor = Color.White
@@ -70,11 +71,11 @@ Public Class Register
                     _GlobalMsg = "Sorry, Your email is already registered with us. Try lost your password option or contact customer support."
                 End If
             Else
-                _GlobalMsg = "Sorry, We are unable to process your request..Try After Some time!"
+                _GlobalMsg = RetryLaterMsg
             End If
         Catch ex As Exception
             _boolResult = False
-            _GlobalMsg = "Sorry, We are unable to process your request..Try After Some time!"
+            _GlobalMsg = RetryLaterMsg
         End Try
         Return _boolResult
     End Function
@@ -113,7 +114,7 @@ Public Class Register
                 MessageBox.Show("Your OTP has been sent to your provided email.", _Company)
             End If
         Else
-            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
+            MessageBox.Show(RetryLaterMsg, _Company)
             ClearALL()
             _ReqCount = 0
             Exit Sub
@@ -182,7 +183,7 @@ Public Class Register
                 MessageBox.Show("Invalid OTP!", _Company)
             End If
         Catch ex As Exception
-            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
+            MessageBox.Show(RetryLaterMsg, _Company)
         End Try
 
     End Sub
@@ -290,7 +291,7 @@ Public Class Register
                             MainMDIForm.Show()
                             Me.Hide()
                         Else
-                            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
+                            MessageBox.Show(RetryLaterMsg, _Company)
                         End If
                     Else
                         MessageBox.Show("New and Confirm password do not match, check.", _Company)
@@ -302,7 +303,7 @@ Public Class Register
                 MessageBox.Show("Invalid New Password", _Company)
             End If
         Catch ex As Exception
-            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
+            MessageBox.Show(RetryLaterMsg, _Company)
         End Try
         BtnSetPassw.Enabled = True
     End Sub
@@ -322,7 +323,7 @@ Public Class Register
                     MessageBox.Show("Your Password has been sent to your email.", _Company)
                 Else
                     If Replace(readingJson("isuser").ToString, """", "") = "Y" Then
-                        MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
+                        MessageBox.Show(RetryLaterMsg, _Company)
                     Else
                         MessageBox.Show("Invalid Email!", _Company)
                     End If
@@ -335,7 +336,7 @@ Public Class Register
         Catch ex As Exception
             Me.BtnGetPassw.Text = "Get Your Password"
             Me.BtnGetPassw.Enabled = True
-            MessageBox.Show("Sorry, We are unable to process your request..Try After Some time!", _Company)
+            MessageBox.Show(RetryLaterMsg, _Company)
         End Try
     End Sub
 
