@@ -270,12 +270,7 @@ Partial Public Class FrmODBC
             End If
         End If
 
-        ' The send button is enabled only if something other than line breaks and spaces remains.
-        If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then
-            btSendMessage.Enabled = False
-        Else
-            btSendMessage.Enabled = True
-        End If
+        UpdateSendButton()
 
     End Sub
 
@@ -290,7 +285,16 @@ Partial Public Class FrmODBC
 
     Private Sub txtOutboxMessage_TextChanged(sender As Object, e As EventArgs) Handles txtOutboxMessage.TextChanged
         ' Runs after the text has changed, so the button follows the current text.
-        If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then btSendMessage.Enabled = False Else btSendMessage.Enabled = True
+        UpdateSendButton()
+    End Sub
+
+    ''' <summary>Enables the send button unless the text is empty or only spaces once CR-LF pairs are removed.</summary>
+    Private Sub UpdateSendButton()
+        If Len(Trim(Replace(txtOutboxMessage.Text, vbCrLf, ""))) = 0 Then
+            btSendMessage.Enabled = False
+        Else
+            btSendMessage.Enabled = True
+        End If
     End Sub
 
     Private Sub FrmODBC_ResizeEnd(sender As System.Object, e As EventArgs) Handles Me.ResizeEnd

@@ -252,13 +252,8 @@ Partial Public Class FrmURL
             End If
         End If
 
-        ' This runs on KeyDown, so it sees the text before the current key takes effect. Text made
-        ' only of spaces and line breaks counts as empty.
-        If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then
-            btSendMessage.Enabled = False
-        Else
-            btSendMessage.Enabled = True
-        End If
+        ' This runs on KeyDown, so it sees the text before the current key takes effect.
+        UpdateSendButton()
     End Sub
 
     Private Sub txtOutboxMessage_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtOutboxMessage.KeyUp
@@ -272,6 +267,11 @@ Partial Public Class FrmURL
     End Sub
 
     Private Sub txtOutboxMessage_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtOutboxMessage.TextChanged
+        UpdateSendButton()
+    End Sub
+
+    ''' <summary>Enables the send button unless the text is empty or only spaces once CR-LF pairs are removed.</summary>
+    Private Sub UpdateSendButton()
         If Len(Trim(Replace(txtOutboxMessage.Text, vbNewLine, ""))) = 0 Then
             btSendMessage.Enabled = False
         Else
