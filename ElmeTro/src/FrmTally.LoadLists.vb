@@ -192,10 +192,12 @@ Partial Public Class FrmTally
                                 ' two rows selected.
                                 LvSalesOutBox.Items(i - SkipCount).Selected = False
                             Catch ex As Exception
-                                ' Any failure while handling a row removes the list item at index
-                                ' i; an error from that removal is ignored.
+                                ' Any failure while handling a row removes that row's list item; a
+                                ' removed item counts as skipped, and an error from the removal is
+                                ' ignored.
                                 Try
                                     .Items(i - SkipCount).Remove()
+                                    SkipCount += 1
                                 Catch ex1 As Exception
 
                                 End Try
