@@ -22,7 +22,7 @@ Partial Public Class FrmTally
                 ' and nothing is changed.
                 Dim SelectIdx As Integer = LvVoucherInbox.SelectedItems.Item(0).Index
                 Dim SelectItem As String = LvVoucherInbox.SelectedItems.Item(0).Text
-                RemoveFromVoucherInbox(SelectItem)
+                RemoveFromVoucherInbox(txtUserID.Text, ShKey, SelectItem)
                 ''Purchase Reject msg
 
                 JidRecv = LvVoucherInbox.SelectedItems.Item(0).SubItems(16).Text.Replace("""", "") & "@" & Srvr

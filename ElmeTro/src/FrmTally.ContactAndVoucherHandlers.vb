@@ -270,7 +270,7 @@ Partial Public Class FrmTally
                 Dim index As Integer = LvVoucherInbox.SelectedItems.Item(0).Index
                 Dim vid As String = LvVoucherInbox.SelectedItems.Item(0).Text
                 Dim i As String = ""
-                RemoveFromVoucherInbox(vid)
+                RemoveFromVoucherInbox(txtUserID.Text, ShKey, vid)
 
                 JidRecv = LvVoucherInbox.SelectedItems.Item(0).SubItems(16).Text.Replace("""", "") + "@" + Srvr
                 ' The rejection notice goes out only when the sender ID in column 16 is all

@@ -81,7 +81,7 @@ Partial Public Class FrmTally
                     Label2.Text = RetRes
                 Else
                     Label2.Text = "Posted Successfully."
-                    RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
+                    RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems(ItemNo).Text)
 
                     ' ItemNo indexes SelectedItems, not Items, so the selected item is resolved to
                     ' its list index before removal.

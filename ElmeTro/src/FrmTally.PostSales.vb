@@ -360,7 +360,7 @@ Partial Public Class FrmTally
                 Else
                     Label2.Text = "Posted Successfully."
                     ' After a successful post, the inbox file is rewritten without this voucher.
-                    RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
+                    RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems(ItemNo).Text)
                     ' The list entry is removed only after the file rewrite, while
                     ' SelectedItems(ItemNo) still points at it.
                     LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(ItemNo).Index))

@@ -174,7 +174,7 @@ Partial Public Class FrmTally
                         ' The voucher is already booked at this point, so an exception during
                         ' cleanup leaves it booked but still listed. Such an exception is shown in
                         ' Label2 and passed on to the outer catch, which logs it.
-                        RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
+                        RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems(ItemNo).Text)
 
                         LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(ItemNo).Index))
 
@@ -232,7 +232,7 @@ Partial Public Class FrmTally
 
                         Label2.Text = "Posted Successfully."
 
-                        RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
+                        RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems(ItemNo).Text)
 
                         LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(ItemNo).Index))
 
@@ -293,7 +293,7 @@ Partial Public Class FrmTally
                     Else
 
                         Label2.Text = "Posted Successfully."
-                        RemoveFromVoucherInbox(LvVoucherInbox.SelectedItems(ItemNo).Text)
+                        RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems(ItemNo).Text)
                         ' Blocks the calling thread for two seconds before the approval is sent.
                         System.Threading.Thread.Sleep(2000)
 
@@ -338,30 +338,5 @@ Partial Public Class FrmTally
         End Try
         Exit Function
     End Function
-
-    ''' <summary>
-    ''' Rewrites the user's VoucherInbox.txt ("encrypted id,rest" per line) without every line whose
-    ''' decrypted id equals voucherId, ignoring case and double quotes. Lines with an empty id are
-    ''' dropped; kept lines keep only their first two fields, CRLF-joined with no trailing newline.
-    ''' An id that does not decrypt, or a kept line without a comma, throws to the caller.
-    ''' </summary>
-    Private Sub RemoveFromVoucherInbox(ByVal voucherId As String)
-        Dim path As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-        If Not File.Exists(path) Then Exit Sub
-        Dim wanted As String = voucherId.Replace("""", "").ToUpper
-        Dim kept As New List(Of String)
-        Using sr As New StreamReader(path)
-            Do While sr.Peek() <> -1
-                Dim parts() As String = sr.ReadLine().Split(","c)
-                If parts(0) <> "" Then
-                    Dim id As String = DecryptWithKey(parts(0), ShKey)
-                    ' Strings.Replace returns Nothing for an empty id, so such a line throws, as before.
-                    If Replace(id.ToUpper, """", "").ToUpper <> wanted Then kept.Add(EncryptWithKey(id, ShKey) & "," & parts(1))
-                End If
-            Loop
-        End Using
-        ' Like New StreamWriter(path), this overwrites the file as UTF-8 without a BOM.
-        File.WriteAllText(path, String.Join(vbCrLf, kept))
-    End Sub
 
 End Class

@@ -63,6 +63,32 @@ Partial Module ObjConMod
         Return If(value, "").Replace("'", "''")
     End Function
 
+    ''' <summary>
+    ''' Rewrites userId's VoucherInbox.txt ("id,rest" per line, the id encrypted with key) without
+    ''' every line whose decrypted id equals voucherId, ignoring case and double quotes. Lines with
+    ''' an empty id are dropped; kept lines keep only their first two fields, CRLF-joined with no
+    ''' trailing newline.
+    ''' An id that does not decrypt, or a kept line without a comma, throws to the caller.
+    ''' </summary>
+    Friend Sub RemoveFromVoucherInbox(ByVal userId As String, ByVal key As String, ByVal voucherId As String)
+        Dim path As String = LocalFolder & "\" & FileNameEncode(userId) & "VoucherInbox.txt"
+        If Not System.IO.File.Exists(path) Then Exit Sub
+        Dim wanted As String = voucherId.Replace("""", "").ToUpper
+        Dim kept As New List(Of String)
+        Using sr As New System.IO.StreamReader(path)
+            Do While sr.Peek() <> -1
+                Dim parts() As String = sr.ReadLine().Split(","c)
+                If parts(0) <> "" Then
+                    Dim id As String = DecryptWithKey(parts(0), key)
+                    ' Strings.Replace returns Nothing for an empty id, so such a line throws, as before.
+                    If Replace(id.ToUpper, """", "").ToUpper <> wanted Then kept.Add(EncryptWithKey(id, key) & "," & parts(1))
+                End If
+            Loop
+        End Using
+        ' Like New StreamWriter(path), this overwrites the file as UTF-8 without a BOM.
+        System.IO.File.WriteAllText(path, String.Join(vbCrLf, kept))
+    End Sub
+
     ''' <summary>Removes the character references Tally emits that XML 1.0 cannot load (&amp;#4;) and its line-break references.</summary>
     Friend Function StripTallyCharRefs(ByVal xml As String) As String
         Return xml.Replace("&#4;", "").Replace("&#13;", "").Replace("&#10;", "")
