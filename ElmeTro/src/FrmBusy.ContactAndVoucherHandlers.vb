@@ -249,33 +249,8 @@ Partial Public Class FrmBusy
                 SNo = LvVoucherInbox.SelectedItems(0).Index
                 SelectedItemText = LvVoucherInbox.SelectedItems(0).Text
                 Dim UpdatedItems As String = ""
-                Dim FilePath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                If File.Exists(FilePath) Then
-                    Dim sr As New StreamReader(FilePath)
-                    Dim line As String
-                    Dim VchUpdated As String = ""
-                    While sr.Peek <> -1
-                        line = sr.ReadLine()
-                        ' Each file line is "<encrypted voucher id>,<second field>". Only the
-                        ' first two fields of a kept line are written back. Lines with an empty
-                        ' first field are dropped.
-                        Dim tmpItem As String() = line.Split(",")
-                        If tmpItem(0).ToString <> "" Then
-                            tmpItem(0) = DecryptWithKey(tmpItem(0), ShKey)
-                            ' Matching ignores case and double quotes, so every line for this
-                            ' voucher id is removed, not just the first one.
-                            If Replace(tmpItem(0).ToUpper, """", "").Replace("""", "") <> SelectedItemText.Replace("""", "").ToUpper Then
-                                VchUpdated = VchUpdated & IIf(VchUpdated.ToString <> "", vbCrLf & EncryptWithKey(tmpItem(0), ShKey) & "," & tmpItem(1), EncryptWithKey(tmpItem(0), ShKey) & "," & tmpItem(1))
-                            End If
-                        End If
-                    End While
-                    ' The reader must be closed before a StreamWriter opens the same path. The
-                    ' writer truncates the file, so if nothing is kept the file is left empty.
-                    sr.Close()
-                    Dim file1 As New StreamWriter(FilePath)
-                    file1.Write(VchUpdated)
-                    file1.Close()
-                End If
+                ' Every line for this voucher id is removed, not just the first one.
+                RemoveFromVoucherInbox(txtUserID.Text, ShKey, SelectedItemText)
                 ' SubItems(16) holds the sender's ID. The notification goes out only when that ID
                 ' is numeric.
                 JidRecv = LvVoucherInbox.SelectedItems(0).SubItems(16).Text.Replace("""", "") & "@" & Srvr
@@ -422,27 +397,7 @@ Partial Public Class FrmBusy
                 SNo = LvVoucherInbox.SelectedItems(0).Index
                 SelectedItemText = LvVoucherInbox.SelectedItems(0).Text
                 Dim UpdatedItems As String = ""
-                Dim FilePath As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                If File.Exists(FilePath) Then
-                    Dim sr As New StreamReader(FilePath)
-                    Dim line As String
-                    Dim VchUpdated As String = ""
-                    While sr.Peek <> -1
-                        line = sr.ReadLine()
-                        Dim tmpItem As String() = line.Split(",")
-                        If tmpItem(0).ToString <> "" Then
-                            tmpItem(0) = DecryptWithKey(tmpItem(0), ShKey)
-
-                            If Replace(tmpItem(0).ToUpper, """", "").Replace("""", "") <> SelectedItemText.ToUpper.Replace("""", "") Then
-                                VchUpdated = VchUpdated & IIf(VchUpdated.ToString <> "", vbCrLf & EncryptWithKey(tmpItem(0), ShKey) & "," & tmpItem(1), EncryptWithKey(tmpItem(0), ShKey) & "," & tmpItem(1))
-                            End If
-                        End If
-                    End While
-                    sr.Close()
-                    Dim file1 As New StreamWriter(FilePath)
-                    file1.Write(VchUpdated)
-                    file1.Close()
-                End If
+                RemoveFromVoucherInbox(txtUserID.Text, ShKey, SelectedItemText)
                 JidRecv = LvVoucherInbox.SelectedItems(0).SubItems(16).Text.Replace("""", "") & "@" & Srvr
                 If IsNumeric(LvVoucherInbox.SelectedItems(0).SubItems(16).Text.Replace("""", "")) Then
                     Me.outMessage = "{""msgid"":""" & LvVoucherInbox.SelectedItems(0).Text.Replace("""", "") & """,""vtype"":""expstatus"",""vstatus"":""Not Approved"",""balance"":""" & GetBalance(lblPartyNameInbox.Text) & _

@@ -90,42 +90,8 @@ Partial Public Class FrmBusy
                     Label2.Text = IIf(ReturnMessage <> "", ReturnMessage, "Posting failed.")
                 Else
                     Label2.Text = "Posted Successfully."
-                    Dim PosterrStr As String
-                    ' The inbox file is per user, named from the encoded user ID.
-                    PosterrStr = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    If File.Exists(PosterrStr) Then
-                        Dim sTempString As String
-                        Dim BafterString As String = ""
-                        Using sr As New StreamReader(PosterrStr)
-
-                        While sr.Peek <> -1
-
-                            sTempString = sr.ReadLine()
-                            Dim saray As String()
-                            saray = sTempString.Split(",")
-                            ' Lines with an empty first field are neither decrypted nor written
-                            ' back.
-                            If saray(0).ToString <> "" Then
-                                saray(0) = ObjConMod.DecryptWithKey(saray(0), ShKey)
-                                ' Lines whose decrypted first field matches the selected inbox
-                                ' item, ignoring quotes and case, are dropped. Every other line is
-                                ' re-encrypted with ShKey and kept. With no selection,
-                                ' SelectedItems(0) throws and the catch logs it.
-                                If Not (Replace(saray(0).ToUpper, """", "").ToUpper = LvVoucherInbox.SelectedItems(0).Text.Replace("""", "").ToUpper) Then
-                                    ' Entries are joined with a newline only between them, so the
-                                    ' rewritten file has no trailing newline.
-                                    BafterString = BafterString & IIf(BafterString.ToString <> "", vbNewLine & ObjConMod.EncryptWithKey(saray(0), ShKey) & "," & saray(1), ObjConMod.EncryptWithKey(saray(0), ShKey) & "," & saray(1))
-
-                                End If
-                            End If
-                        End While
-                        ' The reader must be closed before the writer opens the same path, or the
-                        ' file is still locked. The writer then overwrites the whole file.
-                        End Using
-                        Dim sw As New StreamWriter(PosterrStr)
-                        sw.Write(BafterString)
-                        sw.Close()
-                    End If
+                    ' The voucher is removed from the user's local inbox file.
+                    ObjConMod.RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems(0).Text)
 
 
                     ' The list item is removed only after the inbox file has been rewritten.

@@ -364,32 +364,7 @@ Partial Public Class FrmBusy
                 Else
                     Label2.Text = "Posted Successfully."
                     ' After a successful post, the voucher is removed from the local inbox file.
-                    ' Each line is "encrypted id,rest", and the id is compared without quotes and
-                    ' without regard to case.
-                    Dim path As String = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    If File.Exists(path) Then
-                        Dim readLedger As New StreamReader(path)
-                        Dim ColDateVchLine As String
-                        Dim splitDateVch() As String
-                        Dim newLine As String = ""
-                        While readLedger.Peek <> -1
-                            ColDateVchLine = readLedger.ReadLine()
-                            splitDateVch = ColDateVchLine.Split(",")
-                            If splitDateVch(0).ToString <> "" Then
-                                splitDateVch(0) = ObjConMod.DecryptWithKey(splitDateVch(0), ShKey)
-                                If Replace(splitDateVch(0).ToUpper, """", "").ToUpper <> LvVoucherInbox.SelectedItems(0).Text.Replace("""", "").ToUpper Then
-                                    ' Lines with an empty first field are dropped. Kept lines keep
-                                    ' only their first two comma fields and are joined with CRLF,
-                                    ' with no trailing newline.
-                                    newLine = newLine & IIf(newLine.ToString <> "", vbCrLf & ObjConMod.EncryptWithKey(splitDateVch(0), ShKey) & "," & splitDateVch(1), ObjConMod.EncryptWithKey(splitDateVch(0), ShKey) & "," & splitDateVch(1))
-                                End If
-                            End If
-                        End While
-                        readLedger.Close()
-                        Dim writeLedger As New StreamWriter(path)
-                        writeLedger.Write(newLine)
-                        writeLedger.Close()
-                    End If
+                    ObjConMod.RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems(0).Text)
 
                     ' The file is rewritten before the list item is removed, because the match
                     ' above reads the selected item's text.

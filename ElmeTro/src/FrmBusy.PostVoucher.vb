@@ -146,34 +146,9 @@ Partial Public Class FrmBusy
                     End If
                     Label2.Text = "Posted Successfully."
 
-                    ' Each inbox line is "encrypted id,rest". The file is rebuilt keeping every
-                    ' line whose decrypted id differs from the selected row's text, ignoring
-                    ' quotes and case. Lines with an empty first field are dropped, and only the
-                    ' first two comma fields of a kept line survive.
-                    Dim path As String = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    If System.IO.File.Exists(path) = True Then
-                        Dim objReader As New System.IO.StreamReader(path)
-                        Dim tmpData As String = ""
-                        Do While objReader.Peek() <> -1
-                            Dim Data As String = objReader.ReadLine()
-                            ' A line without a comma has no Rw(1) and throws, and by then the
-                            ' voucher is already posted.
-                            Dim Rw() As String = Data.Split(",")
-
-                            If Rw(0).ToString() <> "" Then
-                                Rw(0) = ObjConMod.DecryptWithKey(Rw(0), ShKey)
-                                If Replace(Rw(0).ToUpper(), """", "").ToUpper() <> LvVoucherInbox.SelectedItems.Item(0).Text.Replace("""", "").ToUpper() Then
-                                    tmpData = tmpData & IIf(tmpData.ToString() <> "", vbCrLf & ObjConMod.EncryptWithKey(Rw(0), ShKey) & "," & Rw(1), ObjConMod.EncryptWithKey(Rw(0), ShKey) & "," & Rw(1))
-                                End If
-                            End If
-                        Loop
-                        ' The reader must be closed before the writer opens the same path. The
-                        ' write replaces the whole file.
-                        objReader.Close()
-                        Dim objWriter As New System.IO.StreamWriter(path)
-                        objWriter.Write(tmpData)
-                        objWriter.Close()
-                    End If
+                    ' The inbox file is rewritten without this voucher. A line without a comma
+                    ' throws, and by then the voucher is already posted.
+                    ObjConMod.RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems.Item(0).Text)
 
                     ' The list row is removed only after the file has been rewritten, so both stay
                     ' in step.
@@ -219,26 +194,7 @@ Partial Public Class FrmBusy
                         Exit Function
                     End If
                     Label2.Text = "Posted Successfully."
-                    Dim path As String = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    If System.IO.File.Exists(path) = True Then
-                        Dim objReader As New System.IO.StreamReader(path)
-                        Dim tmpData As String = ""
-                        Do While objReader.Peek() <> -1
-                            Dim Data As String = objReader.ReadLine()
-                            Dim Rw() As String = Data.Split(",")
-
-                            If Rw(0).ToString() <> "" Then
-                                Rw(0) = ObjConMod.DecryptWithKey(Rw(0), ShKey)
-                                If Replace(Rw(0).ToUpper(), """", "").ToUpper() <> LvVoucherInbox.SelectedItems.Item(0).Text.Replace("""", "").ToUpper() Then
-                                    tmpData = tmpData & IIf(tmpData.ToString() <> "", vbCrLf & ObjConMod.EncryptWithKey(Rw(0), ShKey) & "," & Rw(1), ObjConMod.EncryptWithKey(Rw(0), ShKey) & "," & Rw(1))
-                                End If
-                            End If
-                        Loop
-                        objReader.Close()
-                        Dim objWriter As New System.IO.StreamWriter(path)
-                        objWriter.Write(tmpData)
-                        objWriter.Close()
-                    End If
+                    ObjConMod.RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems.Item(0).Text)
                     LvVoucherInbox.Items.Remove(LvVoucherInbox.Items(LvVoucherInbox.SelectedItems(0).Index))
                     If chkAsk.Checked = True Then
                         ObjConMod.UpdatePartyStatus(ObjConMod.ConverToEncode(CmbCompany.Text), ObjConMod.ConverToEncode(lblPartyNameInbox.Text), "always", ipadd, 1, txtPort.Text)
@@ -280,26 +236,7 @@ Partial Public Class FrmBusy
                         Exit Function
                     End If
                     Label2.Text = "Posted Successfully."
-                    Dim path As String = ObjConMod.LocalFolder & "\" & ObjConMod.FileNameEncode(txtUserID.Text) & "VoucherInbox.txt"
-                    If System.IO.File.Exists(path) = True Then
-                        Dim objReader As New System.IO.StreamReader(path)
-                        Dim tmpData As String = ""
-                        Do While objReader.Peek() <> -1
-                            Dim Data As String = objReader.ReadLine()
-                            Dim Rw() As String = Data.Split(",")
-
-                            If Rw(0).ToString() <> "" Then
-                                Rw(0) = ObjConMod.DecryptWithKey(Rw(0), ShKey)
-                                If Replace(Rw(0).ToUpper(), """", "").ToUpper() <> LvVoucherInbox.SelectedItems.Item(0).Text.Replace("""", "").ToUpper() Then
-                                    tmpData = tmpData & IIf(tmpData.ToString() <> "", vbCrLf & ObjConMod.EncryptWithKey(Rw(0), ShKey) & "," & Rw(1), ObjConMod.EncryptWithKey(Rw(0), ShKey) & "," & Rw(1))
-                                End If
-                            End If
-                        Loop
-                        objReader.Close()
-                        Dim objWriter As New System.IO.StreamWriter(path)
-                        objWriter.Write(tmpData)
-                        objWriter.Close()
-                    End If
+                    ObjConMod.RemoveFromVoucherInbox(txtUserID.Text, ShKey, LvVoucherInbox.SelectedItems.Item(0).Text)
 
                     ' This blocks the calling thread for two seconds before the approval is sent.
                     System.Threading.Thread.Sleep(2000)
