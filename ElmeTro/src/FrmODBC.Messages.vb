@@ -157,7 +157,7 @@ Partial Public Class FrmODBC
                 End If
                 Dim json As Newtonsoft.Json.Linq.JObject
                 If Msg.Body.Substring(0, 3) = "***" Then
-                    json = Newtonsoft.Json.Linq.JObject.Parse(Msg.Body)
+                    json = Newtonsoft.Json.Linq.JObject.Parse(Msg.Body.Replace("***{", "{"))
                 Else
                     json = Newtonsoft.Json.Linq.JObject.Parse(ObjConMod.DecryptWithKey(Msg.Body, ShKey))
                 End If

@@ -117,7 +117,7 @@ Partial Public Class FrmODBC
                 Dim strarray() As String
                 Dim jMessage As Newtonsoft.Json.Linq.JObject
                 If Msg.Body.Substring(0, 3) = "***" Then
-                    jMessage = Newtonsoft.Json.Linq.JObject.Parse(Msg.Body)
+                    jMessage = Newtonsoft.Json.Linq.JObject.Parse(Msg.Body.Replace("***{", "{"))
                 Else
                     jMessage = Newtonsoft.Json.Linq.JObject.Parse(DecryptWithKey(Msg.Body, ShKey))
                 End If

@@ -203,10 +203,10 @@ Partial Public Class FrmURL
 
                 Dim json As JObject
 
-                ' Bodies starting with "***" are plain JSON; all others are decrypted with ShKey
+                ' Bodies starting with "***" are plain JSON after it; all others are decrypted with ShKey
                 ' first. A body shorter than three characters throws and ends in the error log.
                 If Msg.Body.Substring(0, 3) = "***" Then
-                    json = JObject.Parse(Msg.Body)
+                    json = JObject.Parse(Msg.Body.Replace("***{", "{"))
                 Else
                     json = JObject.Parse(DecryptWithKey(Msg.Body, ShKey))
                 End If

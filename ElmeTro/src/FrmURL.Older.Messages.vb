@@ -116,7 +116,7 @@ Partial Public Class FrmURL
                 Dim mJObject As JObject
 
                 If Msg.Body.Substring(0, 3) = "***" Then
-                    mJObject = JObject.Parse(Msg.Body)
+                    mJObject = JObject.Parse(Msg.Body.Replace("***{", "{"))
                 Else
                     mJObject = JObject.Parse(DecryptWithKey(Msg.Body, ShKey))
                 End If

@@ -149,6 +149,8 @@ Public Class OdbcUrlTests
         Assert.Equal("ACCEPTED", ObjConMod.PostWebData("c=3", url, "GET"))
         WaitFor(Function() fx.Posted.Contains("POST a=1&b=2") AndAlso fx.Posted.Contains("GET ?c=3"))
         Assert.Equal("FAILED", ObjConMod.PostWebData("a=1", "http://127.0.0.1:" & FreePort() & "/", "POST"))
+        ' The Zed request sends no body with GET.
+        Assert.Equal("ACCEPTED", ObjConMod.GetZedApiAccess("", "GET", url, "", "", "key", 0))
     End Sub
 
     <Fact>
@@ -182,6 +184,16 @@ Public Class OdbcUrlTests
     Public Sub LocalApiRefusesABadKeyAndAPartyNotConnected()
         Assert.Equal("<RESPONSE>Invalid Request</RESPONSE>", Request("ODBC", fx.Url.Name, fx.Odbc.Name, "x", "bm90IGEga2V5"))
         Assert.Equal("<RESPONSE>Party not connected with company</RESPONSE>", Request("ODBC", fx.Url.Name, "nobody", "x"))
+    End Sub
+
+    <Fact>
+    Public Sub PlainJsonMessagesBehindTheMarkerAreReadByBothWindows()
+        Dim plain As Func(Of Form, agsXMPP.protocol.client.Message) =
+            Function(f) New agsXMPP.protocol.client.Message(New agsXMPP.Jid(f.Name & "@localhost"), agsXMPP.protocol.client.MessageType.chat,
+                                                            "***{""msgid"":""" & f.Name & "p"",""vtype"":""message"",""message"":""plain to " & f.Name & """}")
+        fx.Odbc.xmpp.Send(plain(fx.Url))
+        fx.Url.xmpp.Send(plain(fx.Odbc))
+        WaitFor(Function() fx.Url.txtInboxMessage.Text.Contains("plain to " & fx.Url.Name) AndAlso fx.Odbc.txtInboxMessage.Text.Contains("plain to " & fx.Odbc.Name))
     End Sub
 
     <Fact>
