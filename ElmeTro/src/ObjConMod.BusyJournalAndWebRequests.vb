@@ -223,7 +223,7 @@ Partial Module ObjConMod
 
 
     ''' <summary>
-    ''' Always writes PostData as a request body. StatusCode is set only once a response is
+    ''' Writes PostData as a request body unless Method is GET. StatusCode is set only once a response is
     ''' obtained. On an exception it keeps its incoming value and "FAILED" is returned. A non-200
     ''' status returns "" with StatusCode set.
     ''' </summary>
@@ -256,10 +256,12 @@ Partial Module ObjConMod
             Dim encoding As New System.Text.ASCIIEncoding() 'Use UTF8Encoding for JSON data
             Dim postByteArray() As Byte = encoding.GetBytes(PostData)
 
-            hwrequest.ContentLength = postByteArray.Length
-            Dim postStream As Stream = hwrequest.GetRequestStream()
-            postStream.Write(postByteArray, 0, postByteArray.Length)
-            postStream.Close()
+            If Method <> "GET" Then
+                hwrequest.ContentLength = postByteArray.Length
+                Dim postStream As Stream = hwrequest.GetRequestStream()
+                postStream.Write(postByteArray, 0, postByteArray.Length)
+                postStream.Close()
+            End If
 
             ' response
             Dim hResponse As System.Net.HttpWebResponse = GetRawResponse(hwrequest)
