@@ -29,10 +29,7 @@ Partial Module ObjConMod
             If TbName.ToLower = "company" And Datatype.ToLower = "msaccess" Then
                 rs = FI.GetRecordsetFromCompanyDB(qry)
             ElseIf TbName.ToLower = "company" And Datatype.ToLower = "sqlserver" Then
-                For Each result In FI.GetCompListForCS(GetCmpDetails(4), GetCmpDetails(5), GetCmpDetails(6))
-                    MsgBox(result)
-                Next
-
+                rs = FI.GetRecordsetFromCompanyDB(qry)
 
             ElseIf Datatype.ToLower = "msaccess" Then
                 rs = FI.GetRecordset(qry)
