@@ -170,9 +170,9 @@ Partial Public Class FrmBusy
 
         For j = 0 To dt.Rows.Count - 1
 
-            ' This overload matches the first item whose text begins with the name, and a match
-            ' updates that row in place instead of adding a new one.
-            LvT1 = Lv.FindItemWithText(dt.Rows(j).Item(0).ToString)
+            ' The whole name must match (no prefix search; this overload throws on an empty list),
+            ' and a match updates that row in place instead of adding a new one.
+            LvT1 = If(Lv.Items.Count = 0, Nothing, Lv.FindItemWithText(dt.Rows(j).Item(0).ToString, False, 0, False))
 
             If LvT1 Is Nothing Then
                 For I = 0 To dt.Columns.Count - 1
