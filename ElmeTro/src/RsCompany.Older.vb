@@ -266,7 +266,7 @@ Public Class RsCompany
 		Dim LastAlterID As String = ""
 		' The indices read below follow this field order: 0 Name, 1 CountryName, 2 StateName, 3
 		' Address, 4 MobileNumbers, 5 PhoneNumbers, 6 Email, 7 BooksFrom.
-		If ObjConMod.PullData("", "Company", TxtIp.Text, "$Name,$CountryName,$StateName,$Address,$MobileNumbers,$PhoneNumbers,$Email,$BooksFrom", "$Name=""" + ObjConMod.ConverToEncode(TxtName.Text) + """", dt, LastAlterID, "", "", txtPort.Text) = False Then
+		If ObjConMod.PullData("", "Company", TxtIp.Text, "$Name,$CountryName,$StateName,$Address,$MobileNumbers,$PhoneNumbers,$Email,$BooksFrom", "$Name=""" + ObjConMod.ConverToEncode(TxtName.Text) + """", dt, LastAlterID, "", "", Val(txtPort.Text)) = False Then
 			MsgBox("Please check tally. Tally and Company should be open.")
 			TxtName.Focus()
 			BtnSubmit.Enabled = False

@@ -332,7 +332,7 @@ Public Class RsCompany
         Else
             ' Queries the Tally company whose $Name equals the name box, at TxtIp on txtPort. A
             ' False return or zero rows both mean Tally or the company is not open.
-            If ObjConMod.PullData("", "Company", TxtIp.Text, "$Name,$CountryName,$StateName,$Address,$MobileNumbers,$PhoneNumbers,$Email,$BooksFrom", "$Name=" + Chr(34) + ObjConMod.ConverToEncode(TxtName.Text) + Chr(34) + "", _dt, _Filter, "", "", CInt(txtPort.Text), "") = False Then
+            If ObjConMod.PullData("", "Company", TxtIp.Text, "$Name,$CountryName,$StateName,$Address,$MobileNumbers,$PhoneNumbers,$Email,$BooksFrom", "$Name=" + Chr(34) + ObjConMod.ConverToEncode(TxtName.Text) + Chr(34) + "", _dt, _Filter, "", "", CInt(Val(txtPort.Text)), "") = False Then
                 MsgBox("Please check tally. Tally and Company should be open.")
                 TxtName.Focus()
                 BtnSubmit.Enabled = False

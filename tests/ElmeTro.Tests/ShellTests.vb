@@ -209,6 +209,10 @@ Public Class ShellTests
             Run(form, "Button2_Click")
             Assert.Equal(once, IO.File.ReadAllText(ini))
             Assert.True(form.Button1.Enabled)
+            ' Test with the port box left empty asks Tally on the default port.
+            form.txtPort.Text = ""
+            Run(form, "Button1_Click")
+            Assert.Contains("Please check tally. Tally and Company should be open.", boxes.Said)
             form.Close()
         End Using
         Dim tdl As String() = {"filtered-vouchers", "partyvch", "VchHavingSpecificGuid", "VchOfSpecificLedgerAll", "ElmeTroAllVoucher", "ElmeTroAllBatch"}
