@@ -69,6 +69,23 @@ Public Class BusyTests
         Dim dt As New DataTable, msg As String = ""
         Assert.True(ElmeTro.ObjConMod.PullDataFromBusy(Conn, "Company", Conn, "Name", " where Name='Demo Traders'", dt, msg, "", "", 17, "msaccess"))
         Assert.Equal("Demo Traders", dt.Rows(0)(0))
+        ' The SQL Server layout reads it the same way (the server field names the stand-in's folder).
+        Dim server As String = "sqlserverþ17þ" & AppDomain.CurrentDomain.BaseDirectory & "þþ" & Folder & "þuþpþComp0001"
+        dt = New DataTable
+        Assert.Equal("", MessageOf(Sub() Assert.True(ElmeTro.ObjConMod.PullDataFromBusy(server, "Company", server, "Name", " where Name='Demo Traders'", dt, msg, "", "", 17, "sqlserver"), msg)))
+        Assert.Equal("Demo Traders", dt.Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub PartyBalancesKeepANameThatBeginsAnotherOnItsOwnRow()
+        Dim dt As New DataTable
+        For Each c As String In {"$Name", "$ClosingBalance", "$Parent", "$Guid"}
+            dt.Columns.Add(c)
+        Next
+        dt.Rows.Add("Sharma Traders", "-100", "Sundry Debtors", "g1")
+        dt.Rows.Add("Sharma", "250.5", "Sundry Debtors", "g2")
+        CallForm("ListViewLedgerBalance", Frm.ListView1, dt)
+        Assert.Equal({"Sharma Traders 100.00 Dr", "Sharma 250.50 Cr"}, Frm.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & " " & i.SubItems(1).Text))
     End Sub
 
     <Fact>
