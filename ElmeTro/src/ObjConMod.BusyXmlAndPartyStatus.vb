@@ -187,12 +187,12 @@ Partial Module ObjConMod
             "    <REQUESTDESC>" & _
             "    <REPORTNAME>All Masters</REPORTNAME>" & _
             "    <STATICVARIABLES>" & _
-             "    <SVCURRENTCOMPANY>" & CmpName & "</SVCURRENTCOMPANY>" & _
+             "    <SVCURRENTCOMPANY>" & TallyXmlValue(CmpName) & "</SVCURRENTCOMPANY>" & _
             vbTab & "</STATICVARIABLES>" & _
             "    </REQUESTDESC>" & _
             "    <REQUESTDATA>" & _
             "    <TALLYMESSAGE xmlns:UDF=""TallyUDF"">" & _
-            "    <LEDGER NAME=""" & PartyName & """ ACTION=""Alter"">" & _
+            "    <LEDGER NAME=""" & TallyXmlValue(PartyName) & """ ACTION=""Alter"">" & _
             "    <NARRATION>" & strStatus & "</NARRATION>" & _
             "    </LEDGER>" & _
             "    </TALLYMESSAGE>" & _
