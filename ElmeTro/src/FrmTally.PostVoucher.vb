@@ -277,7 +277,8 @@ Partial Public Class FrmTally
                     Dim pChkDt As String = LvVoucherDetailInbox.Items(0).SubItems(5).Text
                     Dim pChq As String = LvVoucherDetailInbox.Items(0).SubItems(6).Text
 
-                    If pType = "Bank Accounts" Then
+                    ' Every row carries the same group, so the first entry decides.
+                    If pType.Split(","c)(0) = "Bank Accounts" Then
                         bank = cmbBankInbox.Text
                     End If
                     If Trim(bank) = "" Then
