@@ -23,7 +23,7 @@ Partial Public Class FrmBusy
             Dim FilePathNotify As String = LocalFolder & "\" & FileNameEncode(txtUserID.Text) & "notification.txt"
             Dim SrNo As Integer = 0
             If IO.File.Exists(FilePathNotify) Then
-                Dim STR As New StreamReader(FilePathNotify)
+                Using STR As New StreamReader(FilePathNotify)
                 While STR.Peek <> -1
                     SrNo = SrNo + 1
                     Dim s As String = STR.ReadLine()
@@ -120,7 +120,7 @@ Partial Public Class FrmBusy
                     End If
 
                 End While
-                STR.Close()
+                End Using
             End If
 
 
@@ -293,8 +293,8 @@ Partial Public Class FrmBusy
                             Dim strData As String = "" & NID & "øfrndrequestø" & pres.From.User & "øAdd ElmeTro Partner Requestø" & FromCompanyName & vbNewLine
                             Dim strDataSave As String = "" & NID & "øfrndrequestø" & pres.From.User & "øAdd ElmeTro Partner Requestø" & FromCompanyName
                             If IO.File.Exists(FilePathNotify) Then
-                                Dim STR As New StreamReader(FilePathNotify)
                                 Dim found As Boolean = False
+                                Using STR As New StreamReader(FilePathNotify)
                                 Dim strresponse = ""
 
                                 While STR.Peek() <> -1
@@ -302,8 +302,9 @@ Partial Public Class FrmBusy
                                     If strresponse.Trim() <> "" Then
                                         Dim dataArray() As String
                                         ' Any line that cannot be decrypted throws out of the
-                                        ' whole handler. When that happens the new request is
-                                        ' neither written nor marked in the tree view.
+                                        ' whole handler (the reader is closed). When that happens
+                                        ' the new request is neither written nor marked in the
+                                        ' tree view.
                                         dataArray = DecryptWithKey(strresponse, ShKey).Split("ø")
                                         If dataArray.Length > 1 Then
                                             ' Only a frndrequest from the same partner counts as a
@@ -319,7 +320,7 @@ Partial Public Class FrmBusy
                                     End If
 
                                 End While
-                                STR.Close()
+                                End Using
                                 If found = False Then
                                     Dim sw As New System.IO.StreamWriter(FilePathNotify, True)
                                     ' The newline is written before the record, which leaves a
