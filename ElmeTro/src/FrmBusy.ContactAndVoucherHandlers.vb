@@ -138,9 +138,9 @@ Partial Public Class FrmBusy
     End Sub
 
     Private Sub BtPostVoucherInbox_Click(sender As Object, e As EventArgs) Handles BtPostVoucherInbox.Click
-        ' Inbox vouchers whose type label starts with "Journal" are posted as journals. Every
-        ' other type passes an empty type.
-        PostVoucher("Local", IIf(lblVoucherTypeInbox.Text.StartsWith("Journal"), "Journal", ""))
+        ' The panel's type label ("Receipt Voucher", "Payment Voucher", "Journal Voucher")
+        ' names the posting.
+        PostVoucher("Local", lblVoucherTypeInbox.Text.Replace(" Voucher", ""))
     End Sub
 
     Private Sub Button2_Click_1(sender As Object, e As EventArgs) Handles Button2.Click

@@ -150,9 +150,9 @@ Partial Public Class FrmTally
 
     Private Sub BtPostVoucherInbox_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtPostVoucherInbox.Click
         Try
-            ' Inbox vouchers whose type label starts with "Journal" are posted as journals. All
-            ' others pass an empty type.
-            PostVoucher("Local", IIf(lblVoucherTypeInbox.Text.StartsWith("Journal"), "Journal", ""), 0)
+            ' The panel's type label ("Receipt Voucher", "Payment Voucher", "Journal Voucher")
+            ' names the posting.
+            PostVoucher("Local", lblVoucherTypeInbox.Text.Replace(" Voucher", ""), 0)
         Catch ex As Exception
 
         End Try

@@ -307,9 +307,9 @@ Start:
 
     Private Sub BtPostVoucherInbox_Click(ByVal sender As System.Object, _
              ByVal e As System.EventArgs) Handles BtPostVoucherInbox.Click
-        ' This sends "Journal" only when the panel title starts with it; every other voucher goes
-        ' as "".
-        PostVoucher("Local", IIf(lblVoucherTypeInbox.Text.StartsWith("Journal") = True, "Journal", ""))
+        ' The panel title ("Receipt Voucher", "Payment Voucher", "Journal Voucher") names the
+        ' posting.
+        PostVoucher("Local", lblVoucherTypeInbox.Text.Replace(" Voucher", ""))
     End Sub
 
     Private Sub Button2_Click_1(ByVal sender As System.Object, _
