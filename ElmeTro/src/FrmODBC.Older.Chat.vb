@@ -120,7 +120,7 @@ Partial Public Class FrmODBC
         If e.KeyCode = Keys.B AndAlso e.Modifiers = Keys.Control Then
             ' Any style other than Regular, such as italic, counts as set and is turned back to
             ' Regular.
-            If txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
+            If txtOutboxMessage.SelectionFont Is Nothing OrElse txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Bold)
             Else
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Regular)

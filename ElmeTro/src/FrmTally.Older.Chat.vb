@@ -18,7 +18,7 @@ Partial Public Class FrmTally
         If e.KeyCode = Keys.B AndAlso e.Modifiers = Keys.Control Then
             ' Only Bold and Regular are toggled. Any other style becomes Regular, and the new font
             ' takes the box's base family and size rather than the selection's.
-            If txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
+            If txtOutboxMessage.SelectionFont Is Nothing OrElse txtOutboxMessage.SelectionFont.Style = FontStyle.Regular Then
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Bold)
             Else
                 txtOutboxMessage.SelectionFont = New Font(txtOutboxMessage.Font.FontFamily, txtOutboxMessage.Font.Size, FontStyle.Regular)
