@@ -236,7 +236,8 @@ Public Class BusyTests
             CallForm("ShowInvoice", Frm.LvSalesOutBox, False, False)
             CallForm("PostSales", "Remote", False)
             Assert.Equal(Drawing.Color.LimeGreen, sent.BackColor)
-            WaitFor(Function() partner.LvVoucherInbox.Items.Count > 0)
+            ' The row may be filled on the XMPP thread (the list has no handle yet): wait for all its columns.
+            WaitFor(Function() partner.LvVoucherInbox.Items.Count > 0 AndAlso partner.LvVoucherInbox.Items(0).SubItems.Count = partner.LvVoucherInbox.Columns.Count)
             Dim row As ListViewItem = partner.LvVoucherInbox.Items(0)
             Assert.Equal("Demo Traders", row.SubItems(1).Text)
             Assert.Equal("Purchase", row.SubItems(2).Text)
