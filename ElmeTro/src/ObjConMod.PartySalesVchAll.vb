@@ -171,12 +171,7 @@ Partial Module ObjConMod
                                                             ' index 1 throws and this voucher is dropped.
                                                             row(j) = GetParent(CmpName, olist.item(i).selectNodes("LEDGERENTRIES.LIST/LEDGERNAME").item(0).text, ServerIp.Split(":")(0), ServerIp.Split(":")(1))
                                                         ElseIf colval1.ToUpper = "NARRATION" Then
-                                                            ' Narration and reference are joined with "ÿ". If
-                                                            ' REFERENCE is missing, the narration is kept with
-                                                            ' an empty reference.
-                                                            Dim narr As MSXML2.IXMLDOMNode = olist.item(i).selectSingleNode(colval1)
-                                                            Dim ref As MSXML2.IXMLDOMNode = olist.item(i).selectSingleNode("REFERENCE")
-                                                            row(j) = If(narr Is Nothing, "", narr.text & "ÿ" & "Reference No:" & If(ref Is Nothing, "", ref.text))
+                                                            row(j) = NarrationWithReference(olist.item(i), colval1)
                                                         ElseIf colval1.ToUpper = "GUID" Then
                                                             row(j) = olist.item(i).selectNodes(colval1).item(0).text
                                                         Else
@@ -363,6 +358,17 @@ Partial Module ObjConMod
             Exit Function
         End Try
         GetPartySalesVchAll = lRet
+    End Function
+
+    ''' <summary>
+    ''' The voucher's narration (the node named field) and its REFERENCE joined with "ÿ", as in
+    ''' "Two phonesÿReference No:R-7". A missing REFERENCE leaves the reference empty; a missing
+    ''' narration gives "".
+    ''' </summary>
+    Private Function NarrationWithReference(ByVal vch As MSXML2.IXMLDOMNode, ByVal field As String) As String
+        Dim narr As MSXML2.IXMLDOMNode = vch.selectSingleNode(field)
+        Dim ref As MSXML2.IXMLDOMNode = vch.selectSingleNode("REFERENCE")
+        Return If(narr Is Nothing, "", narr.text & "ÿ" & "Reference No:" & If(ref Is Nothing, "", ref.text))
     End Function
    
 End Module

@@ -124,12 +124,7 @@ Partial Module ObjConMod
                                             ' Split(":")(1) throws and the call fails.
                                             nrow(i) = GetParent(CmpName, xn.item(v).selectNodes("LEDGERENTRIES.LIST/LEDGERNAME").item(0).text, ServerIp.Split(":")(0), ServerIp.Split(":")(1))
                                         ElseIf TmpColName.ToUpper = "NARRATION" Then
-                                            ' Narration and reference are joined by "ÿ". If
-                                            ' REFERENCE is missing, the narration is kept with
-                                            ' an empty reference.
-                                            Dim narr As MSXML2.IXMLDOMNode = xn.item(v).selectSingleNode(TmpColName)
-                                            Dim ref As MSXML2.IXMLDOMNode = xn.item(v).selectSingleNode("REFERENCE")
-                                            nrow(i) = If(narr Is Nothing, "", narr.text & "ÿ" & "Reference No:" & If(ref Is Nothing, "", ref.text))
+                                            nrow(i) = NarrationWithReference(xn.item(v), TmpColName)
                                         Else
                                             If TmpColName.ToUpper = "GUID" Then
                                                 ' Unlike the other header fields, a missing GUID is
