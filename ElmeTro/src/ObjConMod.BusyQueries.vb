@@ -25,12 +25,8 @@ Partial Module ObjConMod
                 qry = Replace(qry, "ucase(", "upper(")
             End If
 
-            Dim result As String = ""
-            If TbName.ToLower = "company" And Datatype.ToLower = "msaccess" Then
+            If TbName.ToLower = "company" And (Datatype.ToLower = "msaccess" Or Datatype.ToLower = "sqlserver") Then
                 rs = FI.GetRecordsetFromCompanyDB(qry)
-            ElseIf TbName.ToLower = "company" And Datatype.ToLower = "sqlserver" Then
-                rs = FI.GetRecordsetFromCompanyDB(qry)
-
             ElseIf Datatype.ToLower = "msaccess" Then
                 rs = FI.GetRecordset(qry)
             Else
