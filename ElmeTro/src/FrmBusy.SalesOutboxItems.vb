@@ -11,7 +11,9 @@ Partial Public Class FrmBusy
     Inherits System.Windows.Forms.Form
 
     Private Sub ListViewSalesOutBoxZedSales(ByVal Item As String, ByVal Qty As String, ByVal SaleFromCode As String, ByVal SalesToCode As String, ByVal ItemDesc As String, ByVal BatchDetail As String, ByVal VoucherNumber As String)
-        Dim jsonSON As JObject
+        ' Until the service answers, the list of valid serials is empty, so a failed call lists
+        ' every serial as Unknown.
+        Dim jsonSON As New JObject(New JProperty("validIMEIList", New JArray()))
         Try
             ' Each IMEI row is one unit, whatever quantity is passed in.
             Qty = 1
@@ -33,9 +35,7 @@ Partial Public Class FrmBusy
             End If
             If lblItemDescSalesOutbox.Text.Trim <> "þ" And lblItemDescSalesOutbox.Text.Trim <> "" Then
                 Try
-                    ' Any call or parse failure is ignored and jsonSON stays Nothing. Each row's
-                    ' lookup then fails inside the inner Try, and the row keeps only the columns
-                    ' added before it, plus its serial number.
+                    ' If the call or the parse fails, jsonSON keeps its empty list.
                     jsonSON = JObject.Parse(ObjConMod.GetZedValidIMEI(AuthKey, ZedAccountID, lblItemDescSalesOutbox.Text.Replace("þ", ",").Replace(",,", ","), PnlZedSalesLogin.Tag))
                 Catch ex As Exception
                 End Try

@@ -17,7 +17,9 @@ Partial Public Class FrmTally
         Dim tmpItemDesc As String = lblItemDescSalesOutbox.Text
         Try
             Dim idx As Integer
-            Dim jsonResponse As JObject
+            ' Until the service answers, the list of valid serials is empty, so a failed call
+            ' lists every serial as Unknown.
+            Dim jsonResponse As New JObject(New JProperty("validIMEIList", New JArray()))
             ' Every serial row shows a quantity of 1, whatever Qty was passed in.
             Qty = 1
             Dim TransactionType As String
@@ -37,9 +39,7 @@ Partial Public Class FrmTally
             ' The service is called only when the text holds more than a lone þ.
             If lblItemDescSalesOutbox.Text.Trim <> "þ" And lblItemDescSalesOutbox.Text.Trim <> "" Then
                 Try
-                    ' If the call or the parse fails, jsonResponse stays Nothing. Each row's
-                    ' lookup then throws inside the Try at 105, so the row keeps only its first
-                    ' six columns and gets no colour.
+                    ' If the call or the parse fails, jsonResponse keeps its empty list.
                     jsonResponse = JObject.Parse(ObjConMod.GetZedValidIMEI(AuthKey, ZedAccountID, lblItemDescSalesOutbox.Text.Replace("þ", ",").Replace(",,", ","), PnlZedSalesLogin.Tag))
                 Catch ex As Exception
 

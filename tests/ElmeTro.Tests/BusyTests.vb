@@ -333,6 +333,10 @@ Public Class BusyTests
         ' No service there: the window asks to check the internet.
         Frm.PnlZedSalesLogin.Tag = "http://127.0.0.1:" & port & "/api/User/"
         Assert.Equal("Please check internet.", MessageOf(Sub() Raise(Frm.BtZedZenbenor, "OnClick", EventArgs.Empty)))
+        ' Nor can the outbox check its serials: they are listed as not valid, not left unchecked.
+        Frm.txtVDateSales.Text = "14-12-2026" : Frm.lblItemDescSalesOutbox.Text = "356000000000009,"
+        CallForm("ListViewSalesOutBoxZedSales", "Phone", "1", "RDS001", "RDS002", "", "", "S-1")
+        Assert.Equal("Unknown", Frm.LvZedSalesOutbox.Items(0).SubItems(6).Text)
         Using sales As Process = StartSales(port)
             Try
                 Frm.txtZedSalesPWD.Text = "wrong"
