@@ -238,10 +238,10 @@ Start:
             End If
 
         Catch ex As Exception
-
+            Label2.Text = ex.Message
         End Try
         ' This always returns an empty string. A non-numeric port or any other exception ends the
-        ' loop silently without showing the form.
+        ' loop with its message in Label2, without showing the form.
         Return ""
     End Function
 

@@ -348,7 +348,8 @@ Partial Public Class FrmTally
     ''' <summary>
     ''' Fills dtCompany and dtBank from the server at txtIpAdd and txtPort and binds the bank
     ''' combos. The form is shown only after both load and the company exists. An exception is
-    ''' written to the error log, leaves the form unshown, and its message is returned;
+    ''' written to the error log and shown in Label2, leaves the form unshown, and its message
+    ''' is returned;
     ''' otherwise the return value is an empty string.
     ''' </summary>
     Private Function LoadCompany() As String
@@ -394,6 +395,7 @@ Retry:
             Dim objWrite As New System.IO.StreamWriter(ObjConMod.LocalFolder + "\" + ObjConMod.FileNameEncode(txtUserID.Text) + "errorlog.txt", True)
             objWrite.Write("LoadCompany" + ex.Message + vbNewLine)
             objWrite.Close()
+            Label2.Text = ex.Message
             Return ex.Message
         End Try
         Return ""

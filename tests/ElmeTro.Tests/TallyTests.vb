@@ -108,6 +108,13 @@ Public Class TallyTests
     End Sub
 
     <Fact>
+    Public Sub CompanyWithoutAPortSaysWhyItDoesNotLoad()
+        frm.txtPort.Text = ""
+        Run(frm, "LoadCompany")
+        Assert.Contains("Integer", frm.Label2.Text)
+    End Sub
+
+    <Fact>
     Public Sub ProofImageOfAnInboxLineIsShown()
         Dim img As String = Path.Combine(Path.GetTempPath(), "tlproof" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".png")
         Using bmp As New Drawing.Bitmap(40, 20) : bmp.Save(img, Drawing.Imaging.ImageFormat.Png) : End Using
@@ -133,10 +140,14 @@ Public Class TallyTests
         Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port : probe.Stop()
         Dim exe As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SalesApi/bin/Debug/net48/SalesApi.exe"))
         Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & Path.Combine(folder, "sales.json") & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        ' With no service the outbox lists its serials as not valid, not unchecked.
+        frm.PnlZedSalesLogin.Tag = "http://127.0.0.1:" & port & "/api/User/"
+        frm.txtVDateSales.Text = "14-12-2026" : frm.lblItemDescSalesOutbox.Text = "356000000000001,"
+        Run(frm, "ListViewSalesOutBoxZedSales", "Phone", "1", "RDS001", "RDS002", "", "", "S-1")
+        Assert.Equal("Unknown", frm.LvZedSalesOutbox.Items(0).SubItems(6).Text)
         Using sales As Process = Process.Start(info)
             sales.StandardOutput.ReadLine()
             Try
-                frm.PnlZedSalesLogin.Tag = "http://127.0.0.1:" & port & "/api/User/"
                 frm.txtZedSalesUerID.Text = "zenbenor01" : frm.txtZedSalesPWD.Text = "wrong" : frm.txtZedSaleCode.Text = "RDS001"
                 Run(frm, "BtZedZenbenor_Click", frm.BtZedZenbenor, EventArgs.Empty)
                 Assert.NotEqual("Registered", CStr(frm.PicLogoZenbenor.Tag))
