@@ -47,8 +47,12 @@ Partial Public Class FrmBusy
             ' with the current status is resent every 500 ms while online.
             While blnStop = False
                 If ObjConMod.IsOnline = "Y" Then
-                    p.Status = cmbStatus.Text
-                    xmpp.Send(p)
+                    ' A send that fails while the connection drops leaves the loop running.
+                    Try
+                        p.Status = cmbStatus.Text
+                        xmpp.Send(p)
+                    Catch ex As Exception
+                    End Try
                 End If
                 Threading.Thread.Sleep(500)
                 blnStop = Me.IsDisposed

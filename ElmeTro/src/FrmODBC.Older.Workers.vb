@@ -334,7 +334,7 @@ Partial Public Class FrmODBC
             ipadd = txtIpAdd.Text
 NextTimer:
             Dim ErrStr As String = ""
-            If Not ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name='" & Replace(CmbCompany.Text, ".", "") & "'", dtCompany, ErrStr, "", "", txtPort.Text) Or Not ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, ErrStr, "", "", txtPort.Text) Then
+            If Not ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name=""" & ObjConMod.ConverToEncode(Replace(CmbCompany.Text, ".", "")) & """", dtCompany, ErrStr, "", "", txtPort.Text) Or Not ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, ErrStr, "", "", txtPort.Text) Then
                 Label2.Text = ErrStr & "! Retying.."
                 Thread.Sleep(60000)
                 GoTo NextTimer

@@ -112,9 +112,12 @@ Partial Public Class FrmODBC
         Try
             Dim OK As Boolean = False
             While OK = False
-
-                p.Status = cmbStatus.Text
-                xmpp.Send(p)
+                ' A send that fails while the connection drops leaves the loop running.
+                Try
+                    p.Status = cmbStatus.Text
+                    xmpp.Send(p)
+                Catch ex As Exception
+                End Try
                 Thread.Sleep(500)
                 OK = Me.IsDisposed ' the window is closed: the loop ends with it
 
@@ -463,7 +466,7 @@ Line1:
 
 Line1:
             Dim ErrMsg As String = ""
-            If (ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name='" & Replace(CmbCompany.Text, ".", "") & "'", dtCompany, ErrMsg, "", "", txtPort.Text, "") = False Or ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, ErrMsg, "", "", txtPort.Text, "") = False) Then
+            If (ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name=""" & ObjConMod.ConverToEncode(Replace(CmbCompany.Text, ".", "")) & """", dtCompany, ErrMsg, "", "", txtPort.Text, "") = False Or ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, ErrMsg, "", "", txtPort.Text, "") = False) Then
                 Label2.Text = ErrMsg & "! Retying.."
                 Thread.Sleep(60000)
             Else

@@ -52,8 +52,12 @@ Partial Public Class FrmTally
                 ' While online, presence is re-sent every 500 ms with the status currently chosen
                 ' in cmbStatus.
                 If ObjConMod.IsOnline = "Y" Then
-                    p.Status = cmbStatus.Text
-                    xmpp.Send(p)
+                    ' A send that fails while the connection drops leaves the loop running.
+                    Try
+                        p.Status = cmbStatus.Text
+                        xmpp.Send(p)
+                    Catch ex As Exception
+                    End Try
                 End If
                 System.Threading.Thread.Sleep(500)
                 StopThread = Me.IsDisposed

@@ -398,7 +398,7 @@ Loop1:
                 Dim ErrMsg As String = ""
                 ' Dots are removed from the company name only in the Company filter. The Ledger
                 ' pull uses the name as typed and keeps only ledgers under 'Bank Accounts'.
-                If Not ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name='" & Replace(CmbCompany.Text, ".", "") & "'", dtCompany, ErrMsg, "", "", txtPort.Text) Or Not ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, ErrMsg, "", "", txtPort.Text) Then
+                If Not ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name=""" & ObjConMod.ConverToEncode(Replace(CmbCompany.Text, ".", "")) & """", dtCompany, ErrMsg, "", "", txtPort.Text) Or Not ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, ErrMsg, "", "", txtPort.Text) Then
                     Label2.Text = ErrMsg & "! Retying.."
                     System.Threading.Thread.Sleep(60000)
                 Else

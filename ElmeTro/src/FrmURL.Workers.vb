@@ -122,8 +122,12 @@ Partial Public Class FrmURL
             ' flagExitloop is set once the window is closed, so the loop ends with its window. It
             ' resends presence with the current status every 500 ms.
             Do Until flagExitloop
-                p.Status = cmbStatus.Text
-                xmpp.Send(p)
+                ' A send that fails while the connection drops leaves the loop running.
+                Try
+                    p.Status = cmbStatus.Text
+                    xmpp.Send(p)
+                Catch ex As Exception
+                End Try
                 Threading.Thread.Sleep(500)
                 flagExitloop = Me.IsDisposed
                 Try
@@ -443,7 +447,7 @@ Partial Public Class FrmURL
                 ' Or does not short-circuit, so the bank ledger pull runs even when the company
                 ' pull fails, and both must succeed. The company filter drops periods from the
                 ' name, while the ledger pull uses the name as typed.
-                If ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name='" & Replace(CmbCompany.Text, ".", "") & "'", dtCompany, xmlstr, "", "", txtPort.Text, "") = False Or ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, xmlstr, "", "", txtPort.Text, "") = False Then
+                If ObjConMod.PullData("", "Company", ipadd, "$Guid,$Name", "$Name=""" & ObjConMod.ConverToEncode(Replace(CmbCompany.Text, ".", "")) & """", dtCompany, xmlstr, "", "", txtPort.Text, "") = False Or ObjConMod.PullData(CmbCompany.Text, "Ledger", ipadd, "$Guid,$Name", "$Parent='Bank Accounts'", dtBank, xmlstr, "", "", txtPort.Text, "") = False Then
                     Label2.Text = xmlstr & "! Retying.."
                     ' A failed pull retries after 60 seconds and an empty company result after 5.
                     ' The loop blocks the calling thread until a company row arrives, and only
