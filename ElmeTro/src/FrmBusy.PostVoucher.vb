@@ -161,7 +161,10 @@ Partial Public Class FrmBusy
                     BtPostVoucherInbox.Enabled = True
                     LvVoucherInbox.Focus()
                 Catch ex As Exception
+                    ' The outer catch logs it.
                     BtPostVoucherInbox.Enabled = True
+                    Label2.Text = ex.Message
+                    Throw
                 End Try
             ElseIf TypeOfVoucher = "Payment" Then 'Incoming Voucher if Payment
                 BtPostVoucherInbox.Enabled = False
@@ -203,7 +206,10 @@ Partial Public Class FrmBusy
                     BtPostVoucherInbox.Enabled = True
                     LvVoucherInbox.Focus()
                 Catch ex As Exception
+                    ' The outer catch logs it.
                     BtPostVoucherInbox.Enabled = True
+                    Label2.Text = ex.Message
+                    Throw
                 End Try
             ElseIf TypeOfVoucher = "Journal" Then 'Incoming Voucher if Journal
                 BtPostVoucherInbox.Enabled = False
@@ -259,7 +265,10 @@ Partial Public Class FrmBusy
                     BtPostVoucherInbox.Enabled = True
                     LvVoucherInbox.Focus()
                 Catch ex As Exception
+                    ' The outer catch logs it.
                     BtPostVoucherInbox.Enabled = True
+                    Label2.Text = ex.Message
+                    Throw
                 End Try
             End If
         Catch ex As Exception
