@@ -468,7 +468,7 @@ Partial Public Class FrmBusy
                       My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height -
                                                           My.Computer.Screen.WorkingArea.Height) - frm.Height)
         Try
-            frm.Show()
+            frm.ShowDialog()
         Catch ex As Exception
 
         End Try

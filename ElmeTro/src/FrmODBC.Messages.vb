@@ -26,7 +26,7 @@ Partial Public Class FrmODBC
             .DesktopLocation = New Point(My.Computer.Screen.Bounds.Size.Width - AlerFrm.Width, My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height - My.Computer.Screen.WorkingArea.Height) - AlerFrm.Height)
         End With
         Try
-            AlerFrm.Show()
+            AlerFrm.ShowDialog()
         Catch ex As Exception
 
         End Try

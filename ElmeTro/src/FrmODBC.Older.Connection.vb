@@ -511,7 +511,7 @@ Partial Public Class FrmODBC
             .DesktopLocation = New Point(My.Computer.Screen.Bounds.Size.Width - df.Width, My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height - My.Computer.Screen.WorkingArea.Height) - df.Height)
         End With
         Try
-            df.Show()
+            df.ShowDialog()
         Catch ex As Exception
 
         End Try

@@ -20,7 +20,7 @@ Partial Public Class FrmURL
             .DesktopLocation = New Point(My.Computer.Screen.Bounds.Size.Width - frmProcessAlert.Width, My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height - My.Computer.Screen.WorkingArea.Height) - frmProcessAlert.Height)
         End With
         Try
-            frmProcessAlert.Show()
+            frmProcessAlert.ShowDialog()
         Catch ex As Exception
         End Try
     End Sub

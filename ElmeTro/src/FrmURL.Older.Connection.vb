@@ -513,7 +513,7 @@ Partial Public Class FrmURL
         ' working height of 1040 and an alert height of 200 give Y = 840.
         Pr.DesktopLocation = New Point(My.Computer.Screen.Bounds.Size.Width - Pr.Width, My.Computer.Screen.Bounds.Height - (My.Computer.Screen.Bounds.Height - My.Computer.Screen.WorkingArea.Height) - Pr.Height)
         Try
-            Pr.Show()
+            Pr.ShowDialog()
         Catch ex As Exception
         End Try
     End Sub
