@@ -40,7 +40,8 @@ Public Class frmSetting
             LvSetting.Columns.Add("Type", CInt(Me.Width * 50 / 100), HorizontalAlignment.Left)
             LvSetting.Columns.Add("Current Status", CInt(Me.Width * 50 / 100), HorizontalAlignment.Left)
             Dim lvitem(2) As ListViewItem
-            ' Without a comma there are no slots, so both rows fall back to Ask Me.
+            ' Without a comma there are no slots, so both rows fall back to Ask Me; a missing slot
+            ' 3 shows Ask Me for sales.
             If myArray.Length > 1 Then
                 lvitem(0) = LvSetting.Items.Add("Outgoing Payment Voucher")
                 ' A blank slot means Ask Me, which matches the empty status written when Ask Me is
@@ -50,7 +51,7 @@ Public Class frmSetting
                 lvitem(0).ListView.Update()
 
                 lvitem(1) = LvSetting.Items.Add("Outgoing Sales Voucher")
-                lvitem(1).SubItems.Add(IIf(myArray(3).Trim = "", "Ask Me", myArray(3)))
+                lvitem(1).SubItems.Add(If(myArray.Length < 4 OrElse myArray(3).Trim = "", "Ask Me", myArray(3)))
                 lvitem(1).ListView.Invalidate(lvitem(1).Bounds)
                 lvitem(1).ListView.Update()
 
@@ -90,6 +91,8 @@ Public Class frmSetting
         End If
     End Sub
     Private Sub rbtStatus_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtStatus.CheckedChanged
+        ' Clearing the option when the panel opens raises this too; only a pick is written.
+        If Not rbtStatus.Checked Then Exit Sub
         pnlVStatus.Visible = False
         LvSetting.Enabled = True
         LvSetting.SelectedItems(0).SubItems.Item(1).Text = rbtStatus.Text.ToLower
@@ -109,6 +112,7 @@ Public Class frmSetting
     End Sub
 
     Private Sub rbtStatus1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtStatus1.CheckedChanged
+        If Not rbtStatus1.Checked Then Exit Sub
         pnlVStatus.Visible = False
         LvSetting.Enabled = True
         LvSetting.SelectedItems(0).SubItems.Item(1).Text = rbtStatus1.Text.ToLower
@@ -126,6 +130,7 @@ Public Class frmSetting
 
     Private Sub rbtStatus2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtStatus2.CheckedChanged
         Try
+            If Not rbtStatus2.Checked Then Exit Sub
             pnlVStatus.Visible = False
             LvSetting.Enabled = True
             LvSetting.SelectedItems(0).SubItems.Item(1).Text = rbtStatus2.Text.ToLower

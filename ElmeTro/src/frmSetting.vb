@@ -30,8 +30,8 @@ Public Class frmSetting
             LvSetting.Columns.Add("Current Status", (Me.Width * 50) \ 100, HorizontalAlignment.Left)
             Dim lvItem(2) As ListViewItem
 
-            ' Field 0 is the payment setting and field 3 is the sales setting. With fewer fields,
-            ' both rows default to "Ask Me".
+            ' Field 0 is the payment setting and field 3 is the sales setting. With one field,
+            ' both rows default to "Ask Me"; a missing field 3 shows "Ask Me" for sales.
             If SplArr.Length > 1 Then
                 lvItem(0) = LvSetting.Items.Add("Outgoing Payment Voucher")
                 lvItem(0).SubItems.Add(IIf(SplArr(0).Trim = "", "Ask Me", SplArr(0)))
@@ -39,7 +39,7 @@ Public Class frmSetting
                 lvItem(0).ListView.Update()
 
                 lvItem(1) = LvSetting.Items.Add("Outgoing Sales Voucher")
-                lvItem(1).SubItems.Add(IIf(SplArr(3).Trim = "", "Ask Me", SplArr(3)))
+                lvItem(1).SubItems.Add(If(SplArr.Length < 4 OrElse SplArr(3).Trim = "", "Ask Me", SplArr(3)))
                 lvItem(1).ListView.Invalidate(lvItem(1).Bounds)
                 lvItem(1).ListView.Update()
                 LvSetting.View = View.Details
@@ -74,6 +74,8 @@ Public Class frmSetting
     End Sub
 
     Private Sub rbtStatus_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtStatus.CheckedChanged
+        ' Clearing the option when the panel opens raises this too; only a pick is written.
+        If Not rbtStatus.Checked Then Exit Sub
         pnlVStatus.Visible = False
         LvSetting.Enabled = True
         ' The list shows the choice in lowercase. Load shows the stored text exactly as it is.
@@ -94,6 +96,7 @@ Public Class frmSetting
         End If
     End Sub
     Private Sub rbtStatus1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtStatus1.CheckedChanged
+        If Not rbtStatus1.Checked Then Exit Sub
         pnlVStatus.Visible = False
         LvSetting.Enabled = True
         LvSetting.SelectedItems(0).SubItems(1).Text = rbtStatus1.Text.ToLower
@@ -110,7 +113,7 @@ Public Class frmSetting
     End Sub
     Private Sub rbtStatus2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtStatus2.CheckedChanged
         Try
-
+            If Not rbtStatus2.Checked Then Exit Sub
             pnlVStatus.Visible = False
             LvSetting.Enabled = True
             LvSetting.SelectedItems(0).SubItems(1).Text = rbtStatus2.Text.ToLower

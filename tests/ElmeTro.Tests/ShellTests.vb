@@ -158,6 +158,14 @@ Public Class ShellTests
             setting.lblCompanyName.Text = "Renamed Partner"
             Run(setting, "lblCompanyName_KeyPress", setting.lblCompanyName, New KeyPressEventArgs("d"c))
             Run(setting, "Button1_Click")
+            ' Opening the choice again on a row clears the last pick without writing it.
+            Dim row As ListViewItem = setting.LvSetting.Items.Add("Outgoing Payment Voucher")
+            row.SubItems.Add("Ask Me") : row.Selected = True
+            setting.rbtStatus1.Checked = True
+            setting.lblStatus.Text = ""
+            Run(setting, "LvSetting_MouseDoubleClick", setting.LvSetting, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
+            Assert.False(setting.LvSetting.Enabled)
+            Assert.Equal("", setting.lblStatus.Text)
             setting.Close()
         End Using
         Assert.Equal("Renamed Partner", MainMDIForm.TvCompany.Nodes("-1").Nodes(tally).Nodes(tally & "#et100002").Text)
