@@ -184,7 +184,7 @@ Partial Public Class FrmODBC
                     LvOutbox = LvVoucherOutbox
 
                     If LvOutbox.Items.Count > 0 Then
-                        Dim objitem As ListViewItem = LvOutbox.FindItemWithText(NEWMESSAGEID, False, 0, True)
+                        Dim objitem As ListViewItem = LvOutbox.FindItemWithText(NEWMESSAGEID, False, 0, False)
 
                         If Not objitem Is Nothing Then
                             LvOutbox.Items(objitem.Index).BackColor = Color.LightGreen
@@ -200,7 +200,7 @@ Partial Public Class FrmODBC
                     If LvInbox.Items.Count > 0 Then
                         NEWMESSAGEID = jMessage.SelectToken("msgid").ToString
                         NEWMESSAGEID = Replace(NEWMESSAGEID, """", "")
-                        Dim objitem As ListViewItem = LvInbox.FindItemWithText(NEWMESSAGEID, False, 0, True)
+                        Dim objitem As ListViewItem = LvInbox.FindItemWithText(NEWMESSAGEID, False, 0, False)
 
                         If Not objitem Is Nothing Then
                             Exit Function
@@ -310,7 +310,7 @@ Partial Public Class FrmODBC
             If .Items.Count > 0 Then
                 NEWTRANSACTIONID = TransactionID
                 NEWTRANSACTIONID = Replace(Replace(NEWTRANSACTIONID, """", ""), ",", "$")
-                Dim objitem As ListViewItem = Me.LvVoucherInbox.FindItemWithText(NEWTRANSACTIONID, False, 0, True)
+                Dim objitem As ListViewItem = Me.LvVoucherInbox.FindItemWithText(NEWTRANSACTIONID, False, 0, False)
 
                 If Not objitem Is Nothing Then
                     Exit Sub

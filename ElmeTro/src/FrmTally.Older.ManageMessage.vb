@@ -128,7 +128,7 @@ Partial Public Class FrmTally
                         Dim ListViewXx As ListView = LvVoucherOutbox
                         If mvtype1.ToUpper = "DELVACK" Then
                             If ListViewXx.Items.Count > 0 Then
-                                Dim lstitem1 As ListViewItem = ListViewXx.FindItemWithText(midd, False, 0, True)
+                                Dim lstitem1 As ListViewItem = ListViewXx.FindItemWithText(midd, False, 0, False)
                                 If Not lstitem1 Is Nothing Then
                                     ListViewXx.Items(lstitem1.Index).BackColor = Color.LightGreen
                                     Exit Function
@@ -201,7 +201,7 @@ Partial Public Class FrmTally
                         If ListViewX.Items.Count > 0 Then
                             midd = solve.SelectToken("msgid").ToString
                             midd = Replace(midd, """", "")
-                            Dim lstitem As ListViewItem = ListViewX.FindItemWithText(midd, False, 0, True)
+                            Dim lstitem As ListViewItem = ListViewX.FindItemWithText(midd, False, 0, False)
                             If Not lstitem Is Nothing Then
                                 Exit Function
                             Else

@@ -166,7 +166,10 @@ Partial Public Class FrmURL
                             txtInboxMessage.Text = txtInboxMessage.Text + vbCrLf + vbCrLf + PartyName + " ->  " + mJObject.SelectToken("message").ToString().Replace("""", "")
                             Exit Function
                         End If
-
+                    Else
+                        System.IO.File.AppendAllText(fileString, strAppend)
+                        txtInboxMessage.Text = txtInboxMessage.Text + vbCrLf + vbCrLf + PartyName + " ->  " + mJObject.SelectToken("message").ToString().Replace("""", "")
+                        Exit Function
                     End If
                 End If
 
@@ -174,7 +177,7 @@ Partial Public Class FrmURL
                 lv = LvVoucherOutbox
                 If str1.ToUpper = "DELVACK" Then
                     If lv.Items.Count > 0 Then
-                        Dim item As ListViewItem = lv.FindItemWithText(VoucherNo, False, 0, True)
+                        Dim item As ListViewItem = lv.FindItemWithText(VoucherNo, False, 0, False)
                         If item IsNot Nothing Then
                             lv.Items(item.Index).BackColor = Drawing.Color.LightGreen
                             Exit Function
@@ -190,7 +193,7 @@ Partial Public Class FrmURL
                 If lv.Items.Count > 0 Then
                     VoucherNo = mJObject.SelectToken("msgid").ToString()
                     VoucherNo = Replace(VoucherNo, """", "")
-                    Dim item As ListViewItem = lv.FindItemWithText(VoucherNo, False, 0, True)
+                    Dim item As ListViewItem = lv.FindItemWithText(VoucherNo, False, 0, False)
                     If item IsNot Nothing Then
                         Exit Function
                     Else
@@ -299,7 +302,7 @@ Partial Public Class FrmURL
             If .Items.Count > 0 Then
                 str = TransactionID
                 str = Replace(Replace(str, """", ""), ",", "$")
-                Dim item As ListViewItem = LvVoucherInbox.FindItemWithText(str, False, 0, True)
+                Dim item As ListViewItem = LvVoucherInbox.FindItemWithText(str, False, 0, False)
                 If item IsNot Nothing Then
                     Exit Sub
                 Else
