@@ -177,14 +177,16 @@ Partial Public Class FrmBusy
         ' ciphertext.
         outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
 
-        ' The button is disabled before the connection check, whether or not anything is sent.
+        ' The button is disabled before the connection check and enabled again only when the
+        ' message cannot be sent.
         Button1.Enabled = False
         Dim k As Integer = 1
-        ' Without an authenticated session nothing is sent and no error is raised.
         If xmpp.Authenticated Then
             xmpp.Send(New agsXMPP.protocol.client.Message(New Jid(JidRecv), agsXMPP.protocol.client.MessageType.chat, outMessage))
             Return True
         End If
+        MessageBox.Show("Not connected. The voucher was not sent.", "Voucher Not Sent", MessageBoxButtons.OK)
+        Button1.Enabled = True
         Return False
     End Function
 #End Region

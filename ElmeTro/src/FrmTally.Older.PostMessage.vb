@@ -133,9 +133,11 @@ Partial Public Class FrmTally
         outMessage = "{""msgid"":""" & ms & """,""from"":""" & JsonEscape(CmbCompany.Text) & """,""to"":""" & JsonEscape(ListView2.SelectedItems(0).SubItems(10).Text) & """,""vtype"":""" & JsonEscape(lblVoucherType.Text) & """,""vdate"":""" & JsonEscape(lblVDate.Text) & """,""eledger"":""" & JsonEscape(LvVoucherDetail.Items(0).Text.ToString) & """,""parent"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(3).Text.ToString) & """,""transby"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(4).Text.ToString) & """,""chdate"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(6).Text.ToString) & """,""chno"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(5).Text.ToString) & """,""amount"":""" & JsonEscape(LvVoucherDetail.Items(0).SubItems(1).Text.ToString) & """,""currency"":""" & JsonEscape(dtCurrency.Rows(0).Item(0).ToString) & """,""narration"":""" & JsonEscape(IIf(txtNarration.Text.ToString = "", "-", txtNarration.Text).ToString) & """}"
         ' The receiver must hold the same ShKey to read the message.
         outMessage = ObjConMod.EncryptWithKey(outMessage, ShKey)
-        ' Disabled whether or not the send below happens.
+        ' Disabled while sending; enabled again only when the message cannot be sent.
         Button1.Enabled = False
-        If xmpp.Authenticated Then xmpp.Send(New Message(New Jid(JidRecv), MessageType.chat, outMessage))
+        If xmpp.Authenticated Then xmpp.Send(New Message(New Jid(JidRecv), MessageType.chat, outMessage)) : Return True
+        MessageBox.Show("Not connected. The voucher was not sent.", "Voucher Not Sent", MessageBoxButtons.OK)
+        Button1.Enabled = True
     End Function
 
 End Class
