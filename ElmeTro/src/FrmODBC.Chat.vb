@@ -160,11 +160,13 @@ Partial Public Class FrmODBC
                 UpdateTreeViewDetail(txtUserID.Text, Color.Black, FontStyle.Regular)
 
                 txtOutboxMessage.Enabled = True
-                ' Both widths are taken from the friend list before it collapses to 0. Reversing
-                ' this order would give the chat panels a width based on 0.
-                pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlFriendList.Width = 0
+                ' Both widths are taken from the friend list before it collapses to 0, and only
+                ' while it is open, so a repeat run for the same click does not base them on 0.
+                If pnlFriendList.Width > 0 Then
+                    pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlFriendList.Width = 0
+                End If
             End If
         Catch ex As Exception
         End Try

@@ -63,9 +63,12 @@ Partial Public Class FrmODBC
                 txtOutboxMessage.Enabled = True
                 ' The new widths are read from pnlFriendList before it is collapsed to zero.
                 ' LinkLabel1 undoes this layout.
-                pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlFriendList.Width = 0
+                ' Only while the list is open, so a repeat run does not base the widths on 0.
+                If pnlFriendList.Width > 0 Then
+                    pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlFriendList.Width = 0
+                End If
             End If
         Catch ex As Exception
 

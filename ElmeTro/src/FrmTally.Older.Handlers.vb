@@ -374,9 +374,12 @@ Partial Public Class FrmTally
 
                 ' The chat panels take the friend list's width less pnlfriendListWidth, and the
                 ' list then collapses. For example, 300 - 100 gives 200.
-                pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlFriendList.Width = 0
+                ' Only while the list is open, so a repeat run does not base the widths on 0.
+                If pnlFriendList.Width > 0 Then
+                    pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlFriendList.Width = 0
+                End If
             End If
             txtOutboxMessage.Select(0, 0)
             txtOutboxMessage.Focus()

@@ -50,9 +50,12 @@ Partial Public Class FrmURL
                 txtOutboxMessage.Enabled = True
                 ' The friend list's width is handed to the message panels, and the list collapses
                 ' to zero. LinkLabel1 reverses this.
-                pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
-                pnlFriendList.Width = 0
+                ' Only while the list is open, so a repeat run does not base the widths on 0.
+                If pnlFriendList.Width > 0 Then
+                    pnlInboxMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlSendMessage.Width = pnlFriendList.Width - pnlfriendListWidth
+                    pnlFriendList.Width = 0
+                End If
                 Exit Sub
             Else
             End If
