@@ -280,10 +280,13 @@ Public Class MainMDIForm
     End Sub
 
     ''' <summary>
-    ''' Restores only the window state and hides the tray icon. Visibility, opacity and the taskbar
-    ''' setting are left as they are.
+    ''' Undoes the tray: the window is shown again on the taskbar, opaque and in its normal state,
+    ''' and the tray icon is hidden.
     ''' </summary>
     Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
+        Me.ShowInTaskbar = True
+        Me.Opacity = 1
+        Me.Show()
         Me.WindowState = FormWindowState.Normal
         NotifyIcon1.Visible = False
     End Sub

@@ -6,7 +6,7 @@ Imports MSXML2
 
 Partial Module ObjConMod
 
-    Public Function GetSingleVoucherXML(ByVal CmpName As String, ByVal LedgerName As String, ByVal Status As String, ByVal Guid As String, ByVal MasterID As Int32, vDate As String, ByVal ServerIp As String, ByRef xmlout As String) As Boolean
+    Public Function GetSingleVoucherXML(ByVal CmpName As String, ByVal LedgerName As String, ByVal Status As String, ByVal Guid As String, ByVal MasterID As String, vDate As String, ByVal ServerIp As String, ByRef xmlout As String) As Boolean
         Dim bRet As Boolean = False
         Dim xmlNode As IXMLDOMNode
         Dim DRedit As DataRow()
@@ -118,8 +118,8 @@ Partial Module ObjConMod
 
                             ' This replaces xmlout with the full alter request. The voucher is
                             ' matched on its VoucherNumber, using MasterID, as a Payment voucher.
-                            ' MasterID is an integer, so it needs no escaping.
-                            xmlout = "<ENVELOPE><HEADER><TALLYREQUEST>Import Data</TALLYREQUEST></HEADER><BODY><IMPORTDATA><REQUESTDESC><REPORTNAME>All Masters</REPORTNAME><STATICVARIABLES><SVCURRENTCOMPANY>" & EscapeXmlValue(CmpName) & "</SVCURRENTCOMPANY></STATICVARIABLES></REQUESTDESC><REQUESTDATA><TALLYMESSAGE  xmlns:UDF=""TallyUDF""><VOUCHER DATE=""" & EscapeXmlValue(vDate) & """ TAGNAME= ""VoucherNumber"" TAGVALUE=""" & MasterID & """ Action=""Alter"" VCHTYPE= ""Payment"">" & xmlout & "</VOUCHER></TALLYMESSAGE></REQUESTDATA></IMPORTDATA></BODY></ENVELOPE>"
+                            ' MasterID is the voucher number as Tally shows it, leading zeros kept.
+                            xmlout = "<ENVELOPE><HEADER><TALLYREQUEST>Import Data</TALLYREQUEST></HEADER><BODY><IMPORTDATA><REQUESTDESC><REPORTNAME>All Masters</REPORTNAME><STATICVARIABLES><SVCURRENTCOMPANY>" & EscapeXmlValue(CmpName) & "</SVCURRENTCOMPANY></STATICVARIABLES></REQUESTDESC><REQUESTDATA><TALLYMESSAGE  xmlns:UDF=""TallyUDF""><VOUCHER DATE=""" & EscapeXmlValue(vDate) & """ TAGNAME= ""VoucherNumber"" TAGVALUE=""" & EscapeXmlValue(MasterID) & """ Action=""Alter"" VCHTYPE= ""Payment"">" & xmlout & "</VOUCHER></TALLYMESSAGE></REQUESTDATA></IMPORTDATA></BODY></ENVELOPE>"
 
 
                         End If
